@@ -907,11 +907,11 @@ Public Class GraphView
                 ' Inverse of the slot mapping, less one: with Tx 10, no pan and firstSeg 0, x 50
                 ' gives point 49.
                 Dim ts As Integer = CInt(e.Location.X / (Tx / 10) - xOffset + firstSeg - 1)
-                If Main.tTime.Item(Me) > ts Then
-                    GridView.lastselected = Main.tTime(Me)
+                If Main.SyncTime(Me) > ts Then
+                    GridView.lastselected = Main.SyncTime(Me)
                     GridView.firstselected = ts
                 Else
-                    GridView.firstselected = Main.tTime(Me)
+                    GridView.firstselected = Main.SyncTime(Me)
                     GridView.lastselected = ts
                 End If
                 ' Toggling Enabled restarts the redraw timers' countdown; only the first
@@ -923,7 +923,7 @@ Public Class GraphView
                     Main.TimerRedrawFlightSummary.Enabled = True
                 End If
                 GridView.multiSelected = True
-                Main.tTime.Item(Me) = ts
+                Main.SyncTime(Me) = ts
                 Exit Sub
             End If
 
@@ -939,7 +939,7 @@ Public Class GraphView
                     If ts < firstSeg Then ts = firstSeg
                 End If
 
-                Main.tTime.Item(Me) = ts
+                Main.SyncTime(Me) = ts
                 Exit Sub
             End If
 
@@ -1328,7 +1328,7 @@ Public Class GraphView
     ''' sits at 35 + 200 = 235.
     ''' </summary>
     Public Sub SyncTime()
-        Dim vTime As Long = Main.tTime(Me)
+        Dim vTime As Long = Main.SyncTime(Me)
         If vTime < firstSeg Then vTime = firstSeg
         If vTime > lastSeg Then vTime = lastSeg
         pTime.Left = 35 + (vTime + xOffset - firstSeg) * (Tx / 10)

@@ -316,7 +316,7 @@ Public Class GraphViewFlags
                     timeCode = firstSeg
                 End If
 
-                Main._currentPoint(Me) = timeCode
+                Main.SyncTime(Me) = timeCode
             ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                 Tx = 7
                 ResetGraph(True, False, False)
@@ -414,7 +414,7 @@ Public Class GraphViewFlags
     End Sub
 
     Public Sub SyncTime()
-        Dim W As Long = Main._currentPoint(Me)
+        Dim W As Long = Main.SyncTime(Me)
 
         ' Centre of the current point's column. For example, Tx 7, W 50, firstSeg 0 gives 3.5 +
         ' 350 = 353.5, which becomes 354 as a Long.

@@ -5,7 +5,7 @@ Public Class GridView
     Private Const WM_SETREDRAW As Int32 = &HB
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" ( _
     ByVal hWnd As Integer, ByVal wMsg As Integer, _
-    ByVal wParam As Integer, ByRef lParam As Object) As Integer
+    ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     'If we display more than one row we want to mark that in Main
     Public multiSelected As Boolean = False
     Public suspend As Boolean
@@ -91,7 +91,7 @@ Public Class GridView
                 Application.DoEvents()
                 val = CInt(GridViewValues.lwSel.Items.Item(i).Name)
                 If update = False Then
-                    Dim clm As String = Main.DataValueNames.Item(val)
+                    Dim clm As String = Main.DataValueNames(val)
                     Select Case clm
                         Case "Elevation", "GPS RAW", "Laser"
                             Select Case Main.UNIT
@@ -154,7 +154,7 @@ Public Class GridView
                             End Select
                     End Select
                     .Columns.Add(val.ToString, clm)
-                    .Columns(.Columns.Count - 1).ToolTipText = Main.DataValueDesc.Item(val)
+                    .Columns(.Columns.Count - 1).ToolTipText = Main.DataValueDesc(val)
                 End If
 
                 For pnt = 0 To Main.MKGPX.trk.trkseg.trkpt.Length - 1
@@ -516,7 +516,7 @@ Public Class GridView
             .ResumeLayout()
 
         End With
-        ResumeControl(Me.gView)
+        RedrawControl(Me.gView, True)
         Main.TimerResetStatusText.Enabled = True
         suspend = False
     End Sub
@@ -681,7 +681,7 @@ Public Class GridView
         If (Now.Ticks - lastsync) < 2000000 Then Exit Sub
         lastsync = Now.Ticks
 
-        Main.SyncToTime(Me, gView.SelectedRows.Item(0).Index)
+        Main.SyncTime(Me) = gView.SelectedRows.Item(0).Index
     End Sub
 
     Private Sub GridView_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown

@@ -544,7 +544,7 @@ SetDir:
     End Sub
 
     Private Sub UseRAWGPSaltitudeForOSDToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseRAWGPSaltitudeForOSDToolStripMenuItem.Click
-        OSD.UpdateOSD(MKGPX.PointC, False, 0)
+        OSD.UpdateOSD(SyncTime(Me), False, 0)
     End Sub
 
     Private Sub tsmCalculateFlightTimes_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmCalculateFlightTimes.Click

@@ -10,10 +10,6 @@ Imports System.Windows.Forms
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    Public Const TVIS_STATEIMAGEMASK As Integer = 61440
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")> _
-    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As UInt32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
-    End Function
 
 
     Private Sub SummaryModeToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SummaryModeToolStripMenuItem.Click

@@ -138,7 +138,7 @@ Partial Public Class Main
         Application.DoEvents()
 
         'Delete all entries
-        trk.trkseg.trkpt = Nothing
+        MKGPX.trk.trkseg.trkpt = Nothing
 
         'Init vars
         GPSElevationMax = 0
@@ -185,10 +185,10 @@ Partial Public Class Main
                 ' LoadGPX is called with append set, so this file's points are taken to start at
                 ' index l, right after the points of earlier files. The range l..l2 then covers
                 ' only this file's points.
-                If trk.trkseg.trkpt Is Nothing Then
+                If MKGPX.trk.trkseg.trkpt Is Nothing Then
                     l = 0
                 Else
-                    l = trk.trkseg.trkpt.Length
+                    l = MKGPX.trk.trkseg.trkpt.Length
                 End If
 
                 LoadGPX(OpenGPXFileDialog.FileNames(f), False, False, f, OpenGPXFileDialog.FileNames.Length - 1, True)
@@ -200,9 +200,9 @@ Partial Public Class Main
                 End If
 
                 Dim l2 As Long
-                l2 = trk.trkseg.trkpt.Length - 1
+                l2 = MKGPX.trk.trkseg.trkpt.Length - 1
                 'duration (incl. cap)
-                totalbattduration += trk.trkseg.trkpt(l2).ext.FlightTime - trk.trkseg.trkpt(l).ext.FlightTime
+                totalbattduration += MKGPX.trk.trkseg.trkpt(l2).ext.FlightTime - MKGPX.trk.trkseg.trkpt(l).ext.FlightTime
                 'track of logs
                 totalcount += (l2 + 1) - l
                 ' Reset per file, so max distance and LOS are measured from each file's own first
@@ -212,20 +212,20 @@ Partial Public Class Main
                 Try
                     For i = l To l2
                         'check for 0-GPS coordinate
-                        If IsNumeric(ToDouble(trk.trkseg.trkpt(i).lat)) And IsNumeric(ToDouble(trk.trkseg.trkpt(i).lon)) Then
+                        If IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) And IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(i).lon)) Then
                             'set first good gps
                             If firstGoodGPS = -1 Then firstGoodGPS = i
                             'distance
-                            Dim dy = 111.32387156969608 * (ToDouble(trk.trkseg.trkpt(firstGoodGPS).lat) - ToDouble(trk.trkseg.trkpt(i).lat))
-                            Dim bx = ((ToDouble(trk.trkseg.trkpt(firstGoodGPS).lat) + ToDouble(trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
-                            Dim dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(trk.trkseg.trkpt(firstGoodGPS).lon) - ToDouble(trk.trkseg.trkpt(i).lon))
+                            Dim dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
+                            Dim bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
+                            Dim dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
                             DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
                             If UseGPSElevationForLOSToolStripMenuItem.Checked Then
                                 'use gps height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(trk.trkseg.trkpt(i).ele, 2), 0.5)
+                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(i).ele, 2), 0.5)
                             Else
                                 'use baro height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ToDouble(trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
+                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
                             End If
                             'fix gps track jumping to zero (could happend with 48 sat version)
                             ' >5000 m >5000m alt (skip gps)
@@ -237,15 +237,15 @@ Partial Public Class Main
 
                             'distance
                             If i > l And i > firstGoodGPS Then
-                                dy = 111.32387156969608 * (ToDouble(trk.trkseg.trkpt(i - 1).lat) - ToDouble(trk.trkseg.trkpt(i).lat))
-                                bx = ((ToDouble(trk.trkseg.trkpt(i - 1).lat) + ToDouble(trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
-                                dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(trk.trkseg.trkpt(i - 1).lon) - ToDouble(trk.trkseg.trkpt(i).lon))
+                                dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
+                                bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
+                                dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
                                 DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
                                 If UseGPSElevationForLOSToolStripMenuItem.Checked Then
-                                    Dim ca = Math.Abs(trk.trkseg.trkpt(i).ele - trk.trkseg.trkpt(i - 1).ele)
+                                    Dim ca = Math.Abs(MKGPX.trk.trkseg.trkpt(i).ele - MKGPX.trk.trkseg.trkpt(i - 1).ele)
                                     DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(ca, 2), 0.5)
                                 Else
-                                    Dim ca = Math.Abs(ToDouble(trk.trkseg.trkpt(i).ext.Altimeter(0)) - ToDouble(trk.trkseg.trkpt(i - 1).ext.Altimeter(0)))
+                                    Dim ca = Math.Abs(ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) - ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).ext.Altimeter(0)))
                                     DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ca * 5 / 100), 2), 0.5)
                                 End If
                                 'distance
@@ -254,133 +254,133 @@ Partial Public Class Main
                             End If
                         End If
                         '1st method
-                        If trk.trkseg.trkpt(i).ele > GPSElevationMax Then GPSElevationMax = trk.trkseg.trkpt(i).ele
-                        If trk.trkseg.trkpt(i).ele < GPSElevationMin Then GPSElevationMin = trk.trkseg.trkpt(i).ele
-                        GPSElevationAvgConst += trk.trkseg.trkpt(i).ele
+                        If MKGPX.trk.trkseg.trkpt(i).ele > GPSElevationMax Then GPSElevationMax = MKGPX.trk.trkseg.trkpt(i).ele
+                        If MKGPX.trk.trkseg.trkpt(i).ele < GPSElevationMin Then GPSElevationMin = MKGPX.trk.trkseg.trkpt(i).ele
+                        GPSElevationAvgConst += MKGPX.trk.trkseg.trkpt(i).ele
                         'laser
                         If HasLaser Then
-                            If trk.trkseg.trkpt(i).ext.Laser > LaserMax Then LaserMax = trk.trkseg.trkpt(i).ext.Laser
-                            If trk.trkseg.trkpt(i).ext.Laser < LaserMin Then LaserMin = trk.trkseg.trkpt(i).ext.Laser
-                            LaserAVG += trk.trkseg.trkpt(i).ext.Laser
+                            If MKGPX.trk.trkseg.trkpt(i).ext.Laser > LaserMax Then LaserMax = MKGPX.trk.trkseg.trkpt(i).ext.Laser
+                            If MKGPX.trk.trkseg.trkpt(i).ext.Laser < LaserMin Then LaserMin = MKGPX.trk.trkseg.trkpt(i).ext.Laser
+                            LaserAVG += MKGPX.trk.trkseg.trkpt(i).ext.Laser
                         End If
                         '2nd method
-                        If trk.trkseg.trkpt(i).ext.Altimeter(0) > MaxBaroHeight Then MaxBaroHeight = trk.trkseg.trkpt(i).ext.Altimeter(0)
-                        If trk.trkseg.trkpt(i).ext.Altimeter(0) < BAROElevationMin Then BAROElevationMin = trk.trkseg.trkpt(i).ext.Altimeter(0)
-                        BAROElevationAvg += trk.trkseg.trkpt(i).ext.Altimeter(0)
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0) > MaxBaroHeight Then MaxBaroHeight = MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0) < BAROElevationMin Then BAROElevationMin = MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)
+                        BAROElevationAvg += MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)
 
-                        If trk.trkseg.trkpt(i).ext.GroundSpeed > MaxSpeed Then MaxSpeed = trk.trkseg.trkpt(i).ext.GroundSpeed
-                        If trk.trkseg.trkpt(i).ext.VerticalSpeed > VertSpeedMax Then VertSpeedMax = trk.trkseg.trkpt(i).ext.VerticalSpeed
-                        If trk.trkseg.trkpt(i).ext.VerticalSpeed < VertSpeedMin Then VertSpeedMin = trk.trkseg.trkpt(i).ext.VerticalSpeed
-                        VertSpeedAvg += trk.trkseg.trkpt(i).ext.VerticalSpeed
+                        If MKGPX.trk.trkseg.trkpt(i).ext.GroundSpeed > MaxSpeed Then MaxSpeed = MKGPX.trk.trkseg.trkpt(i).ext.GroundSpeed
+                        If MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed > VertSpeedMax Then VertSpeedMax = MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed
+                        If MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed < VertSpeedMin Then VertSpeedMin = MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed
+                        VertSpeedAvg += MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed
 
-                        If trk.trkseg.trkpt(i).ext.TargetDistance > TargetDistMax Then TargetDistMax = trk.trkseg.trkpt(i).ext.TargetDistance
+                        If MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance > TargetDistMax Then TargetDistMax = MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance
                         ' SatsMin starts at "0" and keeps the largest count, and SatsMax starts at
                         ' "255" and keeps the smallest. The output prints SatsMax first and
                         ' SatsMin last to give min/avg/max order.
-                        If trk.trkseg.trkpt(i).sat > SatsMin Then SatsMin = trk.trkseg.trkpt(i).sat
-                        If trk.trkseg.trkpt(i).sat < SatsMax Then SatsMax = trk.trkseg.trkpt(i).sat
-                        SatsAvg += trk.trkseg.trkpt(i).sat
-                        If trk.trkseg.trkpt(i).ext.Voltage < VoltMin Then VoltMin = trk.trkseg.trkpt(i).ext.Voltage
-                        If trk.trkseg.trkpt(i).ext.Voltage > VoltMax Then VoltMax = trk.trkseg.trkpt(i).ext.Voltage
-                        If trk.trkseg.trkpt(i).ext.Current < CurrMin Then CurrMin = trk.trkseg.trkpt(i).ext.Current
-                        If trk.trkseg.trkpt(i).ext.Current > CurrMax Then CurrMax = trk.trkseg.trkpt(i).ext.Current
-                        CurrAvg += trk.trkseg.trkpt(i).ext.Current
-                        watts = trk.trkseg.trkpt(i).ext.Voltage * trk.trkseg.trkpt(i).ext.Current
+                        If MKGPX.trk.trkseg.trkpt(i).sat > SatsMin Then SatsMin = MKGPX.trk.trkseg.trkpt(i).sat
+                        If MKGPX.trk.trkseg.trkpt(i).sat < SatsMax Then SatsMax = MKGPX.trk.trkseg.trkpt(i).sat
+                        SatsAvg += MKGPX.trk.trkseg.trkpt(i).sat
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Voltage < VoltMin Then VoltMin = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Voltage > VoltMax Then VoltMax = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Current < CurrMin Then CurrMin = MKGPX.trk.trkseg.trkpt(i).ext.Current
+                        If MKGPX.trk.trkseg.trkpt(i).ext.Current > CurrMax Then CurrMax = MKGPX.trk.trkseg.trkpt(i).ext.Current
+                        CurrAvg += MKGPX.trk.trkseg.trkpt(i).ext.Current
+                        watts = MKGPX.trk.trkseg.trkpt(i).ext.Voltage * MKGPX.trk.trkseg.trkpt(i).ext.Current
                         If wattsMin > watts Then wattsMin = watts
                         If wattMax < watts Then wattMax = watts
                         wattAvg += watts
                         ' Points with an empty magnet field are left out of min/max/avg.
-                        If trk.trkseg.trkpt(i).ext.MagnetField <> "" Then
-                            If trk.trkseg.trkpt(i).ext.MagnetField < MagnetMin Then MagnetMin = trk.trkseg.trkpt(i).ext.MagnetField
-                            If trk.trkseg.trkpt(i).ext.MagnetField > MagnetMax Then MagnetMax = trk.trkseg.trkpt(i).ext.MagnetField
-                            MagnetAvg += trk.trkseg.trkpt(i).ext.MagnetField
+                        If MKGPX.trk.trkseg.trkpt(i).ext.MagnetField <> "" Then
+                            If MKGPX.trk.trkseg.trkpt(i).ext.MagnetField < MagnetMin Then MagnetMin = MKGPX.trk.trkseg.trkpt(i).ext.MagnetField
+                            If MKGPX.trk.trkseg.trkpt(i).ext.MagnetField > MagnetMax Then MagnetMax = MKGPX.trk.trkseg.trkpt(i).ext.MagnetField
+                            MagnetAvg += MKGPX.trk.trkseg.trkpt(i).ext.MagnetField
                         End If
                         ' Zero inclination is left out, so MagnetInclinatioMin stays at its 99999
                         ' start when none was seen.
-                        If trk.trkseg.trkpt(i).ext.MagnetInclination(0) <> 0 Then
-                            If trk.trkseg.trkpt(i).ext.MagnetInclination(0) < MagnetInclinatioMin Then MagnetInclinatioMin = trk.trkseg.trkpt(i).ext.MagnetInclination(0)
-                            If trk.trkseg.trkpt(i).ext.MagnetInclination(0) > MagnetInclinatioMax Then MagnetInclinatioMax = trk.trkseg.trkpt(i).ext.MagnetInclination(0)
-                            MagnetInclinatioAvg += trk.trkseg.trkpt(i).ext.MagnetInclination(0)
+                        If MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0) <> 0 Then
+                            If MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0) < MagnetInclinatioMin Then MagnetInclinatioMin = MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0)
+                            If MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0) > MagnetInclinatioMax Then MagnetInclinatioMax = MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0)
+                            MagnetInclinatioAvg += MKGPX.trk.trkseg.trkpt(i).ext.MagnetInclination(0)
                         End If
                         'RAW gps heigth (ignore VBOOL off)
-                        If trk.trkseg.trkpt(i).ext.ele_raw <> 0 Then
-                            If trk.trkseg.trkpt(i).ext.ele_raw < GPSElevationRAWMIN Then GPSElevationRAWMIN = trk.trkseg.trkpt(i).ext.ele_raw
-                            If trk.trkseg.trkpt(i).ext.ele_raw > GPSElevationRAWMax Then GPSElevationRAWMax = trk.trkseg.trkpt(i).ext.ele_raw
-                            GPSElevationRAWAvg += trk.trkseg.trkpt(i).ext.ele_raw
+                        If MKGPX.trk.trkseg.trkpt(i).ext.ele_raw <> 0 Then
+                            If MKGPX.trk.trkseg.trkpt(i).ext.ele_raw < GPSElevationRAWMIN Then GPSElevationRAWMIN = MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
+                            If MKGPX.trk.trkseg.trkpt(i).ext.ele_raw > GPSElevationRAWMax Then GPSElevationRAWMax = MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
+                            GPSElevationRAWAvg += MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
                         End If
                         'errorcodes
-                        If trk.trkseg.trkpt(i).ext.ErrorCode <> "000" And trk.trkseg.trkpt(i).ext.ErrorCode <> "" Then
+                        If MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "000" And MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "" Then
                             ' ErrorCode is used directly as an index into errorCodes, whose length
                             ' comes from ErrorCodesNaviStrings. A code outside that range throws
                             ' and ends this file through the Catch below.
-                            errorCodes(trk.trkseg.trkpt(i).ext.ErrorCode) += 1
+                            errorCodes(MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode) += 1
                         End If
                         For ff = 0 To motorcount - 1
                             ' Points without motor current data leave the motor stats unchanged.
-                            If Not trk.trkseg.trkpt(i).ext.MotorCurrent Is Nothing Then
-                                If motorCurrentMin(ff) > trk.trkseg.trkpt(i).ext.MotorCurrent(ff) Then
-                                    motorCurrentMin(ff) = trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
+                            If Not MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent Is Nothing Then
+                                If motorCurrentMin(ff) > MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent(ff) Then
+                                    motorCurrentMin(ff) = MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
                                 End If
-                                If motorCurrentMax(ff) < trk.trkseg.trkpt(i).ext.MotorCurrent(ff) Then
-                                    motorCurrentMax(ff) = trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
+                                If motorCurrentMax(ff) < MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent(ff) Then
+                                    motorCurrentMax(ff) = MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
                                 End If
-                                motorCurrentAvg(ff) += trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
+                                motorCurrentAvg(ff) += MKGPX.trk.trkseg.trkpt(i).ext.MotorCurrent(ff)
                             End If
                         Next
                         For ff = 0 To motorcount - 1
-                            If Not trk.trkseg.trkpt(i).ext.BL_Temperature Is Nothing Then
-                                If motorTempMin(ff) > trk.trkseg.trkpt(i).ext.BL_Temperature(ff) Then
-                                    motorTempMin(ff) = trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
+                            If Not MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature Is Nothing Then
+                                If motorTempMin(ff) > MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature(ff) Then
+                                    motorTempMin(ff) = MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
                                 End If
-                                If motorTempMax(ff) < trk.trkseg.trkpt(i).ext.BL_Temperature(ff) Then
-                                    motorTempMax(ff) = trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
+                                If motorTempMax(ff) < MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature(ff) Then
+                                    motorTempMax(ff) = MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
                                 End If
-                                motorTempAvg(ff) += trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
+                                motorTempAvg(ff) += MKGPX.trk.trkseg.trkpt(i).ext.BL_Temperature(ff)
                             End If
                         Next
-                        If trk.trkseg.trkpt(i).ext.FCFlags2(0) <> "" Then
+                        If MKGPX.trk.trkseg.trkpt(i).ext.FCFlags2(0) <> "" Then
                             ' Flag words are stored as "0x.." text, and replacing the prefix with
                             ' "&H" lets CInt parse them as hex. FCFlags(0) counts bit 4 and
                             ' FCFlags(1) bit 5 of the first word. FCFlags(2) counts bit 2 of the
                             ' second word.
-                            If (CInt(trk.trkseg.trkpt(i).ext.FCFlags2(0).Replace("0x", "&H")) And ErrorCodesBits(4)) = ErrorCodesBits(4) Then
+                            If (CInt(MKGPX.trk.trkseg.trkpt(i).ext.FCFlags2(0).Replace("0x", "&H")) And ErrorCodesBits(4)) = ErrorCodesBits(4) Then
                                 FCFlags(0) += 1
                             End If
-                            If (CInt(trk.trkseg.trkpt(i).ext.FCFlags2(0).Replace("0x", "&H")) And ErrorCodesBits(5)) = ErrorCodesBits(5) Then
+                            If (CInt(MKGPX.trk.trkseg.trkpt(i).ext.FCFlags2(0).Replace("0x", "&H")) And ErrorCodesBits(5)) = ErrorCodesBits(5) Then
                                 FCFlags(1) += 1
                             End If
-                            If (CInt(trk.trkseg.trkpt(i).ext.FCFlags2(1).Replace("0x", "&H")) And ErrorCodesBits(2)) = ErrorCodesBits(2) Then
+                            If (CInt(MKGPX.trk.trkseg.trkpt(i).ext.FCFlags2(1).Replace("0x", "&H")) And ErrorCodesBits(2)) = ErrorCodesBits(2) Then
                                 FCFlags(2) += 1
                             End If
                         End If
                         ' NCFlag may come with or without the "0x" prefix. Without it, "&H" is
                         ' prepended so the text is still read as hex.
-                        If trk.trkseg.trkpt(i).ext.NCFlag.StartsWith("0x") Then
-                            If (CInt(trk.trkseg.trkpt(i).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then
+                        If MKGPX.trk.trkseg.trkpt(i).ext.NCFlag.StartsWith("0x") Then
+                            If (CInt(MKGPX.trk.trkseg.trkpt(i).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then
                                 NCFlags += 1
                             End If
                         Else
-                            If (CInt("&H" & trk.trkseg.trkpt(i).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then
+                            If (CInt("&H" & MKGPX.trk.trkseg.trkpt(i).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then
                                 NCFlags += 1
                             End If
                         End If
                     Next
 
                     'Time (earliest start, latest end)
-                    If StartDateComp > trk.trkseg.trkpt(l).time Then
-                        StartDateComp = trk.trkseg.trkpt(l).time
+                    If StartDateComp > MKGPX.trk.trkseg.trkpt(l).time Then
+                        StartDateComp = MKGPX.trk.trkseg.trkpt(l).time
                     End If
-                    If EndDateComp < trk.trkseg.trkpt(l2).time Then
-                        EndDateComp = trk.trkseg.trkpt(l2).time
+                    If EndDateComp < MKGPX.trk.trkseg.trkpt(l2).time Then
+                        EndDateComp = MKGPX.trk.trkseg.trkpt(l2).time
                     End If
                     ' Sums each file's own first-to-last span, so gaps between files are not
                     ' counted. The date span line shows the full range instead.
-                    MultiLogDuration += DateDiff(DateInterval.Second, trk.trkseg.trkpt(l).time, trk.trkseg.trkpt(l2).time)
+                    MultiLogDuration += DateDiff(DateInterval.Second, MKGPX.trk.trkseg.trkpt(l).time, MKGPX.trk.trkseg.trkpt(l2).time)
                     'Cap
-                    CapacityAccumulated += trk.trkseg.trkpt(l2).ext.Capacity - trk.trkseg.trkpt(l).ext.Capacity
+                    CapacityAccumulated += MKGPX.trk.trkseg.trkpt(l2).ext.Capacity - MKGPX.trk.trkseg.trkpt(l).ext.Capacity
                     'FC error counter
-                    If IsNumeric(trk.trkseg.trkpt(l2).ext.FC_I2C_ErrorCounter) Then FC_I2C_ErrorCounter_Accu += CInt(trk.trkseg.trkpt(l2).ext.FC_I2C_ErrorCounter)
-                    If IsNumeric(trk.trkseg.trkpt(l2).ext.FC_SPI_ErrorCounter) Then FC_SPI_ErrorCounter_Accu += CInt(trk.trkseg.trkpt(l2).ext.FC_SPI_ErrorCounter)
+                    If IsNumeric(MKGPX.trk.trkseg.trkpt(l2).ext.FC_I2C_ErrorCounter) Then FC_I2C_ErrorCounter_Accu += CInt(MKGPX.trk.trkseg.trkpt(l2).ext.FC_I2C_ErrorCounter)
+                    If IsNumeric(MKGPX.trk.trkseg.trkpt(l2).ext.FC_SPI_ErrorCounter) Then FC_SPI_ErrorCounter_Accu += CInt(MKGPX.trk.trkseg.trkpt(l2).ext.FC_SPI_ErrorCounter)
                 Catch ex As Exception
                     Continue For
                 End Try
@@ -494,12 +494,12 @@ nächste:
         If corruptGPXLoaded = True Then
             If ErrorsLoading = False Then txtStats.Text &= "Errors / warnings:"
             ' The count shown is the length of the merged track minus one.
-            txtStats.Text &= vbNewLine & "Corrupt GPX file end detected! (Loaded " & trk.trkseg.trkpt.Length - 1 & " tracks)"
+            txtStats.Text &= vbNewLine & "Corrupt GPX file end detected! (Loaded " & MKGPX.trk.trkseg.trkpt.Length - 1 & " tracks)"
             ErrorsLoading = True
         End If
         If ProblemAt(0) <> "" Then
             If ErrorsLoading = False Then txtStats.Text &= "Errors / warnings:"
-            txtStats.Text &= vbNewLine & "Corrupt data inbetween detected! (Loaded " & trk.trkseg.trkpt.Length - 1 & " tracks)"
+            txtStats.Text &= vbNewLine & "Corrupt data inbetween detected! (Loaded " & MKGPX.trk.trkseg.trkpt.Length - 1 & " tracks)"
             For i = 0 To ProblemAt.Length - 1
                 txtStats.Text &= vbNewLine & "Problem #" & i + 1 & " found at GPS time: " & ProblemAt(i) & vbNewLine
             Next
@@ -551,7 +551,7 @@ nächste:
         If filecount > 0 Then txtStats.Text &= vbNewLine & vbNewLine & filecount & " GPX files with loading errors"
         'show panel etc
         ShowExtraInfo()
-        TrackBarTimer.Value = 0
+        SyncTime(Me) = 0
         'Start updating
         UpdateViews()
         HasLoadedManual = True

@@ -15,7 +15,7 @@ Partial Public Class Main
     ''' is Nothing until assigned.
     ''' </summary>
     Structure garray
-        Dim _garray() As String
+        Dim garray() As String
     End Structure
 
     Structure _METADATA

@@ -369,7 +369,7 @@ Partial Public Class Main
                     ShowGPXData()
                     ' In this single-line If, both UpdateViews and SelectedLog = 0 run only when
                     ' the file was not flagged bad.
-                    If Not BadGPXFile Then UpdateViews() : SelectedLog = 0
+                    If Not BadGPXFile Then UpdateViews() : SyncTime(Me) = 0
                     SplitContainer1.Cursor = Cursors.Hand
                     TVLog.Enabled = True
                     TVLog.Cursor = Cursors.Hand

@@ -10,7 +10,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    Public Property SyncTime(ByVal sender As Object) As Long
+    Default Public Property SyncTime(ByVal sender As Object) As Long
         Get
             Return _synctime
 

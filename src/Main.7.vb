@@ -188,7 +188,7 @@ Partial Public Class Main
             OSD.TopMost = True
             OSD.TopMost = False
             ' Draws the OSD at the player's current position so it matches the video.
-            OSD.UpdateOSD(Player.currentPosition, False, 0)
+            OSD.UpdateOSD(SyncTime(Me), False, 0)
         End If
     End Sub
     Private Sub tsbOSD_Click(sender As System.Object, e As System.EventArgs) Handles tsbOSD.Click
@@ -198,7 +198,7 @@ Partial Public Class Main
         OSD.Visible = True
         OSD.TopMost = True
         OSD.TopMost = False
-        OSD.UpdateOSD(Player.currentPosition, False, 0)
+        OSD.UpdateOSD(SyncTime(Me), False, 0)
     End Sub
 
     Private Sub CloseAllToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CloseAllToolStripMenuItem.Click

@@ -31,26 +31,26 @@ Partial Public Class Main
                 ' Resets all ten graph views and the flags view (index 10) to their defaults
                 ' first. Keys missing from the file then keep the defaults.
                 For g As Integer = 0 To 9
-                    GraphValues(g).btnDefault_Click(Me, Nothing)
+                    _graphValues(g).btnDefault_Click(Me, Nothing)
                 Next
-                GraphValues(10).btnDefault_Click(Me, Nothing)
+                _graphValues(10).btnDefault_Click(Me, Nothing)
 
                 tmpstr = New String() {""}
                 ' Names are comma separated, so "§§" stands for a comma inside a name: "Alt§§
                 ' Watt§§ Throttle" becomes "Alt, Watt, Throttle".
                 tmpstr = "Alt§§ Watt§§ Throttle,Sats + Altitude,Compass,Voltage + Current,Capacity,GroundSpeed,Vario + Altitude,RCSticks 1-3,MotorCurrents,MotorTemps".Split(CChar(","))
                 For i = 0 To 8
-                    GraphView(i).GVName = tmpstr(i).Replace("§§", ",")
-                    GraphValues(i).txtGraphName.Text = GraphView(i).GVName
+                    _graphView(i).GVName = tmpstr(i).Replace("§§", ",")
+                    _graphValues(i).txtGraphName.Text = _graphView(i).GVName
                     ' "&" makes the digit the menu accelerator. The tenth entry uses "1&0" so that
                     ' its key is 0.
-                    GraphViewsMst.Items(i).Text = "&" & CStr(i + 1) & ": " & GraphView(i).GVName
-                    OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Text = "&" & CStr(i + 1) & ": " & GraphView(i).GVName
+                    GraphViewsMst.Items(i).Text = "&" & CStr(i + 1) & ": " & _graphView(i).GVName
+                    OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Text = "&" & CStr(i + 1) & ": " & _graphView(i).GVName
                 Next
-                GraphView(9).GVName = tmpstr(9).Replace("§§", ",")
-                GraphValues(9).txtGraphName.Text = GraphView(9).GVName
-                GraphViewsMst.Items(9).Text = "1&0: " & GraphView(9).GVName
-                OpenNewGraphViewToolStripMenuItem.DropDownItems(9).Text = "1&0: " & GraphView(9).GVName
+                _graphView(9).GVName = tmpstr(9).Replace("§§", ",")
+                _graphValues(9).txtGraphName.Text = _graphView(9).GVName
+                GraphViewsMst.Items(9).Text = "1&0: " & _graphView(9).GVName
+                OpenNewGraphViewToolStripMenuItem.DropDownItems(9).Text = "1&0: " & _graphView(9).GVName
 
                 If File.Exists(inffile) Then
 
@@ -154,15 +154,15 @@ Partial Public Class Main
                             Case "MKGraphNames"
                                 tmpstr = tmpstr(0).Replace("MKGraphNames=", "").Split(CChar(","))
                                 For g As Integer = 0 To 8
-                                    GraphView(g).GVName = tmpstr(g).Replace("§§", ",")
-                                    GraphValues(g).txtGraphName.Text = GraphView(g).GVName
-                                    GraphViewsMst.Items(g).Text = "&" & CStr(g + 1) & ": " & GraphView(g).GVName
-                                    OpenNewGraphViewToolStripMenuItem.DropDownItems(g).Text = "&" & CStr(g + 1) & ": " & GraphView(g).GVName
+                                    _graphView(g).GVName = tmpstr(g).Replace("§§", ",")
+                                    _graphValues(g).txtGraphName.Text = _graphView(g).GVName
+                                    GraphViewsMst.Items(g).Text = "&" & CStr(g + 1) & ": " & _graphView(g).GVName
+                                    OpenNewGraphViewToolStripMenuItem.DropDownItems(g).Text = "&" & CStr(g + 1) & ": " & _graphView(g).GVName
                                 Next
-                                GraphView(9).GVName = tmpstr(9).Replace("§§", ",")
-                                GraphValues(9).txtGraphName.Text = GraphView(9).GVName
-                                GraphViewsMst.Items(9).Text = "1&0: " & GraphView(9).GVName
-                                OpenNewGraphViewToolStripMenuItem.DropDownItems(9).Text = "1&0: " & GraphView(9).GVName
+                                _graphView(9).GVName = tmpstr(9).Replace("§§", ",")
+                                _graphValues(9).txtGraphName.Text = _graphView(9).GVName
+                                GraphViewsMst.Items(9).Text = "1&0: " & _graphView(9).GVName
+                                OpenNewGraphViewToolStripMenuItem.DropDownItems(9).Text = "1&0: " & _graphView(9).GVName
                             Case "MKGraphFlagsWindowX/Y/W/H/VIS"
                                 tmpstr = tmpstr(0).Replace("MKGraphFlagsWindowX/Y/W/H/VIS=", "").Split(CChar(","))
                                 ' A width of zero or less leaves the flags window at its current
@@ -178,17 +178,17 @@ Partial Public Class Main
                                 End If
                             Case "MKGraphFlagsValues"
                                 fgarray(10).garray = tmpstr(0).Replace("MKGraphFlagsValues=", "").Split(CChar(","))
-                                GraphValues(10).ClearItems()
+                                _graphValues(10).ClearItems()
                                 For j As Integer = 0 To fgarray(10).garray.Length - 1
                                     ' Flags are stored by name, not by index, and matched by name
                                     ' below.
-                                    If fgarray(10).garray(j) <> "" Then GraphValues(10).lwSel.Items.Add(fgarray(10).garray(j).ToString, fgarray(10).garray(j), CInt(Nothing))
+                                    If fgarray(10).garray(j) <> "" Then _graphValues(10).lwSel.Items.Add(fgarray(10).garray(j).ToString, fgarray(10).garray(j), CInt(Nothing))
                                 Next
                                 For k As Integer = 0 To GraphFlagsNames.Length - 1
                                     For Each Str As String In fgarray(10).garray
                                         If Str <> "" AndAlso Str = GraphFlagsNames(k) Then tmpbool = True : Exit For
                                     Next
-                                    If Not tmpbool Then GraphValues(10).lwAvail.Items.Add(k.ToString, GraphFlagsNames(k), k)
+                                    If Not tmpbool Then _graphValues(10).lwAvail.Items.Add(k.ToString, GraphFlagsNames(k), k)
                                     tmpbool = False
                                 Next
                             Case "UNIT(0=RAW/1=METRIC/2=INCH)"
@@ -239,14 +239,14 @@ Partial Public Class Main
                                         ' A width of zero or less leaves that graph window
                                         ' unchanged.
                                         If CDbl(tmpstr(2)) > 0 Then
-                                            GraphView(i).Left = CInt(tmpstr(0))
-                                            GraphView(i).Top = CInt(tmpstr(1))
-                                            GraphView(i).Width = CInt(tmpstr(2))
-                                            GraphView(i).Height = CInt(tmpstr(3))
-                                            GraphView(i).Visible = CDbl(tmpstr(4)) - 1.0#
-                                            GraphValues(i).cbSmoothing.Checked = CDbl(tmpstr(5)) - 1.0#
-                                            MKGraphPos(i) = New Point(GraphView(i).Left, GraphView(i).Top)
-                                            MKGraphSiz(i) = New Size(GraphView(i).Width, GraphView(i).Height)
+                                            _graphView(i).Left = CInt(tmpstr(0))
+                                            _graphView(i).Top = CInt(tmpstr(1))
+                                            _graphView(i).Width = CInt(tmpstr(2))
+                                            _graphView(i).Height = CInt(tmpstr(3))
+                                            _graphView(i).Visible = CDbl(tmpstr(4)) - 1.0#
+                                            _graphValues(i).cbSmoothing.Checked = CDbl(tmpstr(5)) - 1.0#
+                                            MKGraphPos(i) = New Point(_graphView(i).Left, _graphView(i).Top)
+                                            MKGraphSiz(i) = New Size(_graphView(i).Width, _graphView(i).Height)
                                         End If
                                     ElseIf tmpstr(0).StartsWith("MKGraphValues") Then    '-> "MKGraphValuesX=" '-> MKGraphValues1=1,4,5,7,11,14,24,39
                                         ' Same 13-char prefix rule. "MKGraphValues1=..." has "="
@@ -260,10 +260,10 @@ Partial Public Class Main
                                         ' dialog. Without MKGraphValues10 the defaults stay.
                                         If i = 9 Then
                                             For gv As Integer = 0 To 9
-                                                GraphValues(gv).ClearItems()
+                                                _graphValues(gv).ClearItems()
                                                 For j As Integer = 0 To garray(gv).garray.Length - 1
                                                     If garray(gv).garray(j) <> "" Then
-                                                        GraphValues(gv).lwSel.Items.Add(garray(gv).garray(j).ToString, GraphValuesNames(CInt(garray(gv).garray(j))), garray(gv).garray(j))
+                                                        _graphValues(gv).lwSel.Items.Add(garray(gv).garray(j).ToString, GraphValuesNames(CInt(garray(gv).garray(j))), garray(gv).garray(j))
                                                     End If
                                                 Next
                                                 ' Reuses i, which is not read again after this loop.
@@ -271,7 +271,7 @@ Partial Public Class Main
                                                     For Each Str As String In garray(gv).garray
                                                         If Str <> "" AndAlso CDbl(Str) = i Then tmpbool = True : Exit For
                                                     Next
-                                                    If Not tmpbool Then GraphValues(gv).lwAvail.Items.Add(i.ToString, GraphValuesNames(i), i)
+                                                    If Not tmpbool Then _graphValues(gv).lwAvail.Items.Add(i.ToString, GraphValuesNames(i), i)
                                                     tmpbool = False
                                                 Next
                                             Next
@@ -280,7 +280,7 @@ Partial Public Class Main
                                         ' "GraphViewFitX3=2" gives "3" and "2": view index 2, with
                                         ' FitX checked.
                                         tmpstr = tmpstr(0).Replace("GraphViewFitX", "").Split(CChar("="))
-                                        GraphView(CInt(tmpstr(0) - 1)).tsbFitX.Checked = CDbl(tmpstr(1)) - 1.0#
+                                        _graphView(CInt(tmpstr(0) - 1)).tsbFitX.Checked = CDbl(tmpstr(1)) - 1.0#
                                     ElseIf tmpstr(0).StartsWith("SticksPotisX/Y/Mode/TrackBars/VIS") Then           '-> SticksPotisX/Y/Mode/TrackBars/VIS=970,50,0,1,1
                                         tmpstr = tmpstr(0).Replace("SticksPotisX/Y/Mode/TrackBars/VIS=", "").Split(CChar(","))
                                         SticksPotis.Left = CInt(tmpstr(0))
@@ -298,7 +298,7 @@ Partial Public Class Main
                     ' their current style.
                     If Not BorderlessGraphViewsToolStripMenuItem.Checked Then
                         For k As Integer = 0 To 9
-                            GraphView(k).FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
+                            _graphView(k).FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
                         Next
                     End If
                 Else

@@ -193,7 +193,7 @@ Partial Public Class Main
                 GridView.UpdateGrid()
             End If
             ' Resets the current point to the start of the track after redrawing.
-            Me.CurIdx = 0
+            SyncTime(Me) = 0
         End If
     End Sub
 
@@ -392,7 +392,7 @@ Partial Public Class Main
             isLoading = False
             ShowGPXData()
             If MKGPX.trk.trkseg.trkpt IsNot Nothing Then
-                Me.CurIdx = 0
+                SyncTime(Me) = 0
                 UpdateViews()
             End If
 

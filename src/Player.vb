@@ -47,12 +47,12 @@ Public Class Player
                     TimerPlayer.Enabled = False
                 Else
                     If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                        Main.Current(Me) = GridView.firstselected
+                        Main.SyncTime(Me) = GridView.firstselected
                     Else
                         ' Playing from the last point would stop again on the first tick when Loop
                         ' is off, so restart from the first point.
-                        If Main.Current(Me) = Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
-                            Main.Current(Me) = 0
+                        If Main.SyncTime(Me) = Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
+                            Main.SyncTime(Me) = 0
                         End If
                     End If
                     TimerPlayer.Enabled = True
@@ -68,21 +68,21 @@ Public Class Player
         ' With a range selected, playback stays inside it and Loop wraps to firstselected rather
         ' than to 0.
         If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-            If Main.Current(Me) < GridView.lastselected Then
-                Main.Current(Me) += 1
+            If Main.SyncTime(Me) < GridView.lastselected Then
+                Main.SyncTime(Me) += 1
             Else
                 If cbLoop.Checked = True Then
-                    Main.Current(Me) = GridView.firstselected
+                    Main.SyncTime(Me) = GridView.firstselected
                 Else
                     TimerPlayer.Enabled = False
                 End If
             End If
         Else
-            If Main.Current(Me) < Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
-                Main.Current(Me) += 1
+            If Main.SyncTime(Me) < Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
+                Main.SyncTime(Me) += 1
             Else
                 If cbLoop.Checked = True Then
-                    Main.Current(Me) = 0
+                    Main.SyncTime(Me) = 0
                 Else
                     btnPlay.Image = My.Resources.Play_n
                     TimerPlayer.Enabled = False
@@ -112,9 +112,9 @@ Public Class Player
         TimerPlayer.Enabled = False
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                Main.Current(Me) = GridView.firstselected
+                Main.SyncTime(Me) = GridView.firstselected
             Else
-                Main.Current(Me) = 0
+                Main.SyncTime(Me) = 0
             End If
         End If
     End Sub
@@ -122,9 +122,9 @@ Public Class Player
     Private Sub btnFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFirst.Click
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                Main.Current(Me) = GridView.firstselected
+                Main.SyncTime(Me) = GridView.firstselected
             Else
-                Main.Current(Me) = 0
+                Main.SyncTime(Me) = 0
             End If
         End If
     End Sub
@@ -132,9 +132,9 @@ Public Class Player
     Private Sub btnLast_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLast.Click
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                Main.Current(Me) = GridView.lastselected
+                Main.SyncTime(Me) = GridView.lastselected
             Else
-                Main.Current(Me) = Main.MKGPX.trk.trkseg.trkpt.Length - 1
+                Main.SyncTime(Me) = Main.MKGPX.trk.trkseg.trkpt.Length - 1
             End If
         End If
     End Sub
@@ -144,12 +144,12 @@ Public Class Player
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
                 ' A jump that would leave the range is skipped, not clamped. At point 5 with a
                 ' range starting at 0, -10 does nothing.
-                If (Main.Current(Me) - 10) >= GridView.firstselected Then
-                    Main.Current(Me) -= 10
+                If (Main.SyncTime(Me) - 10) >= GridView.firstselected Then
+                    Main.SyncTime(Me) -= 10
                 End If
             Else
-                If (Main.Current(Me) - 10) >= 0 Then
-                    Main.Current(Me) -= 10
+                If (Main.SyncTime(Me) - 10) >= 0 Then
+                    Main.SyncTime(Me) -= 10
                 End If
             End If
         End If
@@ -158,12 +158,12 @@ Public Class Player
     Private Sub btn10plus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn10plus.Click
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                If (Main.Current(Me) + 10) <= GridView.lastselected Then
-                    Main.Current(Me) += 10
+                If (Main.SyncTime(Me) + 10) <= GridView.lastselected Then
+                    Main.SyncTime(Me) += 10
                 End If
             Else
-                If (Main.Current(Me) + 10) <= Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
-                    Main.Current(Me) += 10
+                If (Main.SyncTime(Me) + 10) <= Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
+                    Main.SyncTime(Me) += 10
                 End If
             End If
         End If
@@ -173,9 +173,9 @@ Public Class Player
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
                 ' Points are shown 1-based: Current 0 with range 0 to 9 reads "#1/1-10".
-                Me.Text = "Player - Trackpoint #" & Main.Current(Me) + 1 & "/" & GridView.firstselected + 1 & "-" & GridView.lastselected + 1
+                Me.Text = "Player - Trackpoint #" & Main.SyncTime(Me) + 1 & "/" & GridView.firstselected + 1 & "-" & GridView.lastselected + 1
             Else
-                Me.Text = "Player - Trackpoint #" & Main.Current(Me) + 1 & "/" & Main.MKGPX.trk.trkseg.trkpt.Length
+                Me.Text = "Player - Trackpoint #" & Main.SyncTime(Me) + 1 & "/" & Main.MKGPX.trk.trkseg.trkpt.Length
             End If
         End If
     End Sub
@@ -259,12 +259,12 @@ Public Class Player
     Private Sub btn1minus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn1minus.Click
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                If (Main.Current(Me) - 1) >= GridView.firstselected Then
-                    Main.Current(Me) -= 1
+                If (Main.SyncTime(Me) - 1) >= GridView.firstselected Then
+                    Main.SyncTime(Me) -= 1
                 End If
             Else
-                If (Main.Current(Me) - 1) >= 0 Then
-                    Main.Current(Me) -= 1
+                If (Main.SyncTime(Me) - 1) >= 0 Then
+                    Main.SyncTime(Me) -= 1
                 End If
             End If
         End If
@@ -273,12 +273,12 @@ Public Class Player
     Private Sub btn1plus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn1plus.Click
         If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-                If (Main.Current(Me) + 1) <= GridView.lastselected Then
-                    Main.Current(Me) += 1
+                If (Main.SyncTime(Me) + 1) <= GridView.lastselected Then
+                    Main.SyncTime(Me) += 1
                 End If
             Else
-                If (Main.Current(Me) + 1) <= Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
-                    Main.Current(Me) += 1
+                If (Main.SyncTime(Me) + 1) <= Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
+                    Main.SyncTime(Me) += 1
                 End If
             End If
         End If
