@@ -322,8 +322,6 @@ Public Class VirtualOSD
         CaptionHeight = SystemInformation.CaptionHeight
         '// Border3DSize would give the 3D border around the form area
         BorderWidth = SystemInformation.Border3DSize
-        '// We can get window-rectangle by API GetWindowRect from Win32 API
-        GetWindowRect(Me.Handle, RECT)
     End Sub
     Private Sub SyncOSDOverlay()
         GetCaptionBarHeight()
