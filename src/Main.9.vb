@@ -249,6 +249,8 @@ Partial Public Class Main
         ' Stops the OSD and player timers so they do not tick while the form closes.
         VirtualOSD.Timer1.Enabled = False
         Player.TimerPlayer.Enabled = False
+        ' Main_FormClosed would save the settings.
+        RemoveHandler Me.FormClosed, AddressOf Main_FormClosed
         Me.Close()
     End Sub
 

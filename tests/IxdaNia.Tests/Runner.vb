@@ -16,6 +16,8 @@ Public Module Runner
             For Each c In GetType(Runner).Assembly.GetTypes().Where(Function(t) t.GetMethods().Any(Function(m) m.GetCustomAttributes(GetType(FactAttribute), True).Any())).OrderBy(Function(t) t.Name)
                 Dim psi As New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, """" & self & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
                 psi.EnvironmentVariables("TESTS") = c.FullName
+                ' A home of its own keeps the program's registry (its last config slot) apart.
+                psi.EnvironmentVariables("HOME") = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ixdania-home-" & Guid.NewGuid.ToString("N"))).FullName
                 Using p = Process.Start(psi)
                     Dim line As String = p.StandardOutput.ReadLine()
                     Do While line IsNot Nothing

@@ -20,3 +20,28 @@ Public Class StartWithIniTests
         Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
     End Sub
 End Class
+
+Public Class ConfigTests
+    Private Shared ReadOnly Ini As String = "LogsDirectory=" & vbCrLf & "MKToolWindowX/Y/W/H=40,30,900,700" & vbCrLf
+
+    <Fact>
+    Public Sub ConfigSlotsSaveAndExitWithoutSavingKeepsTheFile()
+        AppHost.Start(Ini)
+        Ui(Sub()
+               Forms.Main.Size = New Size(800, 600)
+               Forms.Main.tsbmConfig2.PerformClick()
+           End Sub)
+        ' Leaving slot 1 saves it; slot 2 has no file yet, so it starts from IxdaNia.ini.
+        Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
+        Assert.StartsWith("(2) ", Ui(Function() Forms.Main.tsddbConfig.Text))
+        Ui(Sub()
+               Forms.Main.Size = New Size(700, 500)
+               Forms.Main.SaveSettingsToolStripMenuItem.PerformClick()
+               Forms.Main.Size = New Size(640, 480)
+               Forms.Main.ExitWithoutSavingToolStripMenuItem.PerformClick()
+           End Sub)
+        AppHost.Stop()
+        Assert.Contains("MKToolWindowX/Y/W/H=40,30,700,500", File.ReadAllText(Path.Combine(Dir, "IxdaNia_2.ini")))
+        Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
+    End Sub
+End Class
