@@ -433,10 +433,6 @@ Partial Public Class Main
                 Next
             Next
         Next
-        ' garbage collection
-        MKGPX = New _GPX
-        CurrentGPXFile = ""
-
         'get average vars
         AvgWatt = AvgWatt \ (FlightTime + 1)
         AvgMagnet = AvgMagnet \ (FlightTime + 1)
@@ -610,6 +606,9 @@ Partial Public Class Main
         End If
 
         '### Clean up ###
+        ' garbage collection, after the corrupt-file lines above read the last log's track
+        MKGPX = New _GPX
+        CurrentGPXFile = ""
 
         TabControl1.TabPages(0).Text = "Multi Flight Summary (" & CStr(TotalCount - BadGPXCounter) & " log files)"
 
