@@ -1,5 +1,3 @@
-Imports System.IO
-
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
@@ -61,7 +59,7 @@ Partial Public Class Main
         End If
 
         Try
-            Using fs As New FileStream(gpxFile, FileMode.Open, FileAccess.Read, FileShare.Read), reader As New StreamReader(fs, System.Text.Encoding.UTF8)
+            Using fs As New IO.FileStream(gpxFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read), reader As New IO.StreamReader(fs, System.Text.Encoding.UTF8)
                 Do
                     Dim line As String = reader.ReadLine()
                     If line Is Nothing Then Exit Do
@@ -175,6 +173,7 @@ Partial Public Class Main
             ' The toolbar button opens the KML that lies in the KML folder beside the GPX folder.
             If Not BadGPXFile Then tsbGoogleEarth.Enabled = IO.File.Exists(gpxFile.Replace("GPX", "KML"))
             tsPb.Visible = False
+            tsPb.Style = ProgressBarStyle.Marquee
             TimerResetStatusText.Enabled = True
         End If
     End Sub
