@@ -252,6 +252,7 @@ Partial Public Class Main
                         .Compass(i) = ToDouble(c(i))
                     Next
                     .Compass(h) = CorrectFCOrientation(.Compass(h))
+                ' Text fields: ToDouble checks the number and turns a decimal comma in v into a dot.
                 Case "NickAngle" : ToDouble(v) : .NickAngle = v
                 Case "RollAngle" : ToDouble(v) : .RollAngle = v
                 Case "MagnetField" : ToDouble(v) : .MagnetField = v
