@@ -39,6 +39,19 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        ''' <summary>
+        ''' Address of the web map service that the Map window asks for its online backgrounds
+        ''' (query: type, bbox = west,south,east,north in degrees, width, height; answer: an image).
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8787/map")> _
+        Public ReadOnly Property MapService() As String
+            Get
+                Return CType(Me("MapService"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
