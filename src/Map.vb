@@ -57,6 +57,11 @@ Public Class Map
     ''' <summary>Inclusive range of track points drawn: the GridView selection, or the whole track.</summary>
     Dim firstSeg As Long
     Dim lastSeg As Long
+    ''' <summary>
+    ''' The range of the values that set the width and the brightness of the path over the drawn
+    ''' part, so the look of a piece does not change while Paint or Trail moves on.
+    ''' </summary>
+    Dim minsize, maxsize, minbright, maxbright As Double
     ''' <summary>The map service request of the background shown; "" when it is not from the service.</summary>
     Dim lastRequest As String = ""
     Dim customMap As Image
@@ -66,6 +71,13 @@ Public Class Map
     ''' </summary>
     Dim customWorld(5) As Double
     Dim customIcon As Image
+
+    Public Sub New()
+        InitializeComponent()
+        ' Under Mono the finalizer of the trail length box's tool strip host disposes the box when
+        ' the program ends, and the tool strip's layout then throws on the finalizer thread.
+        GC.SuppressFinalize(tscbTrailLength)
+    End Sub
 
     Private Sub Map_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Hidden, not closed, so the instance keeps its settings for the next show.
@@ -105,9 +117,15 @@ Public Class Map
             lastSeg = Main.MKGPX.trk.trkseg.trkpt.Length - 1
         End If
 
-        ' The box around the drawn points. Points without a fix (0, 0) are left out.
+        ' The box around the drawn points, points without a fix (0, 0) left out, and the range of
+        ' their width and brightness values.
         Dim minlat As Double = 90, maxlat As Double = -90, minlon As Double = 180, maxlon As Double = -180
+        minsize = Double.MaxValue : maxsize = Double.MinValue : minbright = Double.MaxValue : maxbright = Double.MinValue
         For i As Long = firstSeg To lastSeg
+            minsize = Math.Min(minsize, SizeValue(i))
+            maxsize = Math.Max(maxsize, SizeValue(i))
+            minbright = Math.Min(minbright, BrightnessValue(i))
+            maxbright = Math.Max(maxbright, BrightnessValue(i))
             If Lat(i) = 0 And Lon(i) = 0 Then Continue For
             minlat = Math.Min(minlat, Lat(i))
             maxlat = Math.Max(maxlat, Lat(i))
@@ -166,7 +184,7 @@ Public Class Map
         Dim wps As New List(Of Waypoints)
         For i As Long = firstSeg To lastSeg
             Dim wp As String = Main.MKGPX.trk.trkseg.trkpt(i).ext.WP(1)
-            If wp <> "0" And (i = firstSeg OrElse wp <> Main.MKGPX.trk.trkseg.trkpt(i - 1).ext.WP(1)) Then
+            If wp <> "0" And (i = 0 OrElse wp <> Main.MKGPX.trk.trkseg.trkpt(i - 1).ext.WP(1)) Then
                 wps.Add(New Waypoints With {.lat = Lat(i), .lon = Lon(i), .name = wp})
             End If
         Next
@@ -207,17 +225,6 @@ Public Class Map
         If PaintToolStripMenuItem.Checked Or TrailToolStripMenuItem.Checked Then last = Math.Min(cur, lastSeg)
         If TrailToolStripMenuItem.Checked Then first = Math.Max(firstSeg, cur - CInt(Val(tscbTrailLength.Text)) + 1)
         If NoneToolStripMenuItem.Checked Then last = first
-
-        ' Speed and altitude are scaled to 0..1 over the whole drawn part, so the look of a piece
-        ' does not change while Paint or Trail moves on.
-        Dim minsize As Double = Double.MaxValue, maxsize As Double = Double.MinValue
-        Dim minbright As Double = Double.MaxValue, maxbright As Double = Double.MinValue
-        For i As Long = firstSeg To lastSeg
-            minsize = Math.Min(minsize, SizeValue(i))
-            maxsize = Math.Max(maxsize, SizeValue(i))
-            minbright = Math.Min(minbright, BrightnessValue(i))
-            maxbright = Math.Max(maxbright, BrightnessValue(i))
-        Next
 
         Dim prev As Long = -1
         For i As Long = first To last
@@ -334,7 +341,8 @@ Public Class Map
     ''' The icon of the Custom aircraft type: CustomIcon.png beside the program, when there is one.
     ''' </summary>
     Public Sub LoadCustomIcon()
-        If IO.File.Exists(Application.StartupPath & "\CustomIcon.png") Then customIcon = Image.FromFile(Application.StartupPath & "\CustomIcon.png")
+        Dim file As String = IO.Path.Combine(Application.StartupPath, "CustomIcon.png")
+        If IO.File.Exists(file) Then customIcon = Image.FromFile(file)
     End Sub
 
     ''' <summary>
