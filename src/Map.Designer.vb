@@ -293,7 +293,7 @@ Partial Class Map
         Me.MinimumSize = New System.Drawing.Size(200, 150)
         Me.Name = "Map"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
-        Me.Text = "Course"
+        Me.Text = "Map"
         Me.ToolStrip1.ResumeLayout(False)
         Me.ToolStrip1.PerformLayout()
         Me.pbCourse.ResumeLayout(False)
