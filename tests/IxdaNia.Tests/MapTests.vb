@@ -1,19 +1,11 @@
 ''' <summary>
-''' Helpers of the map tests: a log folder with the sample flight, the flight in the map, the
+''' Helpers of the map tests (the log folder is the parser tests'): the flight in the map, the
 ''' screen point and the path pixel of a track point, and a custom map image with its world file.
 ''' </summary>
 Module MapHelpers
-    ''' <summary>An ini whose log folder (maplogs/20140619/GPX) holds flight.GPX.</summary>
-    Public Function FlightIni() As String
-        Dim gpx As String = Path.Combine(AppHost.Dir, "maplogs", "20140619", "GPX")
-        Directory.CreateDirectory(gpx)
-        File.Copy(Path.Combine(AppHost.Dir, "Data", "flight.GPX"), Path.Combine(gpx, "flight.GPX"), True)
-        Return "LogsDirectory=" & Path.Combine(AppHost.Dir, "maplogs") & vbCrLf
-    End Function
-
     ''' <summary>Opens flight.GPX from the log tree as a user selects it (inside Ui).</summary>
     Public Sub OpenFlight()
-        Forms.Main.TVLog.SelectedNode = Forms.Main.TVLog.Nodes.Find("20140619", True)(0).Nodes(0)
+        Forms.Main.TVLog.SelectedNode = Node("flight.GPX")
     End Sub
 
     ''' <summary>
@@ -71,7 +63,7 @@ End Module
 ''' <summary>The map window with the sample flight loaded.</summary>
 Public Class MapTests
     Public Sub New()
-        AppHost.Start(FlightIni())
+        AppHost.Start(LogFolderIni())
     End Sub
 
     <Fact>
