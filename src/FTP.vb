@@ -417,12 +417,13 @@ Public Class FtpClient
                         If sact.Contains(vbCrLf) And Not bMultiLine Then
                             Dim lns() As String
                             ' Splitting on CR alone leaves each line after the first starting with
-                            ' LF.
+                            ' LF. The whole chunk is returned, so a reply that came with the matched
+                            ' line (the 226 after a 125 or 150) is not lost.
                             lns = sact.Split(New Char() {Microsoft.VisualBasic.ChrW(13)})
                             For Each l As String In lns
                                 If l.StartsWith(expecting) Then
                                     WriteToFTPLog(sact, False)
-                                    Return l
+                                    Return sact
                                 End If
                             Next
                         End If
@@ -583,6 +584,7 @@ End Class
 Friend Class FtpClientException : Inherits Exception
 
     Friend Sub New(ByVal code As Integer, ByVal message As String)
+        MyBase.New(message)
         Try
             ' The code and message are stored in module-level fields, so ErrorCode and
             ' ErrorMessage always return those of the latest exception.
