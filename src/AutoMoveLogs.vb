@@ -1,5 +1,6 @@
-' PLACEHOLDER: replaced by the real dialog (issue 7).
+''' <summary>
+''' Asked by Main.InsertDetected when a card with new logs is found: Yes moves them to the log
+''' folder, No leaves them on the card. Both buttons close the dialog through their DialogResult.
+''' </summary>
 Public Class AutoMoveLogs
-    Inherits Form
-    Public lblText As New Label
 End Class

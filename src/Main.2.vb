@@ -382,9 +382,12 @@ Partial Public Class Main
             End If
         End If
 
-        ' The SD-card watcher starts only when the auto-move option is on.
+        ' The SD-card watcher starts only when the auto-move option is on. It hides itself when
+        ' activated, which under Mono never happens before the main window is shown, so it is
+        ' hidden here; hidden, it still gets the device messages.
         If AutoMoveNewLogsToolStripMenuItem.Checked = True Then
             SDDetect.Show()
+            SDDetect.Visible = False
         End If
 
         isLoading = False

@@ -236,7 +236,7 @@ Partial Public Class Main
         ' Only the last path segment is checked. Names of exactly 8 characters, or names
         ' containing "_", have their first 8 characters read as yyyyMMdd. For example,
         ' "20230415_1" becomes "2023-04-15".
-        dirname = dirname.Substring(dirname.LastIndexOf("\") + 1)
+        dirname = dirname.Substring(dirname.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         If dirname.Length <> 8 Then
             If dirname.Contains("_") = False Then Return False
         End If
