@@ -118,7 +118,8 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Copies src into dst recursively; returns True only if no exception was raised in this call.
+    ''' Copies src into dst recursively; returns True only if no exception was raised in this call
+    ''' or in a nested one.
     ''' Errors are reported to the user here and the caller only sees False.
     ''' </summary>
     Public Function CopyDirectory(ByVal src As String, ByVal dst As String) As Boolean
@@ -138,7 +139,7 @@ Partial Public Class Main
 
             For Each element As String In fileandfolders
                 If Directory.Exists(element) Then
-                    CopyDirectory(element, dst & Path.GetFileName(element))
+                    If Not CopyDirectory(element, dst & Path.GetFileName(element)) Then Return False
                 Else
                     If File.Exists(dst & Path.GetFileName(element)) Then
                         newname = GetNextFileName(dst, Path.GetFileName(element))
