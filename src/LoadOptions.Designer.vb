@@ -80,7 +80,7 @@ Partial Class LoadOptions
         Me.lblEveryTrack.Name = "lblEveryTrack"
         Me.lblEveryTrack.Size = New System.Drawing.Size(88, 13)
         Me.lblEveryTrack.TabIndex = 4
-        Me.lblEveryTrack.Text = "Every x. track, x:"
+        Me.lblEveryTrack.Text = "Every x-th track, x:"
         '
         'nudEveryTrack
         '
