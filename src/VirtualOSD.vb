@@ -116,8 +116,9 @@ Public Class VirtualOSD
                 Else
                     tsbPlayFromSync.Enabled = False
                 End If
-                ' Forces the next Play to load the new URL instead of restarting the old one.
+                ' Forces the next Play to load the new URL instead of restarting or resuming the old one.
                 Me.alreadyPlayed = False
+                videopaused = False
                 btnSyncEnd.Enabled = True
                 btnSyncStart.Enabled = True
             Catch ex As Exception
@@ -409,7 +410,6 @@ Public Class VirtualOSD
         ' Starts the counter at the tenths of startSync. Example: 12.7 gives 7, so tick 0 falls on
         ' whole seconds.
         timer1counter = (startSync - startSyncSeconds) * 10
-        Me.AxWMP.Ctlcontrols.currentPosition = startSync
         If tsbPlay.Text = "Play" Then
             tsbPlay.Text = "Pause"
             If alreadyPlayed Then
@@ -419,6 +419,8 @@ Public Class VirtualOSD
                 alreadyPlayed = True
             End If
         End If
+        ' After the URL is set, which loads the file from 0.
+        Me.AxWMP.Ctlcontrols.currentPosition = startSync
         Timer1.Enabled = True
         lblTimeCode.Text = Format(TimeSpan.FromSeconds(startSync).Minutes(), "00") & ":" & Format(TimeSpan.FromSeconds(startSync).Seconds, "00") & "/" & Me.AxWMP.currentMedia.durationString
     End Sub
