@@ -241,7 +241,7 @@ Partial Public Class Main
                 txtStats.Text &= "Files:" & vbCrLf
         End If
 
-        Dim Fiar As FileInfo() = di.GetFiles("*.GPX")
+        Dim Fiar As FileInfo() = di.GetFiles("*.GPX").OrderBy(Function(f) f.Name).ToArray
         Dim CSVhasHeader As Boolean = False
         Dim altunit As String
 

@@ -50,7 +50,7 @@ Partial Public Class Main
 
         Application.DoEvents()
 
-        Dim dirs() As DirectoryInfo = di.GetDirectories(pattern & "*")
+        Dim dirs() As DirectoryInfo = di.GetDirectories(pattern & "*").OrderBy(Function(d) d.Name).ToArray
 
         ShowHeaders = False
         ' Any UNIT other than 0, 1 or 2 leaves UnitX as Nothing, so the CSV header shows no unit.
@@ -70,7 +70,7 @@ Partial Public Class Main
 
                 Dim ddi As DirectoryInfo = New DirectoryInfo(logDir.FullName & "\GPX")
 
-                Dim fi() As FileInfo = ddi.GetFiles("*.GPX")
+                Dim fi() As FileInfo = ddi.GetFiles("*.GPX").OrderBy(Function(f) f.Name).ToArray
                 If fi.Length = 0 Then
                     txtStats.Text = txtStats.Text & "Warning: " & logDir.FullName.Replace(FBDlog.SelectedPath, "..") & "\GPX has no logs!" & vbCrLf
                     NumberOfProblems = NumberOfProblems + 1

@@ -183,7 +183,7 @@ Partial Public Class Main
             End While
 
             Dim di As New IO.DirectoryInfo(path)
-            Dim aryDi As IO.DirectoryInfo() = di.GetDirectories("*.*")
+            Dim aryDi As IO.DirectoryInfo() = di.GetDirectories("*.*").OrderBy(Function(d) d.Name).ToArray
             Dim di2 As IO.DirectoryInfo
             Dim c As Long = 0
 
@@ -198,7 +198,7 @@ Partial Public Class Main
                     ReDim Preserve LogFiles(CInt(c))
                     LogFiles(CInt(c)).dir = di2.Name
 
-                    Dim l() As String = IO.Directory.GetFiles(di2.FullName & "\GPX", "*.GPX")
+                    Dim l() As String = IO.Directory.GetFiles(di2.FullName & "\GPX", "*.GPX").OrderBy(Function(f) f).ToArray
                     If l.Length = 0 Then
                         ReDim LogFiles(CInt(c)).logfile(0)
                         LogFiles(CInt(c)).logfile(0) = "No GPX files found!"
