@@ -613,8 +613,9 @@ Public Class GridView
             ContextMenuStrip1.Items.Add(">Row " & cellRow + 1 & " with Title").Tag = "RT"
             ContextMenuStrip1.Items.Add(">Row " & cellRow + 1 & " as single point").Tag = "RSP"
         End If
-        ' These two items have no Tag, so clicking them copies their own text.
-        ContextMenuStrip1.Items.Add(gView.Item(cellColumn, cellRow).Value)
+        ' These two items have no Tag, so clicking them copies their own text; an empty cell gives
+        ' an empty item.
+        ContextMenuStrip1.Items.Add(CStr(gView.Item(cellColumn, cellRow).Value))
         ContextMenuStrip1.Items.Add(gView.Columns.Item(cellColumn).HeaderText & ": " & gView.Item(cellColumn, cellRow).Value)
         ContextMenuStrip1.Show(MousePosition.X, MousePosition.Y)
     End Sub
@@ -707,9 +708,9 @@ Public Class GridView
                     start = 0
                     ende = Main.MKGPX.trk.trkseg.trkpt.Length - 1
                 End If
-                ' The name is upper-cased so ".gpx" in any case is matched; the whole proposed
-                ' name ends up upper case apart from ".csv".
-                SaveFileDialog1.FileName = Main.CurrentGPXFile.ToUpper.Replace(".GPX", ".csv")
+                ' The proposed name is the log's own with ".csv" for its extension, whatever the
+                ' case of ".gpx".
+                SaveFileDialog1.FileName = IO.Path.ChangeExtension(Main.CurrentGPXFile, ".csv")
                 If SaveFileDialog1.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
                 ' The current culture's list separator is used as delimiter, e.g. ";" where "," is
                 ' the decimal mark, so the file opens in a local spreadsheet.

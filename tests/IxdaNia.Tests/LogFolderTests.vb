@@ -38,26 +38,36 @@ Module LogFolderHelpers
     End Function
 
     ''' <summary>
+    ''' Runs click and answers each time the dialog it opens is shown, on the program's thread,
+    ''' as a user does: answer gets the dialog's form and returns False once it is done.
+    ''' </summary>
+    Public Sub WhenShown(dialog As CommonDialog, click As Action, answer As Func(Of Form, Boolean))
+        Dim more As Boolean = True
+        Dim poll As New Threading.Timer(Sub(s)
+                                            Try
+                                                AppHost.Main.BeginInvoke(New Action(Sub()
+                                                                                        Dim f As Form = Call_(dialog, "form")
+                                                                                        If more AndAlso f.Visible Then more = answer(f)
+                                                                                    End Sub))
+                                            Catch ex As Exception
+                                            End Try
+                                        End Sub, Nothing, 200, 200)
+        Ui(click)
+        poll.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' Runs a menu handler that opens the folder dialog and answers each dialog it opens with the
     ''' next folder, as a user picks it and clicks OK; once folders run out, with Cancel.
     ''' </summary>
     Public Sub PickFolders(click As Action, ParamArray folders As String())
         Dim left As New Queue(Of String)(folders)
-        Dim answer As Threading.Timer = Nothing
-        answer = New Threading.Timer(Sub(s)
-                                         Try
-                                             AppHost.Main.BeginInvoke(New Action(Sub()
-                                                                                     Dim f As Form = Call_(Forms.Main.FBDlog, "form")
-                                                                                     If Not f.Visible Then Exit Sub
-                                                                                     If left.Count = 0 Then f.DialogResult = DialogResult.Cancel : Exit Sub
-                                                                                     Forms.Main.FBDlog.SelectedPath = left.Dequeue()
-                                                                                     f.DialogResult = DialogResult.OK
-                                                                                 End Sub))
-                                         Catch ex As Exception
-                                         End Try
-                                     End Sub, Nothing, 200, 200)
-        Ui(click)
-        answer.Dispose()
+        WhenShown(Ui(Function() Forms.Main.FBDlog), click, Function(f)
+                                                If left.Count = 0 Then f.DialogResult = DialogResult.Cancel : Return False
+                                                Forms.Main.FBDlog.SelectedPath = left.Dequeue()
+                                                f.DialogResult = DialogResult.OK
+                                                Return True
+                                            End Function)
     End Sub
 
     ''' <summary>The node texts of a node list, joined by ",".</summary>

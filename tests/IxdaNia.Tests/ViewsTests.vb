@@ -1,0 +1,195 @@
+''' <summary>Helpers of the view tests: the sample flight opened from the log folder, mouse input.</summary>
+Module ViewHelpers
+    ''' <summary>Starts the program on the sample log folder and opens flight.GPX from its tree.</summary>
+    Public Sub OpenFlight()
+        AppHost.Start(LogFolderIni())
+        Ui(Sub() Forms.Main.TVLog.SelectedNode = Node("flight.GPX"))
+    End Sub
+
+    ''' <summary>Sends a mouse event (Down, Move, Up, Click) to a control as the pointer gives it.</summary>
+    Public Sub Mouse(c As Control, what As String, x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left)
+        Call_(c, "OnMouse" & what, New MouseEventArgs(button, 1, x, y, 0))
+    End Sub
+
+    ''' <summary>Clicks item i of a menu strip as the pointer does: the strip tells its ItemClicked.</summary>
+    Public Sub Click(strip As ToolStrip, i As Integer)
+        Call_(strip, "OnItemClicked", New ToolStripItemClickedEventArgs(strip.Items(i)))
+    End Sub
+
+    ''' <summary>Lets the program's timers run out, e.g. the 200 ms redraw after a selection.</summary>
+    Public Sub Pause(Optional ms As Integer = 700)
+        Threading.Thread.Sleep(ms)
+        Ui(Sub() Application.DoEvents())
+    End Sub
+
+    ''' <summary>The grid's cell text of row and the column whose header starts with header.</summary>
+    Public Function Cell(row As Integer, header As String) As String
+        Return Ui(Function()
+                      Dim g As DataGridView = Forms.GridView.gView
+                      Return CStr(g.Rows(row).Cells(g.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.HeaderText.StartsWith(header)).Index).Value)
+                  End Function)
+    End Function
+End Module
+
+''' <summary>GridView: the rows, Select rows, Export .csv, the context menu and a multi-row selection.</summary>
+Public Class GridViewTests
+    Public Sub New()
+        OpenFlight()
+        Ui(Sub() Forms.Main.tsbOpenGridView.PerformClick())
+    End Sub
+
+    <Fact>
+    Public Sub GridShowsTheTrackPointsInTheColumnsChosenInSelectRows()
+        Assert.Equal(40, Ui(Function() Forms.GridView.gView.Rows.Count))
+        Assert.Equal("001", Cell(0, "#"))
+        Assert.Equal("+48.1379427", Cell(5, "Latitude"))
+        Assert.Equal(Ui(Function() Forms.Main.DataValueNames.Length) + 1, Ui(Function() Forms.GridView.gView.Columns.Count))
+
+        Ui(Sub() Forms.GridView.tsbGridViewProperties.PerformClick())
+        Ui(Sub()
+               Dim v As GridViewValues = Forms.GridViewValues
+               Assert.True(v.Visible)
+               v.btnNone.PerformClick()
+               For Each name In {"Voltage", "Time", "Latitude"}
+                   v.lwAvail.Items.Cast(Of ListViewItem).First(Function(i) i.Text = name).Selected = True
+                   v.btnAdd.PerformClick()
+               Next
+               v.OK_Button.PerformClick()
+               Assert.False(v.Visible)
+           End Sub)
+        Assert.Equal("#,Voltage,Time,Latitude", Ui(Function() String.Join(",", Forms.GridView.gView.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText))))
+        Assert.Equal("16.4", Cell(5, "Voltage"))
+        Ui(Sub()
+               Forms.GridView.tsbGridViewProperties.PerformClick()
+               Forms.GridViewValues.btnAll.PerformClick()
+               Forms.GridViewValues.OK_Button.PerformClick()
+           End Sub)
+        Assert.Equal(49, Ui(Function() Forms.GridView.gView.Columns.Count))
+    End Sub
+
+    ''' <summary>Export .csv, accepting the file name the dialog proposes; returns the file's lines.</summary>
+    Private Function Export() As String()
+        Dim csv As String = Path.Combine(AppHost.Dir, "logs", "20140619", "GPX", "flight.csv")
+        If File.Exists(csv) Then File.Delete(csv)
+        Dim dlg As SaveFileDialog = Ui(Function() Forms.GridView.SaveFileDialog1)
+        WhenShown(dlg, Sub() Forms.GridView.tsbExportCSV.PerformClick(),
+                  Function(f)
+                      Assert.Equal("flight.csv", CType(Call_(dlg, "fileNameComboBox"), ComboBox).Text)
+                      Call_(dlg, "OnClickOpenSaveButton", dlg, EventArgs.Empty)
+                      Return False
+                  End Function)
+        Return File.ReadAllLines(csv)
+    End Function
+
+    <Fact>
+    Public Sub ExportCsvWritesTheGridBesideTheLog()
+        Dim lines As String() = Export()
+        Assert.Equal(41, lines.Length)
+        Assert.StartsWith("#,Latitude,Longitude,Elevation(m),Time,Sat,Altitude(m),", lines(0))
+        Assert.StartsWith("006,+48.1379427,+11.5759706,533.9,06/19/2014 13:47:07.3,11,14.25,", lines(6))
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub CsvQuotesFieldsHoldingTheDelimiterAndKeepsTheSelectedRange()
+        Ui(Sub()
+               Dim g As DataGridView = Forms.GridView.gView
+               g.ClearSelection()
+               For r = 10 To 20
+                   g.Rows(r).Selected = True
+               Next
+               Mouse(g, "Up", 50, 50)
+           End Sub)
+        Dim lines As String() = Export()
+        Assert.Equal(12, lines.Length)
+        Assert.StartsWith("011,", lines(1))
+        Assert.StartsWith("021,", lines(11))
+        Assert.Contains(",""" & Cell(10, "Compass") & """,", lines(1))
+        Assert.Contains(",0,,000,", lines(1))
+        Assert.True(lines.All(Function(l) l.EndsWith(",")))
+        Ui(Sub()
+               Forms.GridView.gView.ClearSelection()
+               Mouse(Forms.GridView.gView, "Up", 50, 50)
+           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub GridConvertsTheRawValuesToTheChosenUnits()
+        Dim row = Function(unit As ToolStripMenuItem) As String
+                      Ui(Sub() unit.PerformClick())
+                      Return String.Join(" ", {"Elevation", "Altitude", "GroundSpeed", "VerticalSpeed", "BL_Temperature", "TargetDistance", "GPS RAW", "Laser"}.Select(
+                                         Function(h) Ui(Function() Forms.GridView.gView.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.HeaderText.StartsWith(h)).HeaderText) & "=" & Cell(5, h)))
+                  End Function
+        Assert.Equal("Elevation(m)=533.9 Altitude(1=5cm)=285 GroundSpeed(cm/s)=816 VerticalSpeed(cm/s)=111 BL_Temperature(°C)=29,30,28,31 TargetDistance(cm)=352 GPS RAW(m)=532.8 Laser(m)=14.25",
+                     row(Ui(Function() Forms.Main.RAWToolStripMenuItem)))
+        Assert.Equal("Elevation(ft)=1751.635 Altitude(ft)=46.752 GroundSpeed(mph)=18.25339776 VerticalSpeed(ft/s)=3.6417324 BL_Temperature(°F)=84.2,86,82.4,87.8 TargetDistance(ft)=11.55 GPS RAW(ft)=1748.026 Laser(ft)=46.752",
+                     row(Ui(Function() Forms.Main.INCHToolStripMenuItem)))
+        Assert.Equal("Elevation(m)=533.9 Altitude(m)=14.25 GroundSpeed(km/h)=29.376 VerticalSpeed(m/s)=1.11 BL_Temperature(°C)=29,30,28,31 TargetDistance(m)=35.2 GPS RAW(m)=532.8 Laser(m)=14.25",
+                     row(Ui(Function() Forms.Main.METRICToolStripMenuItem)))
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuCopiesRowsRowsWithTitleARowAsWaypointAndACell()
+        Dim menu = Function(row As Integer, col As Integer) Ui(Function()
+                                                                  Dim g As DataGridView = Forms.GridView.gView
+                                                                  g.ClearSelection()
+                                                                  g.Rows(row).Selected = True
+                                                                  Call_(g, "OnCellClick", New DataGridViewCellEventArgs(col, row))
+                                                                  Mouse(g, "Click", 50, 50, MouseButtons.Right)
+                                                                  Return String.Join("|", Forms.GridView.ContextMenuStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+                                                              End Function)
+        Dim copy = Function(item As Integer) Ui(Function()
+                                                    Click(Forms.GridView.ContextMenuStrip1, item)
+                                                    Forms.GridView.ContextMenuStrip1.Close()
+                                                    Return Clipboard.GetText()
+                                                End Function)
+        Assert.Equal("Copy to Clipboard...|>Row 6|>Row 6 with Title|>Row 6 as single point|+48.1379427|Latitude: +48.1379427", menu(5, 1))
+
+        Assert.StartsWith("006" & vbTab & "+48.1379427" & vbTab & "+11.5759706", copy(1))
+        Assert.Matches("^\t?#\tLatitude\t.*\r?\n\t?006\t\+48.1379427\t", copy(2))
+        Dim wp As String = copy(3)
+        Assert.Contains("Name=000000006" & vbCrLf, wp)
+        Assert.Contains("Latitude=+48.1379427" & vbCrLf & "Longitude=+11.5759706" & vbCrLf & "Radius=3" & vbCrLf & "Altitude=14.25" & vbCrLf, wp)
+        Assert.Contains("Heading=161" & vbCrLf, wp)
+        Assert.Equal("Latitude: +48.1379427", copy(5))
+
+        ' A cell without a value: no NC flag set at the second point of the sparse log.
+        File.Copy(Sample("sparse.GPX"), Path.Combine(AppHost.Dir, "logs", "20140619", "GPX", "sparse.GPX"), True)
+        Ui(Sub()
+               Forms.Main.ReloadDirectoryToolStripMenuItem.PerformClick()
+               Forms.Main.TVLog.SelectedNode = Node("sparse.GPX")
+           End Sub)
+        Assert.Equal("Copy to Clipboard...|>Row 2|>Row 2 with Title|>Row 2 as single point||NCFlag(Text): ", menu(1, 29))
+    End Sub
+
+    <Fact>
+    Public Sub SelectingSeveralRowsNarrowsTheGraphsFlagsAndSummary()
+        Ui(Sub()
+               Forms.Main.ToolStripMenuItem1.PerformClick()
+               Forms.Main.tsbStatusFlagsGraph.PerformClick()
+           End Sub)
+        Dim whole As String = Summary()
+        Ui(Sub()
+               Dim g As DataGridView = Forms.GridView.gView
+               g.ClearSelection()
+               For r = 10 To 20
+                   g.Rows(r).Selected = True
+               Next
+               Mouse(g, "Up", 50, 50)
+           End Sub)
+        Pause()
+        Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
+        Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(gv, "firstSeg")), CLng(Call_(gv, "lastSeg"))}))
+        Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(Forms.GraphViewFlags, "firstSeg")), CLng(Call_(Forms.GraphViewFlags, "lastSeg"))}))
+        Assert.StartsWith("Flight date: " & New Date(2014, 6, 19, 13, 47, 12, DateTimeKind.Utc).ToLocalTime & " [Track 11-21]" & vbLf & "Flight time: ", Summary())
+
+        Ui(Sub()
+               Forms.GridView.gView.ClearSelection()
+               Forms.GridView.gView.Rows(3).Selected = True
+               Mouse(Forms.GridView.gView, "Up", 50, 50)
+           End Sub)
+        Pause()
+        Assert.Equal(39L, Ui(Function() CLng(Call_(gv, "lastSeg"))))
+        Assert.Equal(whole, Summary())
+    End Sub
+End Class
