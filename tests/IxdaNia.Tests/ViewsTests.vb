@@ -16,6 +16,18 @@ Module ViewHelpers
         Call_(strip, "OnItemClicked", New ToolStripItemClickedEventArgs(strip.Items(i)))
     End Sub
 
+    ''' <summary>Selects the grid's rows first to last with the mouse (none for last -1).</summary>
+    Public Sub SelectRows(first As Integer, last As Integer)
+        Ui(Sub()
+               Dim g As DataGridView = Forms.GridView.gView
+               g.ClearSelection()
+               For r = first To last
+                   g.Rows(r).Selected = True
+               Next
+               Mouse(g, "Up", 50, 50)
+           End Sub)
+    End Sub
+
     ''' <summary>Lets the program's timers run out, e.g. the 200 ms redraw after a selection.</summary>
     Public Sub Pause(Optional ms As Integer = 700)
         Threading.Thread.Sleep(ms)
@@ -92,14 +104,7 @@ Public Class GridViewTests
 
     <Fact>
     Public Sub CsvQuotesFieldsHoldingTheDelimiterAndKeepsTheSelectedRange()
-        Ui(Sub()
-               Dim g As DataGridView = Forms.GridView.gView
-               g.ClearSelection()
-               For r = 10 To 20
-                   g.Rows(r).Selected = True
-               Next
-               Mouse(g, "Up", 50, 50)
-           End Sub)
+        SelectRows(10, 20)
         Dim lines As String() = Export()
         Assert.Equal(12, lines.Length)
         Assert.StartsWith("011,", lines(1))
@@ -107,10 +112,7 @@ Public Class GridViewTests
         Assert.Contains(",""" & Cell(10, "Compass") & """,", lines(1))
         Assert.Contains(",0,,000,", lines(1))
         Assert.True(lines.All(Function(l) l.EndsWith(",")))
-        Ui(Sub()
-               Forms.GridView.gView.ClearSelection()
-               Mouse(Forms.GridView.gView, "Up", 50, 50)
-           End Sub)
+        SelectRows(0, -1)
     End Sub
 
     <Fact>
@@ -169,27 +171,207 @@ Public Class GridViewTests
                Forms.Main.tsbStatusFlagsGraph.PerformClick()
            End Sub)
         Dim whole As String = Summary()
-        Ui(Sub()
-               Dim g As DataGridView = Forms.GridView.gView
-               g.ClearSelection()
-               For r = 10 To 20
-                   g.Rows(r).Selected = True
-               Next
-               Mouse(g, "Up", 50, 50)
-           End Sub)
+        SelectRows(10, 20)
         Pause()
         Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(gv, "firstSeg")), CLng(Call_(gv, "lastSeg"))}))
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(Forms.GraphViewFlags, "firstSeg")), CLng(Call_(Forms.GraphViewFlags, "lastSeg"))}))
         Assert.StartsWith("Flight date: " & New Date(2014, 6, 19, 13, 47, 12, DateTimeKind.Utc).ToLocalTime & " [Track 11-21]" & vbLf & "Flight time: ", Summary())
 
-        Ui(Sub()
-               Forms.GridView.gView.ClearSelection()
-               Forms.GridView.gView.Rows(3).Selected = True
-               Mouse(Forms.GridView.gView, "Up", 50, 50)
-           End Sub)
+        SelectRows(3, 3)
         Pause()
         Assert.Equal(39L, Ui(Function() CLng(Call_(gv, "lastSeg"))))
         Assert.Equal(whole, Summary())
+    End Sub
+End Class
+
+''' <summary>GraphViews 1-10 and the Status Flags Graph: series, zoom, pan, fit, reset, hover and clicks.</summary>
+Public Class GraphViewTests
+    Public Sub New()
+        OpenFlight()
+        Ui(Sub()
+               Forms.Main.ToolStripMenuItem1.PerformClick()
+               Forms.Main.ToolStripMenuItem2.PerformClick()
+           End Sub)
+        Choose(0, "Voltage")
+    End Sub
+
+    ''' <summary>Graph view i with only the named series, chosen in its GraphValues as a user does.</summary>
+    Private Function Choose(i As Integer, ParamArray names As String()) As GraphView
+        Return Ui(Function()
+                      Dim gv As GraphView = Forms.Main._graphView(i)
+                      gv.tsbSelectValues.PerformClick()
+                      Dim v As GraphValues = Forms.Main._graphValues(i)
+                      v.btnNone.PerformClick()
+                      For Each name In names
+                          v.lwAvail.Items.Cast(Of ListViewItem).First(Function(it) it.Text = name).Selected = True
+                          v.btnAdd.PerformClick()
+                      Next
+                      v.OK_Button.PerformClick()
+                      Return gv
+                  End Function)
+    End Function
+
+    ''' <summary>The value range (high, low), Tx and pan of a graph view.</summary>
+    Private Function State(gv As Object) As Double()
+        Return Ui(Function() {CDbl(Call_(gv, "highvalue")), CDbl(Call_(gv, "lowvalue")), CDbl(Call_(gv, "Tx")), CDbl(Call_(gv, "xOffset"))})
+    End Function
+
+    ''' <summary>Holds Shift down as the toolkit sees it, or lets it go.</summary>
+    Private Sub Shift(down As Boolean)
+        Dim kb = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        CType(Call_(kb, "key_state_table"), Byte())(&H10) = If(down, &H80, 0)
+    End Sub
+
+    <Fact>
+    Public Sub GraphValuesChoosesTheSeriesAndNamesTheView()
+        Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
+        Ui(Sub()
+               gv.tsbSelectValues.PerformClick()
+               Dim v As GraphValues = Forms.Main._graphValues(0)
+               Assert.True(v.Visible)
+               Assert.Equal("Settings for GraphView 1...", v.Text)
+               v.btnDefault.PerformClick()
+               Assert.Equal("Altitude,Watt,RCStick4(G)", String.Join(",", v.lwSel.Items.Cast(Of ListViewItem).Select(Function(it) it.Text)))
+               v.txtGraphName.Text = "Power"
+               v.OK_Button.PerformClick()
+               Assert.Equal("GraphView 1 (Power)", gv.Text)
+               Assert.Equal("&1: Power", Forms.Main.GraphViewsMst.Items(0).Text)
+               Assert.Equal("&1: Power", Forms.Main.OpenNewGraphViewToolStripMenuItem.DropDownItems(0).Text)
+               Assert.NotNull(gv.pbGraph.Image)
+           End Sub)
+        Assert.Equal({303.4, -100}, State(gv).Take(2))
+        Choose(0)
+        Assert.Null(Ui(Function() gv.pbGraph.Image))
+    End Sub
+
+    <Fact>
+    Public Sub ZoomPanFitResetAndHover()
+        Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
+        Ui(Sub() gv.tsbReset.PerformClick())
+        Assert.Equal({16.6, 15.3, 10, 0}, State(gv))
+        Ui(Sub()
+               Mouse(gv.pbV, "Down", 5, 100)
+               Mouse(gv.pbV, "Move", 5, 90)
+           End Sub)
+        Dim zoomed As Double() = State(gv)
+        Assert.True(zoomed(0) < 16.6 AndAlso zoomed(1) > 15.3)
+        Ui(Sub() Mouse(gv.pbV, "Down", 5, 100, MouseButtons.Right))
+        Assert.Equal({16.6, 15.3}, State(gv).Take(2))
+
+        Ui(Sub()
+               Mouse(gv.pbT, "Down", 100, 5)
+               Mouse(gv.pbT, "Move", 150, 5)
+           End Sub)
+        Assert.Equal(15, State(gv)(2))
+        Ui(Sub() Mouse(gv.pbT, "Down", 100, 5, MouseButtons.Right))
+        Assert.Equal(10, State(gv)(2))
+
+        Ui(Sub()
+               Mouse(gv.pbGraph, "Down", 20, 50)
+               Mouse(gv.pbGraph, "Move", 50, 50)
+           End Sub)
+        Assert.Equal(30, State(gv)(3))
+        Ui(Sub() Mouse(gv.pbGraph, "Down", 20, 50, MouseButtons.Right))
+        Assert.Equal(0, State(gv)(3))
+
+        Ui(Sub() gv.tsbFitX.PerformClick())
+        Assert.Equal(10 * (Ui(Function() gv.pbGraph.Width) - 5) / 40, State(gv)(2), 6)
+        Ui(Sub() gv.tsbFitX.PerformClick())
+        Ui(Sub() gv.tsbReset.PerformClick())
+        Assert.Equal(10, State(gv)(2))
+
+        Ui(Sub() Mouse(gv.pbGraph, "Move", 6, 50, MouseButtons.None))
+        Assert.Equal("Track: 6", Ui(Function() gv.lblInfo.Text).Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)(0))
+        Assert.EndsWith(vbCrLf & "Voltage: 16.4", Ui(Function() gv.lblInfo.Text))
+        Assert.True(Ui(Function() gv.lblInfo.Visible))
+    End Sub
+
+    <Fact>
+    Public Sub ClickSetsTheCurrentPointInEveryViewAndShiftClickSelectsARange()
+        Ui(Sub()
+               Forms.Main.tsbOpenGridView.PerformClick()
+               Forms.Main.tsbStatusFlagsGraph.PerformClick()
+               Forms.Main.tsbSticksPotis.PerformClick()
+           End Sub)
+        Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
+        Ui(Sub() gv.tsbReset.PerformClick())
+        Ui(Sub()
+               Mouse(gv.pbGraph, "Down", 30, 50)
+               Mouse(gv.pbGraph, "Up", 30, 50)
+           End Sub)
+        Assert.Equal(29L, Ui(Function() Forms.Main.SyncTime(gv)))
+        Assert.Equal(29, Ui(Function() Forms.GridView.gView.SelectedRows(0).Index))
+        Assert.Equal(35 + 29, Ui(Function() Forms.Main._graphView(1).pTime.Left))
+        Assert.Equal(CInt(3.5 + 29 * 7), Ui(Function() Forms.GraphViewFlags.pTime.Left))
+
+        Shift(True)
+        Try
+            Ui(Sub() Mouse(gv.pbGraph, "Down", 11, 50))
+        Finally
+            Shift(False)
+        End Try
+        Pause()
+        Assert.Equal({10L, 29L}, Ui(Function() {Forms.GridView.firstselected, Forms.GridView.lastselected}))
+        Assert.Equal({10L, 29L}, Ui(Function() {CLng(Call_(Forms.Main._graphView(1), "firstSeg")), CLng(Call_(Forms.Main._graphView(1), "lastSeg"))}))
+        Assert.Contains("[Track 11-30]", Summary())
+        SelectRows(0, -1)
+    End Sub
+
+    <Fact>
+    Public Sub BorderlessGraphViewsDropAndBringBackTheBorder()
+        ' The option is on from the start: the views have no border.
+        Dim size As Size = Ui(Function() Forms.Main._graphView(0).Size)
+        Assert.Equal(FormBorderStyle.None, Ui(Function() Forms.Main._graphView(0).FormBorderStyle))
+        Ui(Sub() Forms.Main.BorderlessGraphViewsToolStripMenuItem.PerformClick())
+        Assert.Equal(FormBorderStyle.Sizable, Ui(Function() Forms.Main._graphView(9).FormBorderStyle))
+        Assert.Equal(size - New Size(Ui(Function() Forms.Main.WindowBoarderWidth), Ui(Function() Forms.Main.WindowBoarderHeight)), Ui(Function() Forms.Main._graphView(0).Size))
+        Ui(Sub() Forms.Main.BorderlessGraphViewsToolStripMenuItem.PerformClick())
+        Assert.Equal(FormBorderStyle.None, Ui(Function() Forms.Main._graphView(9).FormBorderStyle))
+        Assert.Equal(size, Ui(Function() Forms.Main._graphView(0).Size))
+    End Sub
+
+    <Fact>
+    Public Sub StatusFlagsGraphShowsItsSeriesAndAClickOnAFlagRowFindsItsGridColumn()
+        Ui(Sub()
+               Forms.Main.tsbOpenGridView.PerformClick()
+               Forms.Main.tsbStatusFlagsGraph.PerformClick()
+           End Sub)
+        Dim flags As GraphViewFlags = Ui(Function() Forms.GraphViewFlags)
+        Assert.True(Ui(Function() flags.Visible AndAlso flags.pbGraph.Image IsNot Nothing))
+        Ui(Sub()
+               flags.tsbSelectValues.PerformClick()
+               Dim v As GraphValues = Forms.Main._graphValues(10)
+               Assert.Equal("Settings for Status Flags GraphView...", v.Text)
+               v.btnDefault.PerformClick()
+               Assert.Equal(20, v.lwSel.Items.Count)
+               v.OK_Button.PerformClick()
+           End Sub)
+        Ui(Sub()
+               Forms.GridView.gView.FirstDisplayedScrollingColumnIndex = 1
+               Mouse(flags.pbGraph, "Down", 20, 145)
+               Mouse(flags.pbGraph, "Up", 20, 145)
+           End Sub)
+        Assert.Equal("ErrorCode(Text)", Ui(Function() Forms.GridView.gView.Columns(Forms.GridView.gView.FirstDisplayedScrollingColumnIndex).HeaderText))
+        Assert.Equal(2L, Ui(Function() Forms.Main.SyncTime(flags)))
+    End Sub
+
+    <Fact>
+    Public Sub ValueRangeCoversTheSeriesInTheirUnitsOverTheSelection()
+        Dim gv As GraphView = Choose(1, "Altitude")
+        Assert.Equal({24.95, 0}, State(gv).Take(2))
+        Ui(Sub() Forms.Main.INCHToolStripMenuItem.PerformClick())
+        Assert.Equal(499 * 5 * 0.0328083, State(gv)(0), 6)
+        Ui(Sub() Forms.Main.METRICToolStripMenuItem.PerformClick())
+        Choose(1, "NickAngle")
+        Assert.Equal({6, -6}, State(gv).Take(2))
+        Choose(1, "Course")
+        Assert.Equal({360, 0}, State(gv).Take(2))
+        Choose(1, "Voltage")
+        SelectRows(10, 20)
+        Pause()
+        Assert.Equal({16.3, 15.9}, State(gv).Take(2))
+        SelectRows(0, -1)
+        Pause()
     End Sub
 End Class
