@@ -375,3 +375,176 @@ Public Class GraphViewTests
         Pause()
     End Sub
 End Class
+
+''' <summary>Sticks/Potis at the current point, its modes and its track bars.</summary>
+Public Class SticksPotisTests
+    Public Sub New()
+        OpenFlight()
+    End Sub
+
+    <Fact>
+    Public Sub SticksAndPotsFollowTheCurrentPointInEachMode()
+        Dim sp As SticksPotis = Ui(Function() Forms.SticksPotis)
+        Dim labels = Function() Ui(Function() String.Join(" ", {sp.lblNick, sp.lblRoll, sp.lblYaw, sp.lblGas, sp.lblGPSNick, sp.lblGPSRoll, sp.lblGPSYaw, sp.lblGPSGas}.Select(Function(l) l.Text)))
+        Ui(Sub()
+               Forms.Main.tsbSticksPotis.PerformClick()
+               Forms.Main.SyncTime(Forms.Main) = 5
+           End Sub)
+        Assert.Equal(2, Ui(Function() sp.Mode))
+        Assert.Equal("59 -17 14 45 216 -138 49 ", labels())
+        Assert.Equal("128 32 0 255 0 0 64 0", Ui(Function() String.Join(" ", {sp.lblP1, sp.lblP2, sp.lblP3, sp.lblP4, sp.lblP5, sp.lblP6, sp.lblP7, sp.lblP8}.Select(Function(l) l.Text))))
+        Assert.Equal({59, -17, 14, 45}, Ui(Function() {sp.tbNick.Value, sp.tbRoll.Value, sp.tbYaw.Value, sp.tbGas.Value}))
+        Assert.Equal({16, 0, 31}, Ui(Function() {sp.pnP1.Top, sp.pnP4.Top, sp.pnP3.Top}))
+
+        Ui(Sub() Call_(sp.pbS1, "OnClick", EventArgs.Empty))
+        Assert.Equal(3, Ui(Function() sp.Mode))
+        Assert.Equal("45 14 -17 59  49 -138 0", labels())
+        Ui(Sub() Call_(sp.pbS2, "OnClick", EventArgs.Empty))
+        Assert.Equal("59 14 -17 45 216 49 -138 ", labels())
+        Ui(Sub()
+               Call_(sp.pbS2, "OnClick", EventArgs.Empty)
+               Call_(sp.pbS2, "OnClick", EventArgs.Empty)
+           End Sub)
+        Assert.Equal(2, Ui(Function() sp.Mode))
+
+        ' Moving a track bar by hand shows its value instead of the logged one.
+        Ui(Sub()
+               sp.tbNick.Value = 100
+               Call_(sp.tbNick, "OnScroll", EventArgs.Empty)
+           End Sub)
+        Assert.StartsWith("100 -17 ", labels())
+    End Sub
+
+    <Fact>
+    Public Sub TrackBarsAreHiddenAndShownAgain()
+        Dim sp As SticksPotis = Ui(Function() Forms.SticksPotis)
+        Ui(Sub() Forms.Main.tsbSticksPotis.PerformClick())
+        Assert.True(Ui(Function() sp.ShowTrackBars))
+        Ui(Sub() Call_(sp.lblShowHide, "OnClick", EventArgs.Empty))
+        Assert.Equal({"False", "214"}, Ui(Function() {CStr(sp.ShowTrackBars), CStr(sp.Width)}))
+        Ui(Sub() Call_(sp.lblShowHide, "OnClick", EventArgs.Empty))
+        Assert.Equal({"True", "384"}, Ui(Function() {CStr(sp.ShowTrackBars), CStr(sp.Width)}))
+    End Sub
+End Class
+
+''' <summary>The Windows menu, the summary's copy, units and options, Google Earth, help and About.</summary>
+Public Class WindowsMenuTests
+    Public Sub New()
+        OpenFlight()
+    End Sub
+
+    <Fact>
+    Public Sub EachWindowsMenuItemTogglesItsView()
+        Dim toggles As New Dictionary(Of String, Func(Of Form)) From {
+            {"ShowGridViewToolStripMenuItem", Function() Forms.GridView},
+            {"OpenStatusFlagsGraphToolStripMenuItem", Function() Forms.GraphViewFlags},
+            {"StickPotisToolStripMenuItem", Function() Forms.SticksPotis},
+            {"OpenPlayerToolStripMenuItem", Function() Forms.Player},
+            {"ShowMapToolStripMenuItem", Function() Forms.Map},
+            {"OpenOSDToolStripMenuItem", Function() Forms.VirtualOSD}}
+        For i = 1 To 10
+            Dim n As Integer = i
+            toggles.Add("ToolStripMenuItemGW" & n, Function() Forms.Main._graphView(n - 1))
+        Next
+        For Each t In toggles
+            Dim item As ToolStripMenuItem = Ui(Function() Call_(Forms.Main, "_" & t.Key))
+            Ui(Sub() item.PerformClick())
+            Assert.True(Ui(Function() t.Value.Invoke().Visible), t.Key)
+            Ui(Sub() item.PerformClick())
+            Assert.False(Ui(Function() t.Value.Invoke().Visible), t.Key)
+        Next
+        Ui(Sub() Forms.Main.ToolStripMenuItemGW3.PerformClick())
+        Assert.True(Ui(Function() Forms.Main.GraphViewsMst.Items(2).Font.Bold AndAlso Not Forms.Main.GraphViewsMst.Items(1).Font.Bold))
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub CloseAllMinimizeAllAndRestoreAll()
+        Ui(Sub()
+               Forms.Main.tsbOpenGridView.PerformClick()
+               Forms.Main.ToolStripMenuItem4.PerformClick()
+               Forms.Main.tsbStatusFlagsGraph.PerformClick()
+               Forms.Main.tsbSticksPotis.PerformClick()
+               Forms.Main.tsbPlayer.PerformClick()
+           End Sub)
+        Dim views = Function() Ui(Function() New Form() {Forms.GridView, Forms.Main._graphView(3), Forms.GraphViewFlags, Forms.SticksPotis, Forms.Player})
+        ' Without a window manager (Xvfb) nothing iconifies a window: the views stay Normal.
+        Ui(Sub() Forms.Main.MinimizeAllToolStripMenuItem.PerformClick())
+        Assert.Empty(Messages)
+        Ui(Sub() Forms.Main.RestoreAllToolStripMenuItem.PerformClick())
+        Assert.All(views(), Sub(f) Assert.Equal(FormWindowState.Normal, Ui(Function() f.WindowState)))
+        Ui(Sub() Forms.Main.CloseAllToolStripMenuItem.PerformClick())
+        Assert.All(views(), Sub(f) Assert.False(Ui(Function() f.Visible)))
+        Assert.False(Ui(Function() Forms.Main.GraphViewsMst.Items(3).Font.Bold))
+    End Sub
+
+    <Fact>
+    Public Sub SummaryCopiesAllOrTheSelectedText()
+        Dim menu = Function() Ui(Function()
+                                     Call_(Forms.Main.ContextMenuStrip1, "OnOpening", New System.ComponentModel.CancelEventArgs())
+                                     Return String.Join("|", Forms.Main.ContextMenuStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+                                 End Function)
+        Dim copy = Function(i As Integer) Ui(Function()
+                                                 Click(Forms.Main.ContextMenuStrip1, i)
+                                                 Return Clipboard.GetText()
+                                             End Function)
+        Ui(Sub() Forms.Main.txtStats.Select(0, 0))
+        Assert.Equal("Copy All", menu())
+        Assert.Equal(Ui(Function() Forms.Main.txtStats.Text), copy(0))
+        Ui(Sub() Forms.Main.txtStats.Select(0, 11))
+        Assert.Equal("Copy Selected|Copy All", menu())
+        Assert.Equal("Flight date", copy(0))
+
+        Ui(Sub() Forms.Main.TabControl1.SelectedIndex = 1)
+        Assert.Equal("Copy All", menu())
+        Assert.Equal(Ui(Function() Forms.Main.txtExtInfo.Text), copy(0))
+        Ui(Sub() Forms.Main.TabControl1.SelectedIndex = 0)
+    End Sub
+
+    <Fact>
+    Public Sub UnitsAndOptionsReShowTheGridAndGraphs()
+        Ui(Sub()
+               Forms.Main.tsbOpenGridView.PerformClick()
+               Forms.Main.ToolStripMenuItem2.PerformClick()
+           End Sub)
+        Dim high = Function() Ui(Function() CDbl(Call_(Forms.Main._graphView(1), "orighighvalue")))
+        Dim metric As Double = high()
+        Ui(Sub() Forms.Main.INCHToolStripMenuItem.PerformClick())
+        Assert.Equal("Units(IMPERIAL)", Ui(Function() Forms.Main.tsddbUnits.Text))
+        Assert.Equal("46.752", Cell(5, "Altitude(ft)"))
+        Assert.NotEqual(metric, high())
+        Ui(Sub() Forms.Main.UseAlternateGroundSpeedUnitToolStripMenuItem.PerformClick())
+        Assert.Equal("GroundSpeed(ft/s)", Ui(Function() Forms.GridView.gView.Columns(9).HeaderText))
+        Ui(Sub()
+               Forms.Main.UseAlternateGroundSpeedUnitToolStripMenuItem.PerformClick()
+               Forms.Main.METRICToolStripMenuItem.PerformClick()
+           End Sub)
+        Assert.Equal(metric, high())
+        Assert.Equal("14.25", Cell(5, "Altitude(m)"))
+    End Sub
+
+    <Fact>
+    Public Sub GoogleEarthAndHelpLinksHandTheirTargetToProcessStart()
+        ' Mono finds no desktop opener to hand an address to: a link does nothing. It runs an
+        ' existing file itself, so the KML gives the program's error message.
+        Ui(Sub()
+               For Each item In {Forms.Main.IxdaNiaWikipageToolStripMenuItem, Forms.Main.ErrorcodesToolStripMenuItem, Forms.Main.FCFlagsToolStripMenuItem,
+                                 Forms.Main.NCFlagsToolStripMenuItem, Forms.Main.MapToolToolStripMenuItem, Forms.Main.GPXTagsToolStripMenuItem}
+                   item.PerformClick()
+               Next
+           End Sub)
+        Assert.Empty(Messages)
+        Assert.True(Ui(Function() Forms.Main.tsbGoogleEarth.Enabled))
+        Ui(Sub() Forms.Main.tsbGoogleEarth.PerformClick())
+        Assert.Equal({"An error occured:" & vbCrLf & "Access denied"}, Messages)
+        Messages.Clear()
+    End Sub
+
+    <Fact>
+    Public Sub AboutOpensTheAboutDialog()
+        Ui(Sub() Forms.Main.AboutToolStripMenuItem.PerformClick())
+        Assert.True(Ui(Function() Forms.AboutDialog.Visible))
+        Assert.Equal(Ui(Function() Forms.Main.Text), Ui(Function() Forms.AboutDialog.Text))
+        Ui(Sub() Forms.AboutDialog.Close())
+    End Sub
+End Class
