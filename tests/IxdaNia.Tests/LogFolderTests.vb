@@ -102,6 +102,9 @@ Public Class LogFolderTreeTests
                Assert.Equal("4 dirs / 5 logs", Forms.Main.lblLogsStat.Text)
                Assert.True(Forms.Main.pbReload.Visible)
                Assert.EndsWith(") " & Root, Forms.Main.tsddbConfig.Text)
+               ' A click on the counter selects the last log listed: here the empty folder's entry.
+               Call_(Forms.Main.lblLogsStat, "OnClick", EventArgs.Empty)
+               Assert.Same(tv.Nodes(3).Nodes(1).Nodes(0).Nodes(0), tv.SelectedNode)
            End Sub)
     End Sub
 

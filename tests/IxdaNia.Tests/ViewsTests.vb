@@ -16,7 +16,10 @@ Module ViewHelpers
         Call_(strip, "OnItemClicked", New ToolStripItemClickedEventArgs(strip.Items(i)))
     End Sub
 
-    ''' <summary>Selects the grid's rows first to last with the mouse (none for last -1).</summary>
+    ''' <summary>
+    ''' Selects the grid's rows first to last with the mouse (none for last -1) and lets the views
+    ''' redraw for it.
+    ''' </summary>
     Public Sub SelectRows(first As Integer, last As Integer)
         Ui(Sub()
                Dim g As DataGridView = Forms.GridView.gView
@@ -26,6 +29,7 @@ Module ViewHelpers
                Next
                Mouse(g, "Up", 50, 50)
            End Sub)
+        Pause()
     End Sub
 
     ''' <summary>Lets the program's timers run out, e.g. the 200 ms redraw after a selection.</summary>
@@ -172,14 +176,12 @@ Public Class GridViewTests
            End Sub)
         Dim whole As String = Summary()
         SelectRows(10, 20)
-        Pause()
         Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(gv, "firstSeg")), CLng(Call_(gv, "lastSeg"))}))
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(Forms.GraphViewFlags, "firstSeg")), CLng(Call_(Forms.GraphViewFlags, "lastSeg"))}))
         Assert.StartsWith("Flight date: " & New Date(2014, 6, 19, 13, 47, 12, DateTimeKind.Utc).ToLocalTime & " [Track 11-21]" & vbLf & "Flight time: ", Summary())
 
         SelectRows(3, 3)
-        Pause()
         Assert.Equal(39L, Ui(Function() CLng(Call_(gv, "lastSeg"))))
         Assert.Equal(whole, Summary())
     End Sub
@@ -369,10 +371,8 @@ Public Class GraphViewTests
         Assert.Equal({360, 0}, State(gv).Take(2))
         Choose(1, "Voltage")
         SelectRows(10, 20)
-        Pause()
         Assert.Equal({16.3, 15.9}, State(gv).Take(2))
         SelectRows(0, -1)
-        Pause()
     End Sub
 End Class
 
