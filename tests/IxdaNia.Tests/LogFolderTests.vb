@@ -121,6 +121,15 @@ Public Class LogFolderTreeTests
         Ui(Sub() Call_(Forms.Main.pbReload, "OnClick", EventArgs.Empty))
         Assert.Equal("4 dirs / 5 logs", Ui(Function() Forms.Main.lblLogsStat.Text))
         Assert.Equal("Reload/Select...,All,2022,2023", Ui(Function() Texts(Forms.Main.TVLog.Nodes)))
+
+        ' A folder that is gone: the program asks to retry (answered Cancel) and empties the tree.
+        Messages.Clear()
+        Ui(Sub()
+               Forms.Main.FBDlog.SelectedPath = Path.Combine(Root, "gone")
+               Forms.Main.ReloadDirectoryToolStripMenuItem.PerformClick()
+           End Sub)
+        Assert.Equal({"Can not access or find directory:" & vbCrLf & Path.Combine(Root, "gone")}, Messages)
+        Assert.Equal("Reload/Select...", Ui(Function() Texts(Forms.Main.TVLog.Nodes)))
     End Sub
 
     <Fact>
@@ -193,7 +202,14 @@ Public Class LogFolderOverviewTests
         Assert.StartsWith("Log directories: " & vbLf & Root & "\*" & vbLf & vbLf & "Filename;Date;Takeoff time;Landing time;Flight time;Takeoff Lon;Takeoff Lat;Takeoff Alt(m);File size" & vbLf & "GPS_0004.GPX;", all)
         Assert.Contains("Total Flight Time: 225 secs / 3.45 min / 00:03:45 (6 files)", all)
 
+        ' Imperial units give the take-off altitude in feet.
+        Ui(Sub() Forms.Main.INCHToolStripMenuItem.PerformClick())
+        Dim feet As String = Show(Function(n) n(3).Nodes(0).Nodes(1), True, True)
+        Ui(Sub() Forms.Main.METRICToolStripMenuItem.PerformClick())
+        Assert.Contains(";Takeoff Alt(ft);File size" & vbLf & "GPS_0003.GPX;", feet)
+        Assert.Contains(";00:01:00;+11.5000000;+48.1000000;1679.785;", feet)
+
         ' Without Calculate flight times a month, year or All shows nothing new.
-        Assert.Equal(all, Show(Function(n) n(3).Nodes(1), False))
+        Assert.Equal(feet, Show(Function(n) n(3).Nodes(1), False))
     End Sub
 End Class
