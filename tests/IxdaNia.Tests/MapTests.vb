@@ -3,18 +3,13 @@
 ''' screen point and the path pixel of a track point, and a custom map image with its world file.
 ''' </summary>
 Module MapHelpers
-    ''' <summary>Opens flight.GPX from the log tree as a user selects it (inside Ui).</summary>
-    Public Sub OpenFlight()
-        Forms.Main.TVLog.SelectedNode = Node("flight.GPX")
-    End Sub
-
     ''' <summary>
     ''' The flight in the map opened by the toolbar button: the whole track (no GridView range), no
     ''' map background.
     ''' </summary>
     Public Sub ShowFlightMap()
+        OpenFlight()
         Ui(Sub()
-               OpenFlight()
                Forms.GridView.firstselected = 0
                Forms.GridView.lastselected = 0
                Forms.Main.tsbOpenCourse.PerformClick()
@@ -70,7 +65,7 @@ Public Class MapTests
     Public Sub ToggleMapDrawsTheTrackAndTheIconFollowsTheCurrentPoint()
         ' Closing only hides the window, so Toggle Map shows it again.
         Ui(Sub() Forms.Map.Close())
-        Ui(Sub() OpenFlight())
+        OpenFlight()
         Ui(Sub() Call_(Forms.Player, "btnFirst_Click", Nothing, Nothing))
         Ui(Sub() Forms.Main.ShowMapToolStripMenuItem.PerformClick())
         Assert.True(Ui(Function() Forms.Map.Visible And Forms.Map.pbCopterPos.Visible))
