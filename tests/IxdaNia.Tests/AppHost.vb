@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Threading
-
 ''' <summary>
 ''' Starts the program through its own entry point on a thread of its own, as a user starts it,
 ''' and runs test code on that thread, where the program's default form instances live. Message
@@ -12,7 +9,7 @@ Public Module AppHost
     Public ReadOnly Messages As New List(Of String)
     Public Answer As DialogResult = DialogResult.Cancel
     Private uiThread As Thread
-    Private watcher As Timer
+    Private watcher As Threading.Timer
 
     Public ReadOnly Property Dir As String
         Get
@@ -43,7 +40,7 @@ Public Module AppHost
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.IsBackground = True
         uiThread.Start()
-        If watcher Is Nothing Then watcher = New Timer(AddressOf AnswerDialogs, Nothing, 100, 100)
+        If watcher Is Nothing Then watcher = New Threading.Timer(AddressOf AnswerDialogs, Nothing, 100, 100)
         Dim until As Date = Now.AddSeconds(60)
         Do
             Thread.Sleep(100)

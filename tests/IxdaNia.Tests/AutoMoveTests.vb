@@ -27,7 +27,7 @@ Public Class AutoMoveTests
     Private Shared Function Insert(card As String, yes As Boolean) As String
         Dim text As String = Nothing
         Ui(Sub()
-               Dim t As New Timer With {.Interval = 100}
+               Dim t As New Windows.Forms.Timer With {.Interval = 100}
                AddHandler t.Tick, Sub()
                                       If Not Forms.AutoMoveLogs.Visible Then Exit Sub
                                       t.Stop()

@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>The Player window stepping through the log, the open views following it.</summary>
 Public Class PlayerTests
     Public Sub New()

@@ -1,6 +1,3 @@
-Imports System.Threading
-Imports Xunit.Runners
-
 ''' <summary>
 ''' Runs this assembly's xunit tests and ends with the line "N passed, N failed". The program
 ''' under test starts once per process, so each test class runs in a child process of its own

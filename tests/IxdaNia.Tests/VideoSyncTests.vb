@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>
 ''' Helpers of the video and player tests: the sample log loaded through Program > Load GPX
 ''' file(s), a short video made with ffmpeg, the video opened through VirtualOSD's own dialog.
