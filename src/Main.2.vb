@@ -333,6 +333,8 @@ Partial Public Class Main
         End Select
 
 
+        ' LoadConfig shows About on a first run only without a file on the command line.
+        If Environment.GetCommandLineArgs.Length > 1 Then cmdline = Environment.GetCommandLineArgs(1)
         LoadConfig(CurrentSetting, "")
         LoadConfigPaths()
 

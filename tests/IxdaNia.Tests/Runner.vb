@@ -2,7 +2,7 @@
 ''' Runs this assembly's xunit tests and ends with the line "N passed, N failed". The program
 ''' under test starts once per process, so each test class runs in a child process of its own
 ''' (TESTS names the class). The program opens its first command-line argument as a log, so
-''' the children are started with none.
+''' the children are started with none unless the class names one in its field CommandLine.
 ''' </summary>
 Public Module Runner
     Public Function Main() As Integer
@@ -12,6 +12,9 @@ Public Module Runner
             Dim self As String = GetType(Runner).Assembly.Location
             For Each c In GetType(Runner).Assembly.GetTypes().Where(Function(t) t.GetMethods().Any(Function(m) m.GetCustomAttributes(GetType(FactAttribute), True).Any())).OrderBy(Function(t) t.Name)
                 Dim psi As New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, """" & self & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+                ' A class may name a command line for the program it starts.
+                Dim commandLine = c.GetField("CommandLine")
+                If commandLine IsNot Nothing Then psi.Arguments &= " """ & CStr(commandLine.GetValue(Nothing)) & """"
                 psi.EnvironmentVariables("TESTS") = c.FullName
                 ' A home of its own keeps the program's registry (its last config slot) apart.
                 psi.EnvironmentVariables("HOME") = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ixdania-home-" & Guid.NewGuid.ToString("N"))).FullName

@@ -45,3 +45,21 @@ Public Class ConfigTests
         Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
     End Sub
 End Class
+
+Public Class CommandLineTests
+    Public Shared ReadOnly CommandLine As String = Path.Combine(AppHost.Dir, "Data", "flight.GPX")
+
+    <Fact>
+    Public Sub FileOnTheCommandLineIsOpenedAtStartInsteadOfAbout()
+        AppHost.Start()
+        Assert.Equal(CommandLine, Ui(Function() Forms.Main.CurrentGPXFile))
+        Assert.StartsWith("Flight date:", Ui(Function() Forms.Main.txtStats.Text))
+        ' The status bar names the file once its reset timer has run.
+        Dim until As Date = Now.AddSeconds(10)
+        Do While Ui(Function() Forms.Main.tslblStatus.Text).StartsWith("Loading") AndAlso Now < until
+            Thread.Sleep(100)
+        Loop
+        Assert.Equal("(External file) " & CommandLine, Ui(Function() Forms.Main.tslblStatus.Text))
+        Assert.False(Ui(Function() Forms.AboutDialog.Visible))
+    End Sub
+End Class
