@@ -36,6 +36,10 @@ Partial Public Class Main
             ProblemAt(0) = ""
             motorcount = 0
             HasLaser = False
+            ' A grid range belongs to the log it was selected in.
+            GridView.firstselected = 0
+            GridView.lastselected = 0
+            GridView.multiSelected = False
         Else
             ' The header of the appended file replaces the one before.
             MKGPX.metatata = New _METADATA

@@ -185,6 +185,17 @@ Public Class GridViewTests
         Assert.Equal(39L, Ui(Function() CLng(Call_(gv, "lastSeg"))))
         Assert.Equal(whole, Summary())
     End Sub
+
+    <Fact>
+    Public Sub ARangeIsDroppedWhenAShorterLogIsOpened()
+        SelectRows(30, 35)
+        Ui(Sub()
+               Forms.GridView.Close()
+               Forms.Main.TVLog.SelectedNode = Node("cutoff.GPX")
+           End Sub)
+        Assert.Equal({0L, 0L}, Ui(Function() {Forms.GridView.firstselected, Forms.GridView.lastselected}))
+        Assert.DoesNotContain("[Track", Summary())
+    End Sub
 End Class
 
 ''' <summary>GraphViews 1-10 and the Status Flags Graph: series, zoom, pan, fit, reset, hover and clicks.</summary>
