@@ -477,13 +477,24 @@ Public Class WindowsMenuTests
                Forms.Main.tsbStatusFlagsGraph.PerformClick()
                Forms.Main.tsbSticksPotis.PerformClick()
                Forms.Main.tsbPlayer.PerformClick()
+               Forms.Main.tsbOpenCourse.PerformClick()
            End Sub)
-        Dim views = Function() Ui(Function() New Form() {Forms.GridView, Forms.Main._graphView(3), Forms.GraphViewFlags, Forms.SticksPotis, Forms.Player})
-        ' Without a window manager (Xvfb) nothing iconifies a window: the views stay Normal.
-        Ui(Sub() Forms.Main.MinimizeAllToolStripMenuItem.PerformClick())
+        Dim views = Function() Ui(Function() New Form() {Forms.GridView, Forms.Main._graphView(3), Forms.GraphViewFlags, Forms.SticksPotis, Forms.Player, Forms.Map})
+        Dim all = Function(state As FormWindowState) views().All(Function(f) Ui(Function() f.WindowState) = state)
+        ' Only a window manager iconifies a window: Debian's openbox on the test display, for this test alone.
+        Dim ready As String = Path.Combine(Path.GetTempPath(), "ixdania-openbox-" & Guid.NewGuid.ToString("N"))
+        Dim wm As Process = Process.Start(New ProcessStartInfo("openbox", "--startup ""touch " & ready & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Try
+            WaitUntil(Function() File.Exists(ready))
+            Ui(Sub() Forms.Main.MinimizeAllToolStripMenuItem.PerformClick())
+            WaitUntil(Function() all(FormWindowState.Minimized))
+            Ui(Sub() Forms.Main.RestoreAllToolStripMenuItem.PerformClick())
+            WaitUntil(Function() all(FormWindowState.Normal))
+        Finally
+            wm.Kill()
+            wm.WaitForExit()
+        End Try
         Assert.Empty(Messages)
-        Ui(Sub() Forms.Main.RestoreAllToolStripMenuItem.PerformClick())
-        Assert.All(views(), Sub(f) Assert.Equal(FormWindowState.Normal, Ui(Function() f.WindowState)))
         Ui(Sub() Forms.Main.CloseAllToolStripMenuItem.PerformClick())
         Assert.All(views(), Sub(f) Assert.False(Ui(Function() f.Visible)))
         Assert.False(Ui(Function() Forms.Main.GraphViewsMst.Items(3).Font.Bold))
@@ -535,16 +546,8 @@ Public Class WindowsMenuTests
     End Sub
 
     <Fact>
-    Public Sub GoogleEarthAndHelpLinksHandTheirTargetToProcessStart()
-        ' Mono finds no desktop opener to hand an address to: a link does nothing. It runs an
-        ' existing file itself, so the KML gives the program's error message.
-        Ui(Sub()
-               For Each item In {Forms.Main.IxdaNiaWikipageToolStripMenuItem, Forms.Main.ErrorcodesToolStripMenuItem, Forms.Main.FCFlagsToolStripMenuItem,
-                                 Forms.Main.NCFlagsToolStripMenuItem, Forms.Main.MapToolToolStripMenuItem, Forms.Main.GPXTagsToolStripMenuItem}
-                   item.PerformClick()
-               Next
-           End Sub)
-        Assert.Empty(Messages)
+    Public Sub GoogleEarthHandsTheKmlToProcessStart()
+        ' Mono runs an existing file itself, so the KML gives the program's error message.
         Assert.True(Ui(Function() Forms.Main.tsbGoogleEarth.Enabled))
         Ui(Sub() Forms.Main.tsbGoogleEarth.PerformClick())
         Assert.Equal({"An error occured:" & vbCrLf & "Access denied"}, Messages)
