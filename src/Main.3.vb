@@ -286,9 +286,10 @@ Partial Public Class Main
                     ' producing blank lines.
                     Dim strContents As String() = line.Split(Environment.NewLine.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                     Dim i As Long = 0
-                    ' Only the first 121 non-empty lines are scanned. The scan stops at the first
-                    ' <ele_raw>, so lat/lon come from the last <trkpt> line before it.
-                    For i = 0 To 120
+                    ' Only the first 121 non-empty lines (or fewer in a shorter file) are scanned.
+                    ' The scan stops at the first <ele_raw>, so lat/lon come from the last <trkpt>
+                    ' line before it.
+                    For i = 0 To Math.Min(120, strContents.Length - 1)
                         If strContents(i).StartsWith("<trkpt") Then
                             'Lat
                             takeofflat = gStrHeaderx("lat=", " lon=", strContents(i))
@@ -319,7 +320,7 @@ Partial Public Class Main
                     ' Once the stream is at its end, line keeps its last value, so at most 101
                     ' lines are checked for the start time.
                     For i = 0 To 100
-                        If fs.Position < fs.Length Then line = fr.ReadLine
+                        If Not fr.EndOfStream Then line = fr.ReadLine
                         If line.StartsWith("<time>") Then
                             gpxstarttime = line.Replace("<time>", "").Replace("</time>", "")
                             Exit For
@@ -334,8 +335,8 @@ Partial Public Class Main
 
             End Try
             ' Without flight-time calculation gpxendtime stays unset, so this value is only
-            ' displayed when that option is on.
-            Dim logtime As Long = DateDiff(DateInterval.Second, gpxstarttime, gpxendtime)
+            ' displayed when that option is on. A file without a start time adds nothing.
+            Dim logtime As Long = If(gpxstarttime = Nothing, 0, DateDiff(DateInterval.Second, gpxstarttime, gpxendtime))
             l_total += logtime
             If tsmCalculateFlightTimes.Checked = True Then
                 ' An unset DateTime equals DateTime.MinValue, which marks a file with no <time>

@@ -92,8 +92,8 @@ Partial Public Class Main
                     TakeOffLongi = "N/A"
                     TakeOffLatti = "N/A"
                     TakeOffAltit = "N/A"
-                    ' Both dates start at MinValue, so a log with no <time> gets a duration of 0
-                    ' and adds nothing to the total.
+                    ' Both dates start at MinValue, so a log with no <time> before its first
+                    ' <ele_raw> gets a duration of 0 and adds nothing to the total.
                     TakeoffDate = Date.MinValue
                     TouchdownDate = Date.MinValue
 
@@ -111,10 +111,10 @@ Partial Public Class Main
                         ' no leading blanks.
                         Dim lines() As String = LogReader.ReadToEnd().Split(Environment.NewLine.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
 
-                        ' Only the first 121 lines are scanned, and the loop stops at the first
-                        ' <ele_raw>. The position and time kept are the last ones seen before it.
-                        ' A shorter file throws here; the catch keeps what was found so far.
-                        For fff = 0 To 120
+                        ' Only the first 121 lines (all of a shorter file) are scanned, and the loop
+                        ' stops at the first <ele_raw>. The position and time kept are the last
+                        ' ones seen before it.
+                        For fff = 0 To Math.Min(120, lines.Length - 1)
                             If lines(fff).StartsWith("<trkpt") Then
                                 TakeOffLatti = gStrHeaderx("lat=", " lon=", lines(fff))
                                 TakeOffLongi = gStrHeaderx("lon=", ">", lines(fff))
@@ -159,8 +159,9 @@ Partial Public Class Main
 
                     End Try
 
-                    ' For example, 10:00:00 to 10:12:30 gives 750 secs.
-                    totaltimesecs = DateDiff(DateInterval.Second, TakeoffDate, TouchdownDate)
+                    ' For example, 10:00:00 to 10:12:30 gives 750 secs. Without a takeoff time the
+                    ' log adds nothing.
+                    totaltimesecs = If(TakeoffDate = Date.MinValue, 0, DateDiff(DateInterval.Second, TakeoffDate, TouchdownDate))
                     TotalFlightTimeInSecs = TotalFlightTimeInSecs + totaltimesecs
 
                     If TakeoffDate = Date.MinValue Then

@@ -233,12 +233,12 @@ Partial Public Class Main
     End Function
 
     Private Function IsDateDir(ByVal dirname As String) As Boolean
-        ' Only the last path segment is checked. Names of exactly 8 characters, or names
+        ' Only the last path segment is checked. Names of exactly 8 characters, or longer names
         ' containing "_", have their first 8 characters read as yyyyMMdd. For example,
         ' "20230415_1" becomes "2023-04-15".
         dirname = IO.Path.GetFileName(dirname)
         If dirname.Length <> 8 Then
-            If dirname.Contains("_") = False Then Return False
+            If dirname.Contains("_") = False Or dirname.Length < 8 Then Return False
         End If
 
         dirname = dirname.Substring(0, 4) & "-" & dirname.Substring(4, 2) & "-" & dirname.Substring(6, 2)

@@ -143,6 +143,7 @@ Public Class LogFolderTreeTests
         Assert.False(isDateDir("notadate"))
         Assert.False(isDateDir("2023041"))
         Assert.False(isDateDir("202304150"))
+        Assert.False(isDateDir("2023_4"))
     End Sub
 End Class
 
@@ -211,5 +212,21 @@ Public Class LogFolderOverviewTests
 
         ' Without Calculate flight times a month, year or All shows nothing new.
         Assert.Equal(feet, Show(Function(n) n(3).Nodes(1), False))
+    End Sub
+
+    <Fact>
+    Public Sub ShortLogsAndLogsWithTheHeightBeforeTheTimeGetNoForeignFlightTime()
+        ' A log of four lines, and one whose first point has its height before its time.
+        Dim dir As String = Path.Combine(Root, "20230502", "GPX")
+        File.WriteAllText(Path.Combine(dir, "GPS_0007.GPX"), "<gpx creator=""NC"">" & vbLf & "<time>2023-05-02T10:00:00Z</time>" & vbLf & "<time>2023-05-02T10:00:20Z</time>" & vbLf & "</gpx>" & vbLf)
+        File.WriteAllText(Path.Combine(dir, "GPS_0008.GPX"), Log(New Date(2023, 5, 2, 11, 0, 0), 40).Replace("<ele>500.0</ele>", "<ele_raw>500</ele_raw>"))
+        Dim start = Function(s As Integer) CStr(New Date(2023, 5, 2, 10, 0, s, DateTimeKind.Utc).ToLocalTime)
+        Dim day = Function(n As TreeNodeCollection) n(3).Nodes(1).Nodes(0)
+        Assert.Contains("GPS_0007.GPX - " & start(0) & " / ", Show(day, False))
+        Dim stats As String = Show(day)
+        Assert.Contains("GPS_0007.GPX - " & start(20) & " (0 secs, 00:00:00) ", stats)
+        Assert.Contains("GPS_0008.GPX - No GPS Time found!", stats)
+        Assert.Contains("Total Flight Time: 0 secs / 0.0 min / 00:00:00 (2 files)", stats)
+        Assert.Contains("Total Flight Time: 0 secs / 0.0 min / 00:00:00 (2 files)" & vbLf & "2 problems found!", Show(Function(n) n(3).Nodes(1)))
     End Sub
 End Class
