@@ -514,9 +514,9 @@ SetDir:
                 sr = New StreamReader(fs)
                 While Not sr.EndOfStream
                     Dim tmpstring As String = sr.ReadLine
-                    ' The key is the text before the last "=". A line without "=" throws here,
-                    ' which ends the reading of all remaining slots.
-                    Dim Key As String = tmpstring.Substring(0, tmpstring.LastIndexOf("="))
+                    ' The key is the text before the last "=", and "" for a blank line. Any other
+                    ' line without "=" throws here, which ends the reading of all remaining slots.
+                    Dim Key As String = If(tmpstring = "", "", tmpstring.Substring(0, tmpstring.LastIndexOf("=")))
                     If Key = "LogsDirectory" Then
                         ConfigPaths(z - 1) = tmpstring.Replace("LogsDirectory=", "")
                         fs.Close()
@@ -524,6 +524,7 @@ SetDir:
                         Exit While
                     End If
                 End While
+                sr.Close()
             Next
         Catch ex As Exception
         End Try

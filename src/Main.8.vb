@@ -66,10 +66,10 @@ Partial Public Class Main
                         ' Each line is written into slot 0 of whatever array tmpstr currently
                         ' holds. Earlier splits always leave at least one element.
                         tmpstr(0) = SRinf.ReadLine
-                        ' The key is everything before the last "=". A line without "=" throws and
-                        ' lands in the retry dialog. A value that itself contains "=" shifts the
-                        ' key, and the line is then ignored.
-                        Select Case tmpstr(0).Substring(0, tmpstr(0).LastIndexOf("="))
+                        ' The key is everything before the last "=", and "" for a blank line. Any
+                        ' other line without "=" throws and lands in the retry dialog. A value that
+                        ' itself contains "=" shifts the key, and the line is then ignored.
+                        Select Case If(tmpstr(0) = "", "", tmpstr(0).Substring(0, tmpstr(0).LastIndexOf("=")))
                             Case "LogsDirectory"
                                 FBDlog.SelectedPath = tmpstr(0).Replace("LogsDirectory=", "")
                                 ' The log folder is remembered per settings slot.
@@ -78,7 +78,7 @@ Partial Public Class Main
                             Case "GridViewValues"                         '-> GridViewValues=1,3,5,11,13,15 | If the order of the values in DataValueNames() is changed. You need to adjust the GridView values inside the config file. 
                                 GridViewValues.lwAvail.Clear()
                                 GridViewValues.lwSel.Clear()
-                                SingleValues = tmpstr(0).Replace("GridViewValues=", "").Split(CChar(","))
+                                SingleValues = tmpstr(0).Replace("GridViewValues=", "").Split(New Char() {CChar(",")}, StringSplitOptions.RemoveEmptyEntries)
                                 For i = 0 To SingleValues.Length - 1
                                     ' Entries are indexes into DataValueNames. A non-numeric or
                                     ' out-of-range entry throws.
@@ -138,7 +138,7 @@ Partial Public Class Main
                             Case "MKCourseCustomMapFile"
                                 Dim chkstring As String = tmpstr(0).Replace("MKCourseCustomMapFile=", "")
                                 If chkstring <> "" AndAlso File.Exists(chkstring) Then
-                                    Map.OpenFileDialog2.InitialDirectory = Path.GetFullPath(tmpstr(0).Replace("MKCourseCustomMapFile=", ""))
+                                    Map.OpenFileDialog2.InitialDirectory = Path.GetDirectoryName(Path.GetFullPath(tmpstr(0).Replace("MKCourseCustomMapFile=", "")))
                                     Map.OpenFileDialog2.FileName = tmpstr(0).Replace("MKCourseCustomMapFile=", "")
                                 End If
                             Case "MKCourseRecentMapFile"

@@ -24,13 +24,12 @@ Partial Public Class Main
             reader.WriteLine("LogsDirectory=" & FBDlog.SelectedPath)
             reader.Write("GridViewValues=")
             Dim cmds As String = ""
-            ' The selected list must hold at least one item: with none, cmds stays empty, the
-            ' Substring below gets length -1 and throws, and the save ends in the Catch.
+            ' With no selected item the key is written with an empty list.
             For i As Integer = 0 To GridViewValues.lwSel.Items.Count - 1
                 cmds &= GridViewValues.lwSel.Items(i).Name & ","
             Next
             ' Drops the trailing comma left by the loop.
-            reader.WriteLine(cmds.Substring(0, cmds.Length - 1))
+            reader.WriteLine(cmds.TrimEnd(CChar(",")))
             reader.WriteLine("MKToolWindowX/Y/W/H=" & MKToolPos.X & "," & MKToolPos.Y & "," & MKToolSiz.Width & "," & MKToolSiz.Height)
             reader.WriteLine("MKToolWindowSplitDist=" & SplitContainer1.SplitterDistance)
             ' CInt of a Boolean is -1 for True, so the stored flag is 0 for visible and 1 for
@@ -197,15 +196,19 @@ Partial Public Class Main
         End If
     End Sub
 
+    ' The two fonts of the open-graphs indicator, shared by all its menu items.
+    Private ReadOnly OpenGraphFont As New Font("Tahoma", 8.25, FontStyle.Bold)
+    Private ReadOnly ClosedGraphFont As New Font("Tahoma", 8.25, FontStyle.Regular)
+
     Public Sub UpdateOpenGraphsIndicator()
         ' Graph view i corresponds to menu item i in both menus; bold marks an open view.
         For i As Integer = 0 To _graphView.Length - 1
             If _graphView(i).Visible = True Then
-                GraphViewsMst.Items(i).Font = New Font("Tahoma", 8.25, FontStyle.Bold)
-                OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Font = New Font("Tahoma", 8.25, FontStyle.Bold)
+                GraphViewsMst.Items(i).Font = OpenGraphFont
+                OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Font = OpenGraphFont
             Else
-                GraphViewsMst.Items(i).Font = New Font("Tahoma", 8.25, FontStyle.Regular)
-                OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Font = New Font("Tahoma", 8.25, FontStyle.Regular)
+                GraphViewsMst.Items(i).Font = ClosedGraphFont
+                OpenNewGraphViewToolStripMenuItem.DropDownItems(i).Font = ClosedGraphFont
             End If
         Next
     End Sub

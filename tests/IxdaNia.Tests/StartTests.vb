@@ -11,7 +11,9 @@ End Class
 Public Class StartWithIniTests
     <Fact>
     Public Sub StartAppliesTheIniAndCloseWritesItBack()
-        AppHost.Start("LogsDirectory=" & vbCrLf & "MKToolWindowX/Y/W/H=40,30,900,700" & vbCrLf & "MKToolWindowSplitDist=222" & vbCrLf)
+        ' A blank line, as hand editing leaves it, is passed over.
+        AppHost.Start("LogsDirectory=" & vbCrLf & vbCrLf & "MKToolWindowX/Y/W/H=40,30,900,700" & vbCrLf & "MKToolWindowSplitDist=222" & vbCrLf)
+        Assert.DoesNotContain("IxdaNia.ini could not be opened properly!", Messages)
         Assert.False(Ui(Function() Forms.AboutDialog.Visible))
         Assert.Equal(New Size(900, 700), Ui(Function() Forms.Main.Size))
         Assert.Contains(Messages, Function(m) m.StartsWith("Can not access or find directory"))
@@ -29,10 +31,15 @@ Public Class ConfigTests
         AppHost.Start(Ini)
         Ui(Sub()
                Forms.Main.Size = New Size(800, 600)
+               ' No grid column chosen.
+               Forms.GridViewValues.lwSel.Items.Clear()
                Forms.Main.tsbmConfig2.PerformClick()
            End Sub)
         ' Leaving slot 1 saves it; slot 2 has no file yet, so it starts from IxdaNia.ini.
         Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
+        Assert.Contains("GridViewValues=" & Environment.NewLine, File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
+        Assert.DoesNotContain(Messages, Function(m) m.StartsWith("Error writing") OrElse m.EndsWith("opened properly!"))
+        Assert.Equal(0, Ui(Function() Forms.GridViewValues.lwSel.Items.Count))
         Assert.StartsWith("(2) ", Ui(Function() Forms.Main.tsddbConfig.Text))
         Ui(Sub()
                Forms.Main.Size = New Size(700, 500)
