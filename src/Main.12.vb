@@ -216,7 +216,8 @@ Partial Public Class Main
                                 For ActualTrack = ActualTrackIndex To LastGoodGPSIndex
 
                                     ' calculate flight and target distance for the current GPS log
-                                    If IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).lat)) And IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).lon)) Then
+                                    ' A point without a GPS fix has lat and lon 0.
+                                    If ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).lat) <> 0 Or ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).lon) <> 0 Then
                                         Dim dy As Double
                                         Dim dx As Double
                                         Dim dz As Double
@@ -356,9 +357,9 @@ Partial Public Class Main
 
                                     ' "000" and "" mean no error. Any other code is converted to
                                     ' an integer and used as an index into ErrorCodesNavi, so
-                                    ' "007" counts at index 7. A code beyond the array ends this
-                                    ' log through the Catch below.
-                                    If Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode = "000" And Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode = "" Then ErrorCodesNavi(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode) += 1
+                                    ' "007" counts at index 7. A code beyond the array is not
+                                    ' counted.
+                                    If Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode = "000" And Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode = "" AndAlso CInt(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode) < ErrorCodesNavi.Length Then ErrorCodesNavi(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ErrorCode) += 1
 
                                     'Get the Motor values
                                     'Current
@@ -437,7 +438,7 @@ Partial Public Class Main
         AvgWatt = AvgWatt \ (FlightTime + 1)
         AvgMagnet = AvgMagnet \ (FlightTime + 1)
         AvgMagnetInc = AvgMagnetInc \ (FlightTime + 1)
-        AvgElevationRaw = AvgElevationRaw \ (FlightTime + 1)
+        AvgElevationRaw = AvgElevationRaw / (FlightTime + 1)
 
         For MotorI As Integer = 0 To motorcount - 1
             AvgMotorCurr(MotorI) = AvgMotorCurr(MotorI) / (FlightTime + 1)
@@ -473,7 +474,7 @@ Partial Public Class Main
                 txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
                 txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (FlightTime + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
-                txtStats.Text &= "Max target dist.: " & MaxTargetDist / 10 & " m" & vbNewLine
+                txtStats.Text &= "Max target dist.: " & MaxTargetDist / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2

@@ -80,6 +80,7 @@ Partial Public Class Main
         Dim StartDateComp As New DateTime
         Dim EndDateComp As New DateTime
         Dim GPSElevationRAWMIN, GPSElevationRAWMax, GPSElevationRAWAvg As Double
+        Dim GPSElevationRAWCount As Long
         Dim BatDurationAccumulated As Long
         Dim CapacityAccumulated As Long
         Dim FC_I2C_ErrorCounter_Accu As Long
@@ -212,7 +213,7 @@ Partial Public Class Main
                 Try
                     For i = l To l2
                         'check for 0-GPS coordinate
-                        If IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) And IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(i).lon)) Then
+                        If ToDouble(MKGPX.trk.trkseg.trkpt(i).lat) <> 0 Or ToDouble(MKGPX.trk.trkseg.trkpt(i).lon) <> 0 Then
                             'set first good gps
                             If firstGoodGPS = -1 Then firstGoodGPS = i
                             'distance
@@ -307,12 +308,13 @@ Partial Public Class Main
                             If MKGPX.trk.trkseg.trkpt(i).ext.ele_raw < GPSElevationRAWMIN Then GPSElevationRAWMIN = MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
                             If MKGPX.trk.trkseg.trkpt(i).ext.ele_raw > GPSElevationRAWMax Then GPSElevationRAWMax = MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
                             GPSElevationRAWAvg += MKGPX.trk.trkseg.trkpt(i).ext.ele_raw
+                            GPSElevationRAWCount += 1
                         End If
                         'errorcodes
-                        If MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "000" And MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "" Then
+                        If MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "000" And MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode <> "" AndAlso CInt(MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode) < errorCodes.Length Then
                             ' ErrorCode is used directly as an index into errorCodes, whose length
-                            ' comes from ErrorCodesNaviStrings. A code outside that range throws
-                            ' and ends this file through the Catch below.
+                            ' comes from ErrorCodesNaviStrings. A code without a text there is not
+                            ' counted.
                             errorCodes(MKGPX.trk.trkseg.trkpt(i).ext.ErrorCode) += 1
                         End If
                         For ff = 0 To motorcount - 1
@@ -394,7 +396,8 @@ nächste:
         wattAvg = wattAvg \ (totalcount + 1)
         MagnetAvg = MagnetAvg \ (totalcount + 1)
         MagnetInclinatioAvg = MagnetInclinatioAvg \ (totalcount + 1)
-        GPSElevationRAWAvg = GPSElevationRAWAvg \ (totalcount + 1)
+        ' Only the points with a raw GPS altitude were summed.
+        GPSElevationRAWAvg = GPSElevationRAWAvg / GPSElevationRAWCount
         For i = 0 To motorcount - 1
             motorCurrentAvg(i) = motorCurrentAvg(i) / (totalcount + 1)
             motorTempAvg(i) = motorTempAvg(i) / (totalcount + 1)
@@ -421,7 +424,7 @@ nächste:
                 txtStats.Text &= "Max target dist.: " & TargetDistMax & " cm" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
-            Case 1 ' metric * 10 
+            Case 1 ' metric
                 txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & GPSElevationRAWMIN & "  " & Math.Round(GPSElevationRAWAvg, 3) & "  " & GPSElevationRAWMax & " m" & vbNewLine
                 ' Baro counts * 5 / 100 gives metres. For example, 300 counts gives 15 m.
@@ -432,7 +435,7 @@ nächste:
                 txtStats.Text &= "Vertical speed  : " & VertSpeedMin / 100 & "  " & Math.Round(CDbl(VertSpeedAvg) / CDbl(totalcount + 1) / 100, 2) & "  " & VertSpeedMax / 100 & " m/s" & vbNewLine
                 ' cm/s * 3.6 / 100 gives km/h. For example, 1000 cm/s gives 36 km/h.
                 txtStats.Text &= "Max speed       : " & Math.Round(CDbl(MaxSpeed) * 3.6 / 100, 1) & " km/h" & vbNewLine
-                txtStats.Text &= "Max target dist.: " & TargetDistMax / 10 & " m" & vbNewLine
+                txtStats.Text &= "Max target dist.: " & TargetDistMax / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2  '= us

@@ -87,7 +87,8 @@ Partial Public Class Main
         EleRawMin = 99999999999.0
         LaserMeasurementMin = 99999999999.0
 
-        ' -1 means no point with numeric lat/lon has been seen yet; it is reset on every call.
+        ' -1 means no point with a GPS position (lat/lon not both 0) has been seen yet; it is reset
+        ' on every call.
         firstGoodGPS = -1
         ' Only the first motorcount entries get a starting minimum; the arrays have 12 slots.
         For k = 0 To motorcount - 1
@@ -107,9 +108,9 @@ Partial Public Class Main
 
         For TrackIndex = startSelected To endSelected
             'find the first valid track - avoid crach if first track is corrupt
-            'If the current track has a valid lat and a valid lon, then the track data is ok
-            If IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(TrackIndex).lat)) And IsNumeric(ToDouble(MKGPX.trk.trkseg.trkpt(TrackIndex).lon)) Then
-                ' The first point with numeric lat/lon becomes the origin for the
+            'If the current track has a lat or a lon other than 0 (a GPS fix), then the track data is ok
+            If ToDouble(MKGPX.trk.trkseg.trkpt(TrackIndex).lat) <> 0 Or ToDouble(MKGPX.trk.trkseg.trkpt(TrackIndex).lon) <> 0 Then
+                ' The first point with a GPS position becomes the origin for the
                 ' distance-to-start values.
                 If firstGoodGPS = -1 Then firstGoodGPS = TrackIndex
                 'calc distance to start in m
@@ -158,7 +159,7 @@ Partial Public Class Main
                 End If
             End If
             ' The values from here on are collected for every point in the range, including points
-            ' without valid lat/lon.
+            ' without a GPS position.
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ele > ElevationMax Then ElevationMax = MKGPX.trk.trkseg.trkpt(TrackIndex).ele
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ele < ElevationMin Then ElevationMin = MKGPX.trk.trkseg.trkpt(TrackIndex).ele
             Elevation += MKGPX.trk.trkseg.trkpt(TrackIndex).ele
@@ -210,7 +211,8 @@ Partial Public Class Main
                 EleRawAvg += MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ele_raw
             End If
             'Error Counting
-            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode <> "000" And MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode <> "" Then
+            ' A code without a text in ErrorCodesNaviStrings is not counted.
+            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode <> "000" And MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode <> "" AndAlso CInt(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode) < ErrorCodesNaviStringsCount.Length Then
                 ErrorCodesNaviStringsCount(CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ErrorCode, Integer)) += 1
             End If
 
@@ -268,10 +270,10 @@ Partial Public Class Main
         ' over 10 points gives 123.
         WattageAvg = CType(WattageAvg, Long) \ ((endSelected - startSelected) + 1) '+1 because of tracks 0-24 = 25
         MagnetFieldAvg \= (endSelected - startSelected) + 1
-        ' Integer division leaves these two averages as whole numbers although they are Double, so
-        ' the later Math.Round shows no decimals.
+        ' Integer division leaves the inclination average a whole number of degrees, like the
+        ' magnet field; the raw GPS altitude average keeps its fraction.
         MagnetInclinAvg = CType(MagnetInclinAvg, Long) \ ((endSelected - startSelected) + 1)
-        EleRawAvg = CType(EleRawAvg, Long) \ ((endSelected - startSelected) + 1)
+        EleRawAvg /= (endSelected - startSelected) + 1
         For k = 0 To motorcount - 1
             ' After this loop both arrays hold per-motor averages, not sums.
             MotorCurSum(k) /= (endSelected - startSelected) + 1
@@ -350,7 +352,7 @@ Partial Public Class Main
                     txtStats.Text &= "Vertical speed  : " & VSpeedMin / 100 & "  " & Math.Round(VSpeedAvg / (endSelected - startSelected + 1) / 100, 2) & "  " & VSpeedMax / 100 & " m/s" & vbCrLf
                     ' cm/s *3.6/100 gives km/h; 1000 cm/s is 36 km/h.
                     txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbCrLf
-                    txtStats.Text &= "Max target dist.: " & TargetDistMax / 10 & " m" & vbCrLf
+                    txtStats.Text &= "Max target dist.: " & TargetDistMax / 100 & " m" & vbCrLf
                     txtStats.Text &= "Max distance/LOS: " & Math.Round(distB, 1) & " m / " & Math.Round(distLos, 1) & " m" & vbCrLf
                     txtStats.Text &= "Flight distance : " & Math.Round(flightDistance, 1) & " m (ground) /" & Math.Round(flightDistanceBaro, 1) & " m (+alt)" & vbCrLf & vbCrLf
                 Case 2

@@ -46,6 +46,13 @@ Module ParserHelpers
         Call_(dlg, "OnClickOpenSaveButton", dlg, EventArgs.Empty)
     End Sub
 
+    ''' <summary>flight.GPX whose first point has no GPS fix yet (0/0) and an error code without a text.</summary>
+    Public Function NoFixLog() As String
+        Dim text As String = File.ReadAllText(Sample("flight.GPX")).Replace("lat=""+48.1378120"" lon=""+11.5755380""", "lat=""0"" lon=""0""")
+        Dim at As Integer = text.IndexOf("<ErrorCode>0") + 11
+        Return text.Remove(at, 1).Insert(at, "9")
+    End Function
+
     ''' <summary>The Flight Summary text with its line ends as vbLf.</summary>
     Public Function Summary() As String
         Return Ui(Function() Forms.Main.txtStats.Text.Replace(vbCr, ""))
@@ -106,6 +113,7 @@ Public Class ParserTreeTests
         Assert.Contains("Max speed       : 19.5 mph", Summary())
         Ui(Sub() Forms.Main.METRICToolStripMenuItem.PerformClick())
         Assert.Contains("Max distance/LOS: 89.9 m / 93.3 m", Summary())
+        Assert.Contains("Max target dist.: 8.99 m", Summary())
         Ui(Sub() Forms.Main.UseGPSElevationForLOSToolStripMenuItem.PerformClick())
         Assert.Contains("Max distance/LOS: 89.9 m / 551.2 m", Summary())
         Ui(Sub() Forms.Main.UseGPSElevationForLOSToolStripMenuItem.PerformClick())
@@ -162,8 +170,25 @@ Public Class ParserFileMenuTests
         Dim stats As String = Summary()
         Assert.StartsWith("Flight summary of 2 GPX logs", stats)
         Assert.Contains("Corrupt GPX file end detected! (Loaded 51 tracks)", stats)
+        Assert.Contains("Max target dist.: 8.99 m", stats)
         Assert.EndsWith("1 GPX files with loading errors", stats)
         Assert.StartsWith("GPX Creator: multicopter", Ui(Function() Forms.Main.txtExtInfo.Text))
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub PointsBeforeTheFixAndUnknownErrorCodesLeaveTheSummariesWhole()
+        Dim nofix As String = Path.Combine(AppHost.Dir, "nofix.GPX")
+        File.WriteAllText(nofix, NoFixLog())
+        For Each load In Ui(Function() {Forms.Main.LoadGPXFileToolStripMenuItem, Forms.Main.tsmLoadMultipleFilesAsOneLog})
+            Ui(Sub()
+                   AnswerFileDialog(nofix)
+                   load.PerformClick()
+               End Sub)
+            Assert.Contains("Max distance/LOS: 91.2 m / 94.5 m", Summary())
+        Next
+        ' The one log sums the capacity used in the file.
+        Assert.Contains("Capacity: 1800 mAh", Summary())
         Assert.Empty(Messages)
     End Sub
 End Class
@@ -177,8 +202,8 @@ Public Class ParserSummaryTests
 
     Private Sub Tick(ParamArray files As String())
         Ui(Sub()
-               For Each f In {"flight.GPX", "corrupt.GPX", "cutoff.GPX", "notgpx.GPX"}
-                   Node(f).Checked = files.Contains(f)
+               For Each f In {"flight.GPX", "corrupt.GPX", "cutoff.GPX", "notgpx.GPX", "nofix.GPX"}
+                   If Node(f) IsNot Nothing Then Node(f).Checked = files.Contains(f)
                Next
            End Sub)
     End Sub
@@ -190,10 +215,22 @@ Public Class ParserSummaryTests
         Dim stats As String = Summary()
         Assert.StartsWith("Flight summary of 2 GPX logs", stats)
         Assert.Contains("Capacity: " & 415 + 507 & " mAh", stats)
+        Assert.Contains("Max target dist.: 6.97 m", stats)
         ' Whichever of the two the tree lists last is reported.
         Assert.Matches("Corrupt (GPX file end|data inbetween) detected! \(Loaded (11|7) tracks\)", stats)
         Assert.Equal("Multi Flight Summary (2 log files)", Ui(Function() Forms.Main.TabControl1.TabPages(0).Text))
         Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub PointsBeforeTheFixAndUnknownErrorCodesLeaveTheSummaryWhole()
+        File.WriteAllText(Path.Combine(AppHost.Dir, "logs", "20140619", "GPX", "nofix.GPX"), NoFixLog())
+        Ui(Sub() Forms.Main.ReloadDirectoryToolStripMenuItem.PerformClick())
+        Tick("nofix.GPX")
+        Ui(Sub() Forms.Main.btnCalcSumm.PerformClick())
+        Assert.Contains("Max distance/LOS: 91.2 m / 94.5 m", Summary())
+        Assert.Contains("Capacity: 1800 mAh", Summary())
+        Tick()
     End Sub
 
     <Fact>
