@@ -275,8 +275,9 @@ Partial Public Class Main
         Application.DoEvents()
         Dim vers() As String = Application.ProductVersion.Split(".")
         Dim vers2 As String = ""
+        ' Zero parts are dropped only at the end, so 2.0.1.0 gives "2.0.1" and 0.0.0.0 gives "0".
         For i As Integer = 0 To vers.Length - 1
-            If vers(i) > 0 Then
+            If i = 0 OrElse vers.Skip(i).Any(Function(v) CInt(v) > 0) Then
                 vers2 &= vers(i) & "."
             End If
         Next

@@ -71,11 +71,14 @@ Partial Public Class Main
     ''' isolates a value from the corresponding element as needed
     ''' </summary>
     Private Function gStr(ByRef sstart As String, ByRef send As String, Optional novalue As String = "") As String
-        ' Changes mkg itself: it strips every sstart and its closing form, e.g. "<gps_speed>" and
-        ' "</gps_speed>", and then returns the rest.
+        ' Returns the text between sstart and the next send, e.g. "0" of
+        ' "<gps_speed>0</gps_speed>", and novalue if either is missing. mkg is left unchanged.
         If mkg = "" Then Return novalue
-        mkg = mkg.Replace(sstart, "")
-        Return mkg.Replace(sstart.Replace("<", "</"), "")
+        Dim mpos As Integer = mkg.IndexOf(sstart)
+        If mpos = -1 Then Return novalue
+        Dim epos As Integer = mkg.IndexOf(send, mpos + Len(sstart))
+        If epos = -1 Then Return novalue
+        Return mkg.Substring(mpos + Len(sstart), epos - mpos - Len(sstart))
     End Function
 
 
