@@ -224,10 +224,10 @@ Public Class ImportFTP
                     'Scans files for KML
                     Application.DoEvents()
                     For g2 As Integer = 0 To ftpdirs.Count - 1
-                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML")) Then
+                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).KMLFile(g2).Filename) Then
                             If abort Then GoTo erratancabortar
-                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML") & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(g2).Size / 1024, 2) & " KB)"
-                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML"), "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML"), _SDDirs(dirnumber).KMLFile(g2).Size)
+                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(g2).Size / 1024, 2) & " KB)"
+                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, _SDDirs(dirnumber).KMLFile(g2).Size)
                             If FTPSuccess Then copiedkml += 1
                             lblLogs.Text = "GPX/KML files copied: " & copiedgpx & " / " & copiedkml
                             Application.DoEvents()

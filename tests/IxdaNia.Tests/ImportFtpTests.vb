@@ -16,12 +16,26 @@ Public Class ImportFtpTests
     End Function
 
     ''' <summary>
-    ''' Serves files (path under /LOG, text, ...) by pyftpdlib on a free port with user mk and
-    ''' password secret (Debian's own python3 has the package), then, as a user does, opens Log
-    ''' directory > Import from MK-Tool..., fills in the server with the given password and starts
-    ''' the synchronization. The server is stopped when it has ended.
+    ''' As a user does, opens Log directory > Import from MK-Tool..., fills in the server of Serve
+    ''' with the given password and starts the synchronization.
     ''' </summary>
     Private Shared Sub Synchronize(password As String, ParamArray files As String())
+        Serve(Sub(port) Ui(Sub()
+                               Forms.Main.ImportFromMKToolStripMenuItem.PerformClick()
+                               Forms.ImportFTP.txtIP.Text = "127.0.0.1"
+                               Forms.ImportFTP.txtPort.Text = port.ToString
+                               Forms.ImportFTP.txtUserName.Text = "mk"
+                               Forms.ImportFTP.txtPassword.Text = password
+                               Forms.ImportFTP.btnImport.PerformClick()
+                           End Sub), files)
+    End Sub
+
+    ''' <summary>
+    ''' Serves files (path under /LOG, text, ...) by pyftpdlib on a free port with user mk and
+    ''' password secret (Debian's own python3 has the package) while use runs with the port. The
+    ''' server is stopped when it has ended.
+    ''' </summary>
+    Private Shared Sub Serve(use As Action(Of Integer), ParamArray files As String())
         AppHost.Start("LogsDirectory=" & Local & vbCrLf)
         Dim root As String = Path.Combine(Path.GetTempPath(), "ixdania-ftpd-" & Guid.NewGuid.ToString("N"))
         For i As Integer = 0 To files.Length - 1 Step 2
@@ -48,14 +62,7 @@ Public Class ImportFtpTests
                     Threading.Thread.Sleep(100)
                 End Try
             Loop
-            Ui(Sub()
-                   Forms.Main.ImportFromMKToolStripMenuItem.PerformClick()
-                   Forms.ImportFTP.txtIP.Text = "127.0.0.1"
-                   Forms.ImportFTP.txtPort.Text = port.ToString
-                   Forms.ImportFTP.txtUserName.Text = "mk"
-                   Forms.ImportFTP.txtPassword.Text = password
-                   Forms.ImportFTP.btnImport.PerformClick()
-               End Sub)
+            use(port)
         Finally
             server.Kill()
             server.WaitForExit(10000)
@@ -72,21 +79,51 @@ Public Class ImportFtpTests
             "20240102/KML/0001.KML", "<kml>1</kml>",
             "20240102/KML/0002 b.KML", "<kml>2</kml>",
             "20240103_1/GPX/0001.GPX", "<gpx>new day</gpx>",
-            "20240103_1/KML/0001.KML", "<kml>3</kml>")
+            "20240103_1/KML/0001.KML", "<kml>3</kml>",
+            "20240103_1/KML/0000.KML", "<kml>only</kml>")
         Assert.False(Directory.Exists(Path.Combine(Local, "20240101")))
         Assert.Equal("<gpx>local</gpx>", File.ReadAllText(Path.Combine(Local, "20240102", "GPX", "0001.GPX")))
         Assert.Equal("<gpx>second flight</gpx>", File.ReadAllText(Path.Combine(Local, "20240102", "GPX", "0002 b.GPX")))
         Assert.Equal("<kml>2</kml>", File.ReadAllText(Path.Combine(Local, "20240102", "KML", "0002 b.KML")))
         Assert.Equal("<gpx>new day</gpx>", File.ReadAllText(Path.Combine(Local, "20240103_1", "GPX", "0001.GPX")))
         Assert.Equal("<kml>3</kml>", File.ReadAllText(Path.Combine(Local, "20240103_1", "KML", "0001.KML")))
+        Assert.Equal("<kml>only</kml>", File.ReadAllText(Path.Combine(Local, "20240103_1", "KML", "0000.KML")))
         Assert.Equal("Synchronization succsessfully completed!", Ui(Function() Forms.ImportFTP.lblStatus.Text))
-        Assert.Equal("GPX/KML files copied: 2 / 3", Ui(Function() Forms.ImportFTP.lblLogs.Text))
+        Assert.Equal("GPX/KML files copied: 2 / 4", Ui(Function() Forms.ImportFTP.lblLogs.Text))
         Assert.Equal("Date directories created: 1", Ui(Function() Forms.ImportFTP.lblDirs.Text))
         Assert.Equal("GPX/KML directories created: 1 / 2", Ui(Function() Forms.ImportFTP.lblGPXKMLDirsCreated.Text))
         Assert.Contains("→ RETR /LOG/20240102/GPX/0002 b.GPX", Ui(Function() Forms.ImportFTP.teLog.Text))
         Assert.Equal("2 dirs / 3 logs", Ui(Function() Forms.Main.lblLogsStat.Text))
         Assert.Single(Ui(Function() Forms.Main.TVLog.Nodes.Find("20240103_1", True)))
         Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ResumedDownloadFetchesTheRestOfTheFile()
+        Dim f As String = Path.GetTempFileName()
+        File.WriteAllText(f, "<gpx>res")
+        Serve(Sub(port) Ui(Sub()
+                               Dim c As New IxdaNia.FTP.FtpClient With {.Host = "127.0.0.1", .Port = port, .Username = "mk", .Password = "secret"}
+                               c.Open()
+                               Forms.ImportFTP.currentFileSize = 18
+                               c.ReceiveFile(f, "/LOG/1.GPX", IxdaNia.FTP.TransferMode.Binary, True)
+                               c.CloseConnection()
+                           End Sub), "1.GPX", "<gpx>resumed</gpx>")
+        Assert.Equal("<gpx>resumed</gpx>", File.ReadAllText(f))
+        Assert.True(IxdaNia.FTP.FTPSuccess)
+    End Sub
+
+    <Fact>
+    Public Sub AClientOpensAgainAfterAListing()
+        Serve(Sub(port) Ui(Sub()
+                               Dim c As New IxdaNia.FTP.FtpClient With {.Host = "127.0.0.1", .Port = port, .Username = "mk", .Password = "secret"}
+                               c.Open()
+                               c.SetCurrentDirectory("/LOG")
+                               Assert.Equal("1.GPX", Assert.Single(c.GetFileList("")).Filename)
+                               c.CloseConnection()
+                               c.Open()
+                               c.CloseConnection()
+                           End Sub), "1.GPX", "<gpx/>")
     End Sub
 
     <Fact>
