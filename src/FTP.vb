@@ -176,7 +176,8 @@ Public Class FtpClient
         Dim sOut As String = ""
         currentfile = sLocalFilename
         FTPSuccess = False
-        ' Without resume, any old copy is deleted. A failure to delete is ignored.
+        ' Without resume, any old copy is deleted. A failure to delete is ignored, as the file is
+        ' then emptied when it is opened below.
         If Not resum Then
             Try
                 If File.Exists(sLocalFilename) Then
@@ -203,7 +204,7 @@ Public Class FtpClient
 
         Try
             ' FileShare.Read lets other readers open the file during the download.
-            t1 = New FileStream(sLocalFilename, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
+            t1 = New FileStream(sLocalFilename, If(resum, System.IO.FileMode.Open, System.IO.FileMode.Create), System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
         Catch exla As System.IO.FileNotFoundException
             Throw New FtpClientException(0, "Open Local File - File Not Found" & vbCrLf & sLocalFilename & vbCrLf & exla.Message)
         Catch exld As System.IO.DirectoryNotFoundException
@@ -309,6 +310,8 @@ Public Class FtpClient
 
         Catch ex As Exception
             t1.Close()
+            mDataStream.Close()
+            mTCPData.Close()
             Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
         End Try
         Application.DoEvents()
@@ -323,14 +326,14 @@ Public Class FtpClient
         mTCPData = Nothing
         ' The 226 was already consumed, and waiting for another one would only time out.
         If transferdone Then
-            FTPSuccess = True
+            FTPSuccess = Not abort
             Exit Sub
         End If
         ' The server sends 226 after the data connection closes. FTPSuccess stays False without
-        ' it.
+        ' it, and when the download was aborted.
         sOut = ReadReply(False, "226")
         If ReplyContains("226", sOut, strErrorCode, strErrorMessage) Then
-            FTPSuccess = True
+            FTPSuccess = Not abort
         End If
 
     End Sub
@@ -349,6 +352,8 @@ Public Class FtpClient
                 FileClose(intFTPLog)
             End If
         End If
+        ' The control connection is closed as well, also one that a failed Open left open.
+        If m_tcpClient IsNot Nothing Then m_tcpClient.Close()
         FileClose(intFTPLog)
     End Sub
     Friend Function GetFileList(ByVal mask As String) As FTPdirectory

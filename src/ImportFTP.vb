@@ -85,6 +85,7 @@ Public Class ImportFTP
         If ftpdirs.Count = 0 Then
             lblStatus.Text &= " no directories found!"
             pBar.Visible = False
+            objFTPClient.CloseConnection()
             btnImport.Text = "Start synchronization"
             Exit Sub
         End If
@@ -284,7 +285,7 @@ erratancabortar:
         btnImport.Text = "Start synchronization"
 
         'DELETE ABORTED FILE
-        If File.Exists(currentfile) Then
+        If File.Exists(currentfile) And Not FTPSuccess Then
             Try 'Delete partially downloaded file if exists
                 Kill(currentfile)
             Catch
