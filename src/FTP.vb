@@ -380,9 +380,10 @@ Public Class FtpClient
         mTCPData.Close()
         mTCPData = Nothing
 
-        ' Gives the server time to send 226 before the control channel is read.
+        ' Gives the server time to send 226 before the control channel is read. A 226 that came
+        ' with the 125 or 150 was read already.
         System.Threading.Thread.Sleep(100)
-        ReadReply(False, "226")
+        If Not transferdone Then ReadReply(False, "226")
         ' FTPdirectory receives lines separated by CR alone, with no trailing CR.
         thisdirlisting = thisdirlisting.Replace(vbCrLf, vbCr)
         thisdirlisting = thisdirlisting.TrimEnd(vbCr)
