@@ -176,7 +176,8 @@ Public Class FtpClient
         Dim sOut As String = ""
         currentfile = sLocalFilename
         FTPSuccess = False
-        ' Without resume, any old copy is deleted. A failure to delete is ignored.
+        ' Without resume, any old copy is deleted. A failure to delete is ignored, as the file is
+        ' then emptied when it is opened below.
         If Not resum Then
             Try
                 If File.Exists(sLocalFilename) Then
@@ -203,7 +204,7 @@ Public Class FtpClient
 
         Try
             ' FileShare.Read lets other readers open the file during the download.
-            t1 = New FileStream(sLocalFilename, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
+            t1 = New FileStream(sLocalFilename, If(resum, System.IO.FileMode.Open, System.IO.FileMode.Create), System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
         Catch exla As System.IO.FileNotFoundException
             Throw New FtpClientException(0, "Open Local File - File Not Found" & vbCrLf & sLocalFilename & vbCrLf & exla.Message)
         Catch exld As System.IO.DirectoryNotFoundException
@@ -250,72 +251,70 @@ Public Class FtpClient
 
         ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & bytescompl & " / " & ImportFTP.currentFileSize & " bytes) @-.--kB/s", False)
         Application.DoEvents()
-        ' Skips reading when the RETR reply already carried 226 and the local file has data.
-        If transferdone And t1.Length > 0 Then
-        Else
-            ' Value is later set to bytescompl, so ImportFTP.currentFileSize must hold this file's
-            ' size before the call.
-            ImportFTP.pBar.Maximum = ImportFTP.currentFileSize
-            ImportFTP.pBar.Value = 0
-            ImportFTP.pBar.Style = ProgressBarStyle.Continuous
-            Application.DoEvents()
-            ' A stalled data connection fails after 10 s and is reported as a transfer error
-            ' below.
-            mDataStream.ReadTimeout = 10000
-            Dim dt1 As Long
-            Dim bytes1 As Long
-            ' A VB array bound of 1024 gives 1025 bytes.
-            Dim bytesa() As Byte = New [Byte](1024) {}
+        ' Value is later set to bytescompl, so ImportFTP.currentFileSize must hold this file's
+        ' size before the call.
+        ImportFTP.pBar.Maximum = ImportFTP.currentFileSize
+        ImportFTP.pBar.Value = 0
+        ImportFTP.pBar.Style = ProgressBarStyle.Continuous
+        Application.DoEvents()
+        ' A stalled data connection fails after 10 s and is reported as a transfer error
+        ' below.
+        mDataStream.ReadTimeout = 10000
+        Dim dt1 As Long
+        Dim bytes1 As Long
+        ' A VB array bound of 1024 gives 1025 bytes.
+        Dim bytesa() As Byte = New [Byte](1024) {}
 
-            Dim bytesxfer As Integer = 0
+        Dim bytesxfer As Integer = 0
 
-            ' Read returns 0 when the server closes the data connection, which marks the end of
-            ' the file.
-            bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
-            bytescompl += bytesxfer
-            Application.DoEvents()
+        ' Read returns 0 when the server closes the data connection, which marks the end of
+        ' the file.
+        bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+        bytescompl += bytesxfer
+        Application.DoEvents()
 
-            Try
-                ' Setting abort stops after the current chunk. The bytes written so far stay on
-                ' disk.
-                Do While bytesxfer > 0 And Not abort
+        Try
+            ' Setting abort stops after the current chunk. The bytes written so far stay on
+            ' disk.
+            Do While bytesxfer > 0 And Not abort
 
-                    t1.Write(bytesa, 0, bytesxfer)
-                    Application.DoEvents()
+                t1.Write(bytesa, 0, bytesxfer)
+                Application.DoEvents()
 
-                    bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
-                    Application.DoEvents()
-                    bytescompl += bytesxfer
-                    ' Updates the UI at most about every 100 ms, plus once at completion. dt1
-                    ' starts at 0, so the first pass always updates.
-                    If Environment.TickCount - dt1 > 99 Or bytescompl = ImportFTP.currentFileSize Then
-                        dt1 = Environment.TickCount
-                        ' bytes1 holds the previous tick, not a byte count. The first rate uses
-                        ' the whole TickCount, so it reads near zero.
-                        Dim deltaT As Long = dt1 - bytes1
-                        bytes1 = dt1
-                        Dim bpsSincePreviousStat As Double
-                        ' Declared without an initializer inside the loop, so it keeps its value
-                        ' between passes.
-                        Dim bytesPrevious As Long
-                        ' Bytes per millisecond is shown as kB/s. Example: 51200 bytes in 100 ms
-                        ' gives 512.00.
-                        bpsSincePreviousStat = CType(bytescompl - bytesPrevious, Double) / deltaT
-                        bytesPrevious = bytescompl
-                        ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & Math.Round(bytescompl / 1024, 2) & " / " & Math.Round(ImportFTP.currentFileSize / 1024, 2) & " KB) @" & (Math.Round(bpsSincePreviousStat, 2)).ToString("#.00") & "kB/s", False)
-                        ImportFTP.pBar.Value = bytescompl
-                    End If
-                    Application.DoEvents()
-                    ImportFTP.FTPRetry = 0
+                bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+                Application.DoEvents()
+                bytescompl += bytesxfer
+                ' Updates the UI at most about every 100 ms, plus once at completion. dt1
+                ' starts at 0, so the first pass always updates.
+                If Environment.TickCount - dt1 > 99 Or bytescompl = ImportFTP.currentFileSize Then
+                    dt1 = Environment.TickCount
+                    ' bytes1 holds the previous tick, not a byte count. The first rate uses
+                    ' the whole TickCount, so it reads near zero.
+                    Dim deltaT As Long = dt1 - bytes1
+                    bytes1 = dt1
+                    Dim bpsSincePreviousStat As Double
+                    ' Declared without an initializer inside the loop, so it keeps its value
+                    ' between passes.
+                    Dim bytesPrevious As Long
+                    ' Bytes per millisecond is shown as kB/s. Example: 51200 bytes in 100 ms
+                    ' gives 512.00.
+                    bpsSincePreviousStat = CType(bytescompl - bytesPrevious, Double) / deltaT
+                    bytesPrevious = bytescompl
+                    ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & Math.Round(bytescompl / 1024, 2) & " / " & Math.Round(ImportFTP.currentFileSize / 1024, 2) & " KB) @" & (Math.Round(bpsSincePreviousStat, 2)).ToString("#.00") & "kB/s", False)
+                    ImportFTP.pBar.Value = bytescompl
+                End If
+                Application.DoEvents()
+                ImportFTP.FTPRetry = 0
 
-                Loop
+            Loop
 
-            Catch ex As Exception
-                t1.Close()
-                Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
-            End Try
-            Application.DoEvents()
-        End If
+        Catch ex As Exception
+            t1.Close()
+            mDataStream.Close()
+            mTCPData.Close()
+            Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
+        End Try
+        Application.DoEvents()
         t1.Close()
         t1 = Nothing
 
@@ -327,14 +326,14 @@ Public Class FtpClient
         mTCPData = Nothing
         ' The 226 was already consumed, and waiting for another one would only time out.
         If transferdone Then
-            FTPSuccess = True
+            FTPSuccess = Not abort
             Exit Sub
         End If
         ' The server sends 226 after the data connection closes. FTPSuccess stays False without
-        ' it.
+        ' it, and when the download was aborted.
         sOut = ReadReply(False, "226")
         If ReplyContains("226", sOut, strErrorCode, strErrorMessage) Then
-            FTPSuccess = True
+            FTPSuccess = Not abort
         End If
 
     End Sub
@@ -353,6 +352,8 @@ Public Class FtpClient
                 FileClose(intFTPLog)
             End If
         End If
+        ' The control connection is closed as well, also one that a failed Open left open.
+        If m_tcpClient IsNot Nothing Then m_tcpClient.Close()
         FileClose(intFTPLog)
     End Sub
     Friend Function GetFileList(ByVal mask As String) As FTPdirectory
@@ -379,9 +380,10 @@ Public Class FtpClient
         mTCPData.Close()
         mTCPData = Nothing
 
-        ' Gives the server time to send 226 before the control channel is read.
+        ' Gives the server time to send 226 before the control channel is read. A 226 that came
+        ' with the 125 or 150 was read already.
         System.Threading.Thread.Sleep(100)
-        ReadReply(False, "226")
+        If Not transferdone Then ReadReply(False, "226")
         ' FTPdirectory receives lines separated by CR alone, with no trailing CR.
         thisdirlisting = thisdirlisting.Replace(vbCrLf, vbCr)
         thisdirlisting = thisdirlisting.TrimEnd(vbCr)
@@ -527,6 +529,7 @@ Public Class FtpClient
         'to create a data channel
         Dim sLine As String
         Dim strServerIPAddress As String = Nothing
+        Dim intPortNumber As Integer
 
         If Not bConnectionOpen Then
             Throw New FtpClientException(0, strMethodName & vbCrLf & "Connection not open")
@@ -537,15 +540,15 @@ Public Class FtpClient
         If Not ReplyContains("227", sLine, strErrorCode, strErrorMessage) Then
             Throw New FtpClientException(CInt(strErrorCode), "PASV" & vbCrLf & strErrorMessage)
         End If
-        ParsePASVResult(sLine, strServerIPAddress, Port)
+        ParsePASVResult(sLine, strServerIPAddress, intPortNumber)
 
         Application.DoEvents()
 
         Try
-            mTCPData = New TcpClient(strServerIPAddress, Port)
+            mTCPData = New TcpClient(strServerIPAddress, intPortNumber)
 
         Catch ex As Exception
-            Throw New FtpClientException(0, "Open Socket" & vbCrLf & strServerIPAddress & " " & Port.ToString & vbCrLf & ex.Message)
+            Throw New FtpClientException(0, "Open Socket" & vbCrLf & strServerIPAddress & " " & intPortNumber.ToString & vbCrLf & ex.Message)
 
         End Try
         mTCPData.ReceiveBufferSize = BUFFSIZE
@@ -556,7 +559,7 @@ Public Class FtpClient
             mDataStream = mTCPData.GetStream()
 
         Catch ex As Exception
-            Throw New FtpClientException(0, "GetStream" & vbCrLf & strServerIPAddress & " " & Port.ToString & vbCrLf & ex.Message)
+            Throw New FtpClientException(0, "GetStream" & vbCrLf & strServerIPAddress & " " & intPortNumber.ToString & vbCrLf & ex.Message)
 
         End Try
 

@@ -85,6 +85,7 @@ Public Class ImportFTP
         If ftpdirs.Count = 0 Then
             lblStatus.Text &= " no directories found!"
             pBar.Visible = False
+            objFTPClient.CloseConnection()
             btnImport.Text = "Start synchronization"
             Exit Sub
         End If
@@ -224,10 +225,10 @@ Public Class ImportFTP
                     'Scans files for KML
                     Application.DoEvents()
                     For g2 As Integer = 0 To ftpdirs.Count - 1
-                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML")) Then
+                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).KMLFile(g2).Filename) Then
                             If abort Then GoTo erratancabortar
-                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML") & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(g2).Size / 1024, 2) & " KB)"
-                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML"), "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).LogFile(g2).Filename.Replace(".GPX", ".KML"), _SDDirs(dirnumber).KMLFile(g2).Size)
+                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(g2).Size / 1024, 2) & " KB)"
+                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, _SDDirs(dirnumber).KMLFile(g2).Size)
                             If FTPSuccess Then copiedkml += 1
                             lblLogs.Text = "GPX/KML files copied: " & copiedgpx & " / " & copiedkml
                             Application.DoEvents()
@@ -284,7 +285,7 @@ erratancabortar:
         btnImport.Text = "Start synchronization"
 
         'DELETE ABORTED FILE
-        If File.Exists(currentfile) Then
+        If File.Exists(currentfile) And Not FTPSuccess Then
             Try 'Delete partially downloaded file if exists
                 Kill(currentfile)
             Catch
