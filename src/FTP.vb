@@ -251,70 +251,75 @@ Public Class FtpClient
 
         ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & bytescompl & " / " & ImportFTP.currentFileSize & " bytes) @-.--kB/s", False)
         Application.DoEvents()
-        ' Value is later set to bytescompl, so ImportFTP.currentFileSize must hold this file's
-        ' size before the call.
-        ImportFTP.pBar.Maximum = ImportFTP.currentFileSize
-        ImportFTP.pBar.Value = 0
-        ImportFTP.pBar.Style = ProgressBarStyle.Continuous
-        Application.DoEvents()
-        ' A stalled data connection fails after 10 s and is reported as a transfer error
-        ' below.
-        mDataStream.ReadTimeout = 10000
-        Dim dt1 As Long
-        Dim bytes1 As Long
-        ' A VB array bound of 1024 gives 1025 bytes.
-        Dim bytesa() As Byte = New [Byte](1024) {}
+        ' Skips reading only when the RETR reply already carried 226 and the local file holds
+        ' the whole file.
+        If transferdone And t1.Length >= ImportFTP.currentFileSize Then
+        Else
+            ' Value is later set to bytescompl, so ImportFTP.currentFileSize must hold this file's
+            ' size before the call.
+            ImportFTP.pBar.Maximum = ImportFTP.currentFileSize
+            ImportFTP.pBar.Value = 0
+            ImportFTP.pBar.Style = ProgressBarStyle.Continuous
+            Application.DoEvents()
+            ' A stalled data connection fails after 10 s and is reported as a transfer error
+            ' below.
+            mDataStream.ReadTimeout = 10000
+            Dim dt1 As Long
+            Dim bytes1 As Long
+            ' A VB array bound of 1024 gives 1025 bytes.
+            Dim bytesa() As Byte = New [Byte](1024) {}
 
-        Dim bytesxfer As Integer = 0
+            Dim bytesxfer As Integer = 0
 
-        ' Read returns 0 when the server closes the data connection, which marks the end of
-        ' the file.
-        bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
-        bytescompl += bytesxfer
-        Application.DoEvents()
+            ' Read returns 0 when the server closes the data connection, which marks the end of
+            ' the file.
+            bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+            bytescompl += bytesxfer
+            Application.DoEvents()
 
-        Try
-            ' Setting abort stops after the current chunk. The bytes written so far stay on
-            ' disk.
-            Do While bytesxfer > 0 And Not abort
+            Try
+                ' Setting abort stops after the current chunk. The bytes written so far stay on
+                ' disk.
+                Do While bytesxfer > 0 And Not abort
 
-                t1.Write(bytesa, 0, bytesxfer)
-                Application.DoEvents()
+                    t1.Write(bytesa, 0, bytesxfer)
+                    Application.DoEvents()
 
-                bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
-                Application.DoEvents()
-                bytescompl += bytesxfer
-                ' Updates the UI at most about every 100 ms, plus once at completion. dt1
-                ' starts at 0, so the first pass always updates.
-                If Environment.TickCount - dt1 > 99 Or bytescompl = ImportFTP.currentFileSize Then
-                    dt1 = Environment.TickCount
-                    ' bytes1 holds the previous tick, not a byte count. The first rate uses
-                    ' the whole TickCount, so it reads near zero.
-                    Dim deltaT As Long = dt1 - bytes1
-                    bytes1 = dt1
-                    Dim bpsSincePreviousStat As Double
-                    ' Declared without an initializer inside the loop, so it keeps its value
-                    ' between passes.
-                    Dim bytesPrevious As Long
-                    ' Bytes per millisecond is shown as kB/s. Example: 51200 bytes in 100 ms
-                    ' gives 512.00.
-                    bpsSincePreviousStat = CType(bytescompl - bytesPrevious, Double) / deltaT
-                    bytesPrevious = bytescompl
-                    ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & Math.Round(bytescompl / 1024, 2) & " / " & Math.Round(ImportFTP.currentFileSize / 1024, 2) & " KB) @" & (Math.Round(bpsSincePreviousStat, 2)).ToString("#.00") & "kB/s", False)
-                    ImportFTP.pBar.Value = bytescompl
-                End If
-                Application.DoEvents()
-                ImportFTP.FTPRetry = 0
+                    bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+                    Application.DoEvents()
+                    bytescompl += bytesxfer
+                    ' Updates the UI at most about every 100 ms, plus once at completion. dt1
+                    ' starts at 0, so the first pass always updates.
+                    If Environment.TickCount - dt1 > 99 Or bytescompl = ImportFTP.currentFileSize Then
+                        dt1 = Environment.TickCount
+                        ' bytes1 holds the previous tick, not a byte count. The first rate uses
+                        ' the whole TickCount, so it reads near zero.
+                        Dim deltaT As Long = dt1 - bytes1
+                        bytes1 = dt1
+                        Dim bpsSincePreviousStat As Double
+                        ' Declared without an initializer inside the loop, so it keeps its value
+                        ' between passes.
+                        Dim bytesPrevious As Long
+                        ' Bytes per millisecond is shown as kB/s. Example: 51200 bytes in 100 ms
+                        ' gives 512.00.
+                        bpsSincePreviousStat = CType(bytescompl - bytesPrevious, Double) / deltaT
+                        bytesPrevious = bytescompl
+                        ImportFTP.msg("Downloading: /" & sRemoteFilename.Replace("/LOG/", "") & " (" & Math.Round(bytescompl / 1024, 2) & " / " & Math.Round(ImportFTP.currentFileSize / 1024, 2) & " KB) @" & (Math.Round(bpsSincePreviousStat, 2)).ToString("#.00") & "kB/s", False)
+                        ImportFTP.pBar.Value = bytescompl
+                    End If
+                    Application.DoEvents()
+                    ImportFTP.FTPRetry = 0
 
-            Loop
+                Loop
 
-        Catch ex As Exception
-            t1.Close()
-            mDataStream.Close()
-            mTCPData.Close()
-            Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
-        End Try
-        Application.DoEvents()
+            Catch ex As Exception
+                t1.Close()
+                mDataStream.Close()
+                mTCPData.Close()
+                Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
+            End Try
+            Application.DoEvents()
+        End If
         t1.Close()
         t1 = Nothing
 
