@@ -82,6 +82,14 @@ Public Class SticksPotis
                 rGPS.X = 76 - ((CDbl(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(1)) + 500) / 13.513513513513514)
                 ' No GPS value feeds lGPS.Y, so it stays at its initial 39, the centre.
                 lGPS.X = 76 - ((CDbl(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(2)) + 500) / 13.513513513513514)
+                txNick = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(0))
+                txRoll = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(1))
+                txYaw = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(2))
+                txGas = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(3))
+
+                txGPSNick = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(0))
+                txGPSRoll = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(1))
+                txGPSYaw = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(2))
             Else
                 ' Draws every square at its centre: 40 for the sticks and 39 for GPS.
                 rStick.Y = 77 - ((0 + 127) / 3.3866666666666667)
@@ -91,21 +99,15 @@ Public Class SticksPotis
                 rGPS.Y = 76 - ((0 + 500) / 13.513513513513514)
                 rGPS.X = 76 - ((0 + 500) / 13.513513513513514)
                 lGPS.X = 76 - ((0 + 500) / 13.513513513513514)
+                txNick = 0 : txRoll = 0 : txYaw = 0 : txGas = 0
+                txGPSNick = 0 : txGPSRoll = 0 : txGPSYaw = 0
             End If
-            txNick = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(0))
-            txRoll = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(1))
-            txYaw = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(2))
-            txGas = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.RCSticks(3))
-
-            txGPSNick = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(0))
-            txGPSRoll = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(1))
-            txGPSYaw = CInt(Main.MKGPX.trk.trkseg.trkpt(Main(Me)).ext.GPSSticks(2))
             ' No GPS gas value is read; modes 1 and 3 show this 0.
             txGPSGas = 0
         End If
         ' Skipped after a hand move so the recorded values do not overwrite the slider the user
-        ' just moved.
-        If Not scrolled Then
+        ' just moved, and without a usable track.
+        If Not scrolled AndAlso Main.BadGPXFile = False AndAlso Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             With tbNick
                 ' TrackBar.Value throws outside Minimum..Maximum (-127..127), so recorded stick
                 ' values must stay in that range.
@@ -160,11 +162,12 @@ Public Class SticksPotis
             scrolled = False
         End If
         ' Squares go into BackgroundImage so the Image set in the designer stays drawn over them.
+        If pbS1.BackgroundImage IsNot Nothing Then pbS1.BackgroundImage.Dispose()
         pbS1.BackgroundImage = New System.Drawing.Bitmap(90, 90)
         Dim q As Graphics = Graphics.FromImage(pbS1.BackgroundImage)
+        If pbS2.BackgroundImage IsNot Nothing Then pbS2.BackgroundImage.Dispose()
         pbS2.BackgroundImage = New System.Drawing.Bitmap(90, 90)
         Dim q2 As Graphics = Graphics.FromImage(pbS2.BackgroundImage)
-        q2 = Graphics.FromImage(pbS2.BackgroundImage)
         ' Mode 1..4 picks which axis pairs share a pad and which label shows which value. The GPS
         ' label with no counterpart in that layout is blanked.
         Select Case Mode

@@ -436,6 +436,20 @@ Public Class SticksPotisTests
         Ui(Sub() Call_(sp.lblShowHide, "OnClick", EventArgs.Empty))
         Assert.Equal({"True", "384"}, Ui(Function() {CStr(sp.ShowTrackBars), CStr(sp.Width)}))
     End Sub
+
+    <Fact>
+    Public Sub LogsLoadedAsOneEndingInABadFileShowNoPoint()
+        Dim sp As SticksPotis = Ui(Function() Forms.SticksPotis)
+        Ui(Sub()
+               Forms.Main.tsbSticksPotis.PerformClick()
+               AnswerFileDialog(Sample("flight.GPX"), Sample("notgpx.GPX"))
+               Forms.Main.tsmLoadMultipleFilesAsOneLog.PerformClick()
+           End Sub)
+        ' The pads are centred, as every view shows nothing of a log marked bad: so are the values.
+        Assert.True(Ui(Function() Forms.Main.BadGPXFile))
+        Assert.Equal({0, 0, 0, 0}, Ui(Function() {sp.tbNick.Value, sp.tbRoll.Value, sp.tbYaw.Value, sp.tbGas.Value}))
+        Assert.Equal("0 0 0 0 0 0 0", Ui(Function() String.Join(" ", {sp.lblNick, sp.lblRoll, sp.lblYaw, sp.lblGas, sp.lblGPSNick, sp.lblGPSRoll, sp.lblGPSYaw}.Select(Function(l) l.Text))))
+    End Sub
 End Class
 
 ''' <summary>The Windows menu, the summary's copy, units and options, Google Earth, help and About.</summary>
