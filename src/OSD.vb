@@ -62,7 +62,7 @@ Public Class OSD
         DrawString(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Capacity & " mAh", 31, 27)
 
         Select Case Main.UNIT
-            Case 0  'Meter
+            Case 0  'RAW
                 'ele
                 If Main.UseRAWGPSaltitudeForOSDToolStripMenuItem.Checked Then
                     DrawString("Ele: " & Math.Round(Main.MKGPX.trk.trkseg.trkpt(settime).ext.ele_raw, 1) & " m", 480, 27)
@@ -74,7 +74,7 @@ Public Class OSD
                 DrawString("Alt: " & Math.Round(CDbl(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Altimeter(0)), 1) & " (1=5cm)", 480, 50)
 
                 'Spd
-                DrawString("Spd: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.GroundSpeed & " m/s", 480, 73)
+                DrawString("Spd: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.GroundSpeed & " cm/s", 480, 73)
             Case 1 'km/h
                 'ele
                 If Main.UseRAWGPSaltitudeForOSDToolStripMenuItem.Checked Then
@@ -226,8 +226,8 @@ Public Class OSD
         Loop
 
         ' Fixed pointer at x = 320 marks the current heading on the tape.
-        g.DrawLine(New Pen(Color.White, 2), 312, 10, 320, 2)
-        g.DrawLine(New Pen(Color.White, 2), 320, 2, 328, 10)
+        g.DrawLine(compasspen, 312, 10, 320, 2)
+        g.DrawLine(compasspen, 320, 2, 328, 10)
 
         Dim altimeter As Double
         Dim vario As Double
@@ -357,7 +357,7 @@ Public Class OSD
 
         Dim vsp As Point() = {vsp1, vsp2, vsp3, vsp4}
 
-        g.FillPolygon(New SolidBrush(Color.White), vsp)
+        g.FillPolygon(Brushes.White, vsp)
 
         DrawString(Format(Math.Round(-vario, 1), "0.0"), 550, CInt(239 + vario * convefactor) - 13, sf)
 
@@ -390,6 +390,7 @@ Public Class OSD
         ' Speed tape uses the same 4.4 px per unit as the altitude tape, with the current value at
         ' y = 240.
         g.DrawLine(compasspen, 74, 100, 74, CInt(240 + speed * 4.4))
+        pattern.Dispose()
         pattern = New Pen(Color.White, 2)
         pattern.DashPattern = New Single() {1, 21, 1, 21}
         For i As Integer = 69 To 73
@@ -478,7 +479,9 @@ Public Class OSD
             End If
         Next
 
-        g.DrawImage(RotateImage(bi, CSng(roll)), 140, 40, 360, 400)
+        Dim rotated As Image = RotateImage(bi, CSng(roll))
+        g.DrawImage(rotated, 140, 40, 360, 400)
+        rotated.Dispose()
         bi.Dispose()
         hp.Dispose()
 
@@ -630,12 +633,16 @@ Public Class OSD
         ' Together with the form's black TransparencyKey, every black pixel, including the erasing
         ' fills, shows what lies underneath.
         osdImage.MakeTransparent(Color.Black)
-        ' Clone gives the picture box its own bitmap, since osdImage is disposed on the next line.
+        ' Clone gives the picture box its own bitmap, since osdImage is disposed below; the
+        ' previous frame is disposed once it is replaced.
+        Dim previous As Image = pbOSD.Image
         pbOSD.Image = osdImage.Clone
+        If previous IsNot Nothing Then previous.Dispose()
         osdImage.Dispose()
 
         g.Dispose()
         sf.Dispose()
+        compasspen.Dispose()
 
     End Sub
 
@@ -734,6 +741,7 @@ Public Class OSD
             hp.DrawLine(ladderpen, 88, y, 88, y - 10)
             hp.DrawLine(ladderpen, 272, y, 272, y - 10)
         End If
+        ladderpen.Dispose()
     End Sub
 
     ''' <summary>

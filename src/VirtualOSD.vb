@@ -93,6 +93,9 @@ Public Class VirtualOSD
             End If
             tsbSaveSync.Text = "Save sync"
             Me.AxWMP.currentPlaylist.clear()
+            ' Forces the next Play to load the new URL instead of restarting or resuming the old one.
+            Me.alreadyPlayed = False
+            videopaused = False
             Try
                 tbTime.Enabled = False
                 lblTimeCode.Text = "00:00/00:00"
@@ -101,24 +104,19 @@ Public Class VirtualOSD
                 ' Sync file sits beside the video with the same name and a .sync extension. It
                 ' holds the start and end on two lines, as written by tsbSaveSync_Click.
                 If File.Exists(Path.GetDirectoryName(OpenFileDialog1.FileName) & "\" & Path.GetFileNameWithoutExtension(OpenFileDialog1.FileName) & ".sync") Then
-                    Dim sfs As New FileStream(Path.GetDirectoryName(OpenFileDialog1.FileName) & "\" & Path.GetFileNameWithoutExtension(OpenFileDialog1.FileName) & ".sync", FileMode.Open, FileAccess.Read)
-                    Dim srs As New StreamReader(sfs)
-                    ' An unparsable line throws; the empty catch then skips enabling the sync
-                    ' buttons below.
-                    startSync = srs.ReadLine()
-                    endSync = srs.ReadLine()
-                    If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
-                        tsbPlayFromSync.Enabled = True
+                    Using sfs As New FileStream(Path.GetDirectoryName(OpenFileDialog1.FileName) & "\" & Path.GetFileNameWithoutExtension(OpenFileDialog1.FileName) & ".sync", FileMode.Open, FileAccess.Read), srs As New StreamReader(sfs)
+                        ' An unparsable line throws; the empty catch then skips enabling the sync
+                        ' buttons below.
+                        startSync = srs.ReadLine()
+                        endSync = srs.ReadLine()
+                        If Main.MKGPX.trk.trkseg.trkpt IsNot Nothing Then
+                            tsbPlayFromSync.Enabled = True
 
-                    End If
-                    srs.Close()
-                    sfs.Close()
+                        End If
+                    End Using
                 Else
                     tsbPlayFromSync.Enabled = False
                 End If
-                ' Forces the next Play to load the new URL instead of restarting or resuming the old one.
-                Me.alreadyPlayed = False
-                videopaused = False
                 btnSyncEnd.Enabled = True
                 btnSyncStart.Enabled = True
             Catch ex As Exception
@@ -233,11 +231,6 @@ Public Class VirtualOSD
             Me.tbTime.Value = Me.AxWMP.Ctlcontrols.currentPosition
             ' End detection waits until playback has moved past 0.
             If tbTime.Value > 0 Then playingStarted = True
-            If tbTime.Value = tbTime.Maximum And playingStarted = True Then
-                tsbPlay.Text = "Play"
-                playingStarted = False
-                Timer1.Enabled = False
-            End If
             If (GridView.firstselected <> 0 Or GridView.lastselected <> 0) Then
                 ' With a grid range selected, reaching its last index jumps the video back to the
                 ' range start.
@@ -249,6 +242,12 @@ Public Class VirtualOSD
 
 
             Call SyncAll()
+            ' The end is taken after SyncAll: once the caption reads "Play", getSyncTime gives point 0.
+            If tbTime.Value = tbTime.Maximum And playingStarted = True Then
+                tsbPlay.Text = "Play"
+                playingStarted = False
+                Timer1.Enabled = False
+            End If
 
         Else 'only update OSD cursor
             ' The cursor moves only after an end sync has been set.

@@ -89,6 +89,8 @@ Public Class VideoSyncTests
         Assert.Equal(point, Ui(Function() Forms.GridView.gView.SelectedRows(0).Index))
         Assert.EndsWith("#" & point + 1 & "/40", Ui(Function() Forms.Player.Text))
         WaitUntil(Function() Ui(Function() Forms.VirtualOSD.tsbPlay.Text) = "Play")
+        ' At the video's end the log stays at the end sync point and beyond: the last point.
+        Assert.Equal(39, Ui(Function() Forms.Main(Forms.Main)))
 
         Dim start As Double = Ui(Function() Forms.VirtualOSD.startSync)
         Ui(Sub() Forms.VirtualOSD.tsbSaveSync.PerformClick())
@@ -124,6 +126,24 @@ Public Class VideoSyncTests
         Assert.Equal(0.0, Position())
         Assert.Equal("00:00/00:05", Ui(Function() Forms.VirtualOSD.lblTimeCode.Text))
         Assert.DoesNotContain(Messages, Function(m) m.StartsWith("EXCEPTION"))
+    End Sub
+
+    <Fact>
+    Public Sub OverlayInRawUnitsShowsTheGroundSpeedInCmPerSecond()
+        ' The right end of the text at rows 78-91 from x 480, where the overlay shows the speed.
+        Dim right = Function(b As Bitmap) Enumerable.Range(480, 160).Last(Function(x) Enumerable.Range(78, 14).Any(Function(y) b.GetPixel(x, y).A > 0))
+        Ui(Sub() Forms.Main.RAWToolStripMenuItem.PerformClick())
+        Dim shown As Integer = Ui(Function()
+                                      Forms.Main(Forms.Main) = 1
+                                      Return right(Forms.OSD.pbOSD.Image)
+                                  End Function)
+        ' The same text drawn alone; the overlay's outline adds a pixel.
+        Using b As New Bitmap(640, 480), g As Graphics = Graphics.FromImage(b), f As New Font("Tahoma", 16)
+            g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+            g.DrawString("Spd: 872 cm/s", f, Brushes.White, 480, 73)
+            Assert.InRange(shown - right(b), 0, 2)
+        End Using
+        Ui(Sub() Forms.Main.METRICToolStripMenuItem.PerformClick())
     End Sub
 
     <Fact>
