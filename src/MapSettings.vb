@@ -32,7 +32,8 @@ Public Class MapSettings
 
     Private Sub btnOpenColorDialog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOpenColorDialog.Click
         ColorDialog1.ShowDialog(Me)
-        Panel1.BackColor = ColorDialog1.Color
+        ' The dialog gives an opaque colour; the alpha set with the slider is kept.
+        Panel1.BackColor = Color.FromArgb(Panel1.BackColor.A, ColorDialog1.Color)
     End Sub
 
     Private Sub tbAlpha_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbAlpha.ValueChanged

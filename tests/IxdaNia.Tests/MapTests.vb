@@ -126,6 +126,18 @@ Public Class MapTests
         Do Until Ui(Function() Forms.MapSettings.Visible) OrElse Now > until
             Threading.Thread.Sleep(100)
         Loop
+        ' Alpha 100 on the slider, then blue picked in the colour dialog: blue at alpha 100.
+        Ui(Sub()
+               Forms.MapSettings.tbAlpha.Value = 100
+               Forms.Main.BeginInvoke(New Action(Sub() Forms.MapSettings.btnOpenColorDialog.PerformClick()))
+           End Sub)
+        Dim dlg As ColorDialog = Ui(Function() Forms.MapSettings.ColorDialog1)
+        WaitUntil(Function() Ui(Function() CType(Call_(dlg, "form"), Form).Visible))
+        Ui(Sub()
+               Call_(dlg, "UpdateControls", Color.Blue)
+               Call_(dlg, "OnClickOkButton", dlg, EventArgs.Empty)
+           End Sub)
+        Assert.Equal(Color.FromArgb(100, Color.Blue), Ui(Function() Forms.MapSettings.Panel1.BackColor))
         Ui(Sub()
                Forms.MapSettings.Panel1.BackColor = Color.Red
                Forms.MapSettings.btnOk.PerformClick()
