@@ -74,6 +74,7 @@ Public Class Player
                 If cbLoop.Checked = True Then
                     Main.SyncTime(Me) = GridView.firstselected
                 Else
+                    btnPlay.Image = My.Resources.Play_n
                     TimerPlayer.Enabled = False
                 End If
             End If
@@ -192,7 +193,7 @@ Public Class Player
     ''' the shortcuts work from any of them.
     ''' </summary>
     Private Sub Player_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown, btnStop.KeyDown, btnFirst.KeyDown, btn10plus.KeyDown, _
-                                                                        btnPlus.KeyDown, btnMinus.KeyDown, btnLast.KeyDown, btnStop.KeyDown, btn10min.KeyDown, _
+                                                                        btnPlus.KeyDown, btnMinus.KeyDown, btnLast.KeyDown, btn10min.KeyDown, _
                                                                         btnPlay.KeyDown, btn1plus.KeyDown, btn1minus.KeyDown, btn1.KeyDown, btn5.KeyDown, _
                                                                         btn10.KeyDown, cbLoop.KeyDown
         If e.KeyCode = Keys.PageUp Or e.KeyCode = Keys.Add Then
