@@ -134,7 +134,7 @@ Public Class MapTests
         Dim dlg As ColorDialog = Ui(Function() Forms.MapSettings.ColorDialog1)
         WaitUntil(Function() Ui(Function() CType(Call_(dlg, "form"), Form).Visible))
         Ui(Sub()
-               Call_(dlg, "UpdateControls", Color.Blue)
+               Call_(Call_(dlg, "baseColorControl"), "SetColor", Color.Blue)
                Call_(dlg, "OnClickOkButton", dlg, EventArgs.Empty)
            End Sub)
         Assert.Equal(Color.FromArgb(100, Color.Blue), Ui(Function() Forms.MapSettings.Panel1.BackColor))
