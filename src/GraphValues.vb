@@ -139,7 +139,7 @@ Public Class GraphValues
                     End If
                 Next
                 If f = False Then
-                    lwAvail.Items.Add(i.ToString, Main.GraphFlagsNames(i), i)
+                    lwAvail.Items.Add(Main.GraphFlagsNames(i), Main.GraphFlagsNames(i), i)
                 End If
                 f = False
             Next

@@ -322,7 +322,7 @@ Public Class GraphView
                                 Case 0
                                     uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance
                                 Case 1
-                                    uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance / 10  'm
+                                    uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance / 100  'm
                                 Case 2
                                     uv = Math.Round(Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance * 0.0328083, 2) 'ft
                             End Select
@@ -703,7 +703,7 @@ Public Class GraphView
                             Case 0
                                 uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance
                             Case 1
-                                uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance / 10  'm
+                                uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance / 100  'm
                             Case 2
                                 uv = Math.Round(Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance * 0.0328083, 2) 'ft
                         End Select
@@ -712,9 +712,9 @@ Public Class GraphView
                         If Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks.Length > 3 Then
                             uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks(li.Name - 59)
                         Else
-                            ' With three or fewer stick entries only channel 59 is drawn from the
-                            ' array; the others stay 0.
-                            If CDbl(li.Name) < 60 Then uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks(li.Name - 59)
+                            ' With three or fewer stick entries only channels 59 to 61 are drawn
+                            ' from the array; the others stay 0.
+                            If CDbl(li.Name) < 62 Then uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks(li.Name - 59)
                         End If
                     Case 71 To 73
                         RCSticks = True
@@ -907,6 +907,8 @@ Public Class GraphView
                 ' Inverse of the slot mapping, less one: with Tx 10, no pan and firstSeg 0, x 50
                 ' gives point 49.
                 Dim ts As Integer = CInt(e.Location.X / (Tx / 10) - xOffset + firstSeg - 1)
+                ' Like a plain click, the point is clamped into the drawn range.
+                ts = Math.Max(firstSeg, Math.Min(lastSeg, ts))
                 If Main.SyncTime(Me) > ts Then
                     GridView.lastselected = Main.SyncTime(Me)
                     GridView.firstselected = ts
@@ -1171,7 +1173,7 @@ Public Class GraphView
                         Case 0
                             in_value = Main.MKGPX.trk.trkseg.trkpt(tim).ext.TargetDistance
                         Case 1
-                            in_value = Math.Round(Main.MKGPX.trk.trkseg.trkpt(tim).ext.TargetDistance / 10, 2)  'm
+                            in_value = Math.Round(Main.MKGPX.trk.trkseg.trkpt(tim).ext.TargetDistance / 100, 2)  'm
                         Case 2
                             in_value = Math.Round(Main.MKGPX.trk.trkseg.trkpt(tim).ext.TargetDistance * 0.0328083, 2) 'ft
                     End Select
@@ -1179,7 +1181,7 @@ Public Class GraphView
                     If Main.MKGPX.trk.trkseg.trkpt(tim).ext.RCSticks.Length > 3 Then
                         in_value = Main.MKGPX.trk.trkseg.trkpt(tim).ext.RCSticks(li.Name - 59)
                     Else
-                        If CDbl(li.Name) < 60 Then
+                        If CDbl(li.Name) < 62 Then
                             in_value = Main.MKGPX.trk.trkseg.trkpt(tim).ext.RCSticks(li.Name - 59)
                         Else
                             in_value = 0

@@ -156,10 +156,10 @@ Public Class GraphViewFlags
             'Graphics object to draw in image
             Dim bmT As Graphics = Graphics.FromImage(pbT.Image)
 
-            ' Labels every 30 points. Each label is shifted left about 5 px per digit plus 3 px so
-            ' that it ends near its column.
+            ' Labels every 30 points from the range start. Each label is shifted left about 5 px per
+            ' digit plus 3 px so that it ends near its column.
             For tms As Long = firstSeg + 30 To lastSeg Step 30
-                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng((tms * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
+                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
             Next
 
             Dim xIndent As Integer = 0

@@ -392,7 +392,7 @@ Public Class GridView
                                 Case 0
                                     .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.TargetDistance
                                 Case 1
-                                    .Item(i + 1, pnt).Value = CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.TargetDistance) / 10.0
+                                    .Item(i + 1, pnt).Value = CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.TargetDistance) / 100.0
                                 Case 2
                                     .Item(i + 1, pnt).Value = Math.Round(CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.TargetDistance) * 0.0328083, 2)
                             End Select
@@ -699,9 +699,8 @@ Public Class GridView
 
             Try
                 Dim start, ende As Integer
-                ' A range counts only when both ends are non-zero; otherwise every point is
-                ' exported.
-                If (Not firstselected = 0) And Not lastselected = 0 Then
+                ' A range counts when either end is non-zero; otherwise every point is exported.
+                If (Not firstselected = 0) Or Not lastselected = 0 Then
                     start = firstselected
                     ende = lastselected
                 Else
@@ -776,6 +775,8 @@ Public Class GridView
             ElseIf e.ClickedItem.Tag = "RSP" Then
 
                 Dim NAZStr As String = ""
+                ' The point is the one in the row's "#" column, also when the grid is sorted.
+                Dim pnt As Integer = CInt(gView.SelectedRows.Item(0).Cells(0).Value) - 1
                 NAZStr = "[General]" & vbCrLf
                 ' The waypoint name is the row number zero-padded to 9 digits, e.g. row 42 gives
                 ' "000000042".
@@ -783,20 +784,20 @@ Public Class GridView
                 NAZStr = NAZStr & "FileVersion=3" & vbCrLf
                 NAZStr = NAZStr & "NumberOfWaypoints=1" & vbCrLf
                 NAZStr = NAZStr & "[Point1]" & vbCrLf
-                NAZStr = NAZStr & "Latitude=" & Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).lat & vbCrLf
-                NAZStr = NAZStr & "Longitude=" & Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).lon & vbCrLf
+                NAZStr = NAZStr & "Latitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lat & vbCrLf
+                NAZStr = NAZStr & "Longitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lon & vbCrLf
                 NAZStr = NAZStr & "Radius=3" & vbCrLf
                 ' Same 5 cm conversion as the Altitude column in metric mode.
-                NAZStr = NAZStr & "Altitude=" & CDbl(Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).ext.Altimeter(0)) * 5 / 100.0 & vbCrLf
+                NAZStr = NAZStr & "Altitude=" & CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Altimeter(0)) * 5 / 100.0 & vbCrLf
                 NAZStr = NAZStr & "ClimbRate=255" & vbCrLf
                 NAZStr = NAZStr & "DelayTime=2" & vbCrLf
                 NAZStr = NAZStr & "WP_Event_Channel_Value=0" & vbCrLf
                 ' With more than two compass values the fourth is used as heading, otherwise the
                 ' first.
-                If Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).ext.Compass.Length > 2 Then
-                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).ext.Compass(3) & vbCrLf
+                If Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass.Length > 2 Then
+                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(3) & vbCrLf
                 Else
-                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(gView.SelectedRows.Item(0).Index).ext.Compass(0) & vbCrLf
+                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(0) & vbCrLf
                 End If
                 NAZStr = NAZStr & "Speed=50" & vbCrLf
                 NAZStr = NAZStr & "CAM-Nick=0" & vbCrLf

@@ -116,6 +116,8 @@ Public Class GridViewTests
         Assert.Contains(",""" & Cell(10, "Compass") & """,", lines(1))
         Assert.Contains(",0,,000,", lines(1))
         Assert.True(lines.All(Function(l) l.EndsWith(",")))
+        SelectRows(0, 4)
+        Assert.Equal(6, Export().Length)
         SelectRows(0, -1)
     End Sub
 
@@ -130,7 +132,7 @@ Public Class GridViewTests
                      row(Ui(Function() Forms.Main.RAWToolStripMenuItem)))
         Assert.Equal("Elevation(ft)=1751.635 Altitude(ft)=46.752 GroundSpeed(mph)=18.25339776 VerticalSpeed(ft/s)=3.6417324 BL_Temperature(°F)=84.2,86,82.4,87.8 TargetDistance(ft)=11.55 GPS RAW(ft)=1748.026 Laser(ft)=46.752",
                      row(Ui(Function() Forms.Main.INCHToolStripMenuItem)))
-        Assert.Equal("Elevation(m)=533.9 Altitude(m)=14.25 GroundSpeed(km/h)=29.376 VerticalSpeed(m/s)=1.11 BL_Temperature(°C)=29,30,28,31 TargetDistance(m)=35.2 GPS RAW(m)=532.8 Laser(m)=14.25",
+        Assert.Equal("Elevation(m)=533.9 Altitude(m)=14.25 GroundSpeed(km/h)=29.376 VerticalSpeed(m/s)=1.11 BL_Temperature(°C)=29,30,28,31 TargetDistance(m)=3.52 GPS RAW(m)=532.8 Laser(m)=14.25",
                      row(Ui(Function() Forms.Main.METRICToolStripMenuItem)))
     End Sub
 
@@ -159,6 +161,11 @@ Public Class GridViewTests
         Assert.Contains("Heading=161" & vbCrLf, wp)
         Assert.Equal("Latitude: +48.1379427", copy(5))
 
+        ' Sorted by a value column, the row's own point is copied.
+        Ui(Sub() Forms.GridView.gView.Sort(Forms.GridView.gView.Columns(1), System.ComponentModel.ListSortDirection.Descending))
+        menu(5, 1)
+        Assert.Contains("Latitude=" & Cell(5, "Latitude") & vbCrLf & "Longitude=" & Cell(5, "Longitude") & vbCrLf, copy(3))
+
         ' A cell without a value: no NC flag set at the second point of the sparse log.
         File.Copy(Sample("sparse.GPX"), Path.Combine(AppHost.Dir, "logs", "20140619", "GPX", "sparse.GPX"), True)
         Ui(Sub()
@@ -180,6 +187,10 @@ Public Class GridViewTests
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(gv, "firstSeg")), CLng(Call_(gv, "lastSeg"))}))
         Assert.Equal({10L, 20L}, Ui(Function() {CLng(Call_(Forms.GraphViewFlags, "firstSeg")), CLng(Call_(Forms.GraphViewFlags, "lastSeg"))}))
         Assert.StartsWith("Flight date: " & New Date(2014, 6, 19, 13, 47, 12, DateTimeKind.Utc).ToLocalTime & " [Track 11-21]" & vbLf & "Flight time: ", Summary())
+        ' The flags' label 31 sits 30 columns of 7 px from the range start.
+        SelectRows(1, 39)
+        Dim strip As Bitmap = Ui(Function() CType(Forms.GraphViewFlags.pbT.Image.Clone(), Bitmap))
+        Assert.True(Enumerable.Range(190, 13).Any(Function(x) Enumerable.Range(0, strip.Height).Any(Function(y) strip.GetPixel(x, y).A > 0)))
 
         SelectRows(3, 3)
         Assert.Equal(39L, Ui(Function() CLng(Call_(gv, "lastSeg"))))
@@ -234,6 +245,17 @@ Public Class GraphViewTests
     Private Sub Shift(down As Boolean)
         Dim kb = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
         CType(Call_(kb, "key_state_table"), Byte())(&H10) = If(down, &H80, 0)
+    End Sub
+
+    ''' <summary>Shift+clicks the plot of a graph view at x and lets the views redraw.</summary>
+    Private Sub ShiftClick(gv As GraphView, x As Integer)
+        Shift(True)
+        Try
+            Ui(Sub() Mouse(gv.pbGraph, "Down", x, 50))
+        Finally
+            Shift(False)
+        End Try
+        Pause()
     End Sub
 
     <Fact>
@@ -318,16 +340,26 @@ Public Class GraphViewTests
         Assert.Equal(35 + 29, Ui(Function() Forms.Main._graphView(1).pTime.Left))
         Assert.Equal(CInt(3.5 + 29 * 7), Ui(Function() Forms.GraphViewFlags.pTime.Left))
 
-        Shift(True)
-        Try
-            Ui(Sub() Mouse(gv.pbGraph, "Down", 11, 50))
-        Finally
-            Shift(False)
-        End Try
-        Pause()
+        ShiftClick(gv, 11)
         Assert.Equal({10L, 29L}, Ui(Function() {Forms.GridView.firstselected, Forms.GridView.lastselected}))
         Assert.Equal({10L, 29L}, Ui(Function() {CLng(Call_(Forms.Main._graphView(1), "firstSeg")), CLng(Call_(Forms.Main._graphView(1), "lastSeg"))}))
         Assert.Contains("[Track 11-30]", Summary())
+        SelectRows(0, -1)
+    End Sub
+
+    <Fact>
+    Public Sub ShiftClickLeftOrRightOfTheDrawnPointsSelectsUpToTheirEnds()
+        Dim gv As GraphView = Ui(Function() Forms.Main._graphView(0))
+        Ui(Sub()
+               gv.tsbReset.PerformClick()
+               Forms.Main.SyncTime(gv) = 10
+           End Sub)
+        ShiftClick(gv, 200)
+        Assert.Equal({10L, 39L}, Ui(Function() {Forms.GridView.firstselected, Forms.GridView.lastselected}))
+        SelectRows(0, -1)
+        ShiftClick(gv, 0)
+        Assert.Equal({0L, 39L}, Ui(Function() {Forms.GridView.firstselected, Forms.GridView.lastselected}))
+        Assert.Empty(Messages)
         SelectRows(0, -1)
     End Sub
 
@@ -380,6 +412,8 @@ Public Class GraphViewTests
         Assert.Equal({6, -6}, State(gv).Take(2))
         Choose(1, "Course")
         Assert.Equal({360, 0}, State(gv).Take(2))
+        Choose(1, "TargetDistance")
+        Assert.Equal({8.99, 0}, State(gv).Take(2))
         Choose(1, "Voltage")
         SelectRows(10, 20)
         Assert.Equal({16.3, 15.9}, State(gv).Take(2))
