@@ -43,8 +43,8 @@ Public Class GraphValues
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
         ' Value charts refuse further additions once twelve or more values are selected; the flags
         ' chart has no such cap.
-        If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
         For Each itm As ListViewItem In lwAvail.SelectedItems
+            If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
             lwSel.Items.Add(itm.Clone)
             lwSel.Items(lwSel.Items.Count - 1).Name = itm.Name
             lwSel.Items(lwSel.Items.Count - 1).Text = itm.Text
@@ -62,10 +62,12 @@ Public Class GraphValues
     End Sub
 
     ''' <summary>
-    ''' Closing is always cancelled and routed through OK, so the form is only hidden and kept for
-    ''' reuse, and the X button applies the settings just as OK does.
+    ''' Closing is cancelled and routed through OK, so the form is only hidden and kept for reuse,
+    ''' and the X button applies the settings just as OK does; application exit and Windows
+    ''' shutdown close it.
     ''' </summary>
     Private Sub GraphValues_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         OK_Button_Click()
     End Sub
@@ -173,8 +175,8 @@ Public Class GraphValues
     End Sub
 
     Private Sub lwAvail_DoubleClick(sender As Object, e As EventArgs) Handles lwAvail.DoubleClick
-        If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
         For Each itm As ListViewItem In lwAvail.SelectedItems
+            If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
             lwSel.Items.Add(itm.Clone)
             lwSel.Items(lwSel.Items.Count - 1).Name = itm.Name
             lwSel.Items(lwSel.Items.Count - 1).Text = itm.Text

@@ -57,9 +57,10 @@ Public Class GraphView
 
     ''' <summary>
     ''' Cancelling the close and hiding keeps this instance in Main._graphView reusable, together
-    ''' with its zoom and pan state.
+    ''' with its zoom and pan state; application exit and Windows shutdown close it.
     ''' </summary>
     Private Sub GraphView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Visible = False
         Main.UpdateOpenGraphsIndicator()
@@ -396,12 +397,13 @@ Public Class GraphView
         pbV.Image = New Bitmap(pbV.Width, pbV.Height)
         Dim gfxV As Graphics = Graphics.FromImage(pbV.Image)
         Dim stfm As New StringFormat
+        Dim axisFont As New Font("Tahoma", 7)
         stfm.Alignment = StringAlignment.Far
         ' Far alignment right-aligns the axis labels against the right edge of pbV.
-        gfxV.DrawString(CStr(Math.Round(highvalue, 0)), New Font("Tahoma", 7), Brushes.Magenta, pbV.Width, 0, stfm)
-        gfxV.DrawString(CStr(Math.Round(lowvalue, 0)), New Font("Tahoma", 7), Brushes.Magenta, pbV.Width, pbV.Height - 10, stfm)
+        gfxV.DrawString(CStr(Math.Round(highvalue, 0)), axisFont, Brushes.Magenta, pbV.Width, 0, stfm)
+        gfxV.DrawString(CStr(Math.Round(lowvalue, 0)), axisFont, Brushes.Magenta, pbV.Width, pbV.Height - 10, stfm)
         ' Integer half of the rounded sum: high 474 and low 1 give 237.
-        gfxV.DrawString(CStr(CLng(Math.Round(highvalue + lowvalue)) \ 2), New Font("Tahoma", 7), Brushes.Magenta, pbV.Width, (pbV.Height - 13) / 2, stfm)
+        gfxV.DrawString(CStr(CLng(Math.Round(highvalue + lowvalue)) \ 2), axisFont, Brushes.Magenta, pbV.Width, (pbV.Height - 13) / 2, stfm)
 
         'update T axis
         pbT.Image = New Bitmap(pbT.Width, pbT.Height)
@@ -424,24 +426,26 @@ Public Class GraphView
             ' Labels that would reach the last-point label or sit at the very left edge are
             ' skipped.
             If x + 32 + i.ToString.Length * 5 / 2 < ((lastSeg - firstSeg + 1 + xOffset) * (Tx / 10)) And x > 5 Then
-                gfxT.DrawString(CStr(Math.Round(CDec(i), 0)), New Font("Tahoma", 7), Brushes.Magenta, x, 0)
+                gfxT.DrawString(CStr(Math.Round(CDec(i), 0)), axisFont, Brushes.Magenta, x, 0)
             End If
         Next
         x = (xOffset * (Tx / 10))
         ' The end labels show firstSeg and lastSeg plus one, counting points from 1.
-        gfxT.DrawString(CStr(firstSeg + 1), New Font("Tahoma", 7), Brushes.Magenta, x - 3, 0)
+        gfxT.DrawString(CStr(firstSeg + 1), axisFont, Brushes.Magenta, x - 3, 0)
         xa = (lastSeg - firstSeg + 1 + xOffset) * (Tx / 10)
         ' The Far format makes this text end at the right edge of the last point.
-        gfxT.DrawString(CStr(lastSeg + 1), New Font("Tahoma", 7), Brushes.Magenta, xa + 3, 0, stfm)
+        gfxT.DrawString(CStr(lastSeg + 1), axisFont, Brushes.Magenta, xa + 3, 0, stfm)
 
         'labels
         Dim brushme As Brush = Nothing
         Dim lastlabelpos As Integer = 0
         Dim labelypos As Integer = 10
         Dim unittxt As String
+        Dim labelFont As New Font("Courier New", 8)
         ' Series labels go on the lower rows of pbT (y 10, then 20), each in its curve's colour.
         For j = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
             unittxt = ""
+            If brushme IsNot Nothing Then brushme.Dispose()
             brushme = New SolidBrush(GetColor(j))
 
             Select Case Main._graphValues(Index).lwSel.Items(j).Text
@@ -513,7 +517,7 @@ Public Class GraphView
 
             End Select
 
-            gfxT.DrawString("[" & Main._graphValues(Index).lwSel.Items(j).Text & unittxt & "]", New Font("Courier New", 8), brushme, lastlabelpos, labelypos)
+            gfxT.DrawString("[" & Main._graphValues(Index).lwSel.Items(j).Text & unittxt & "]", labelFont, brushme, lastlabelpos, labelypos)
             ' A label that would cross pbT.Width - 8 makes the next one start at the left on the
             ' row at y 20.
             lastlabelpos += (Main._graphValues(Index).lwSel.Items(j).Text.Length + unittxt.Length + 1) * 7 ' 'Courier new' is a monospaced font
@@ -533,6 +537,7 @@ Public Class GraphView
         Dim RCSticks As Boolean = False
 
         'draw background lines
+        mPen.Dispose()
         mPen = New Pen(Color.FromArgb(25, 25, 45))
         Dim yp As Double
         ' Vertical grid lines every 3 * Tx pixels, which is every 30 track points, phased with the
@@ -548,6 +553,7 @@ Public Class GraphView
 
         ' Nine lines divide the height into tenths; the fifth, at mid height, is brighter.
         For j = 1 To 9
+            mPen.Dispose()
             If j = 5 Then
                 mPen = New Pen(Color.FromArgb(40, 40, 60))
             Else
@@ -785,6 +791,7 @@ Public Class GraphView
             If Not uv = 0 And Not Vy = 0 Then uv = uv / Vy
             uv = h - uv
             gfxpb.DrawLine(pe, New Point(0, uv), New Point(w, uv))
+            pe.Dispose()
 
         End If
 
@@ -793,6 +800,8 @@ Public Class GraphView
         gfxV.Dispose()
         gfxT.Dispose()
         stfm.Dispose()
+        axisFont.Dispose()
+        labelFont.Dispose()
 
         mPen.Dispose()
         brushme.Dispose()

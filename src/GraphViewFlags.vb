@@ -31,9 +31,11 @@ Public Class GraphViewFlags
 
     ''' <summary>
     ''' Closing is cancelled and the form only hidden, so the same instance is reused.
-    ''' VisibleChanged redraws it when it is shown again.
+    ''' VisibleChanged redraws it when it is shown again. Application exit and Windows shutdown
+    ''' close it.
     ''' </summary>
     Private Sub GraphView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Visible = False
     End Sub
@@ -367,9 +369,8 @@ Public Class GraphViewFlags
                 If ErrorFlag Then
                     If (e.Location.Y >= ErrorFlagYMin) And (e.Location.Y <= ErrorFlagYMin + 9) Then
                         Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
-                        ' Bounds are checked against the whole track, not the selected range, and
-                        ' index 0 is excluded.
-                        If (timeCode > 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
+                        ' Bounds are checked against the whole track, not the selected range.
+                        If (timeCode >= 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
 
                             If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" Then
                                 lblErrorCode.Text = Main.ErrorCodesNaviStrings(Main.MKGPX.trk.trkseg.trkpt(((e.Location.X - Tx / 2) / Tx) + firstSeg).ext.ErrorCode)

@@ -526,7 +526,8 @@ Public Class GridView
 
     Private Sub GridView_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' The close is cancelled and the form hidden so the instance and its grid survive and can
-        ' be shown again.
+        ' be shown again; application exit and Windows shutdown close it.
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Visible = False
     End Sub
