@@ -31,9 +31,11 @@ Public Class GraphViewFlags
 
     ''' <summary>
     ''' Closing is cancelled and the form only hidden, so the same instance is reused.
-    ''' VisibleChanged redraws it when it is shown again.
+    ''' VisibleChanged redraws it when it is shown again. Application exit and Windows shutdown
+    ''' close it.
     ''' </summary>
     Private Sub GraphView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Visible = False
     End Sub
@@ -156,10 +158,10 @@ Public Class GraphViewFlags
             'Graphics object to draw in image
             Dim bmT As Graphics = Graphics.FromImage(pbT.Image)
 
-            ' Labels every 30 points. Each label is shifted left about 5 px per digit plus 3 px so
-            ' that it ends near its column.
+            ' Labels every 30 points from the range start. Each label is shifted left about 5 px per
+            ' digit plus 3 px so that it ends near its column.
             For tms As Long = firstSeg + 30 To lastSeg Step 30
-                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng((tms * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
+                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
             Next
 
             Dim xIndent As Integer = 0
@@ -367,9 +369,8 @@ Public Class GraphViewFlags
                 If ErrorFlag Then
                     If (e.Location.Y >= ErrorFlagYMin) And (e.Location.Y <= ErrorFlagYMin + 9) Then
                         Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
-                        ' Bounds are checked against the whole track, not the selected range, and
-                        ' index 0 is excluded.
-                        If (timeCode > 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
+                        ' Bounds are checked against the whole track, not the selected range.
+                        If (timeCode >= 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
 
                             If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" Then
                                 lblErrorCode.Text = Main.ErrorCodesNaviStrings(Main.MKGPX.trk.trkseg.trkpt(((e.Location.X - Tx / 2) / Tx) + firstSeg).ext.ErrorCode)
