@@ -372,7 +372,7 @@ Public Class GraphViewFlags
                         ' Bounds are checked against the whole track, not the selected range.
                         If (timeCode >= 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
 
-                            If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" Then
+                            If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
                                 lblErrorCode.Text = Main.ErrorCodesNaviStrings(Main.MKGPX.trk.trkseg.trkpt(((e.Location.X - Tx / 2) / Tx) + firstSeg).ext.ErrorCode)
                                 ' e is in pbGraph coordinates, which move with the scroll, while
                                 ' the label sits in Panel1's client area. That is why the scroll

@@ -381,8 +381,8 @@ Public Class GridView
                                 .Item(i + 1, pnt).Value = Main.ErrorCodesNaviStrings(0)
                             Else
                                 ' A non-zero code indexes the navi error text directly, e.g. "005"
-                                ' shows ErrorCodesNaviStrings(5).
-                                .Item(i + 1, pnt).Value = Main.ErrorCodesNaviStrings(CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode))
+                                ' shows ErrorCodesNaviStrings(5); a code without a text leaves the cell empty.
+                                If CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then .Item(i + 1, pnt).Value = Main.ErrorCodesNaviStrings(CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode))
                                 .Item(i + 1, pnt).Style.BackColor = Color.Red
                             End If
                         Case 35

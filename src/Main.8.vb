@@ -188,7 +188,7 @@ Partial Public Class Main
                                     For Each Str As String In fgarray(10).garray
                                         If Str <> "" AndAlso Str = GraphFlagsNames(k) Then tmpbool = True : Exit For
                                     Next
-                                    If Not tmpbool Then _graphValues(10).lwAvail.Items.Add(k.ToString, GraphFlagsNames(k), k)
+                                    If Not tmpbool Then _graphValues(10).lwAvail.Items.Add(GraphFlagsNames(k), GraphFlagsNames(k), k)
                                     tmpbool = False
                                 Next
                             Case "UNIT(0=RAW/1=METRIC/2=INCH)"

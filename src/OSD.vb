@@ -524,8 +524,9 @@ Public Class OSD
             DrawString(Main.MKGPX.trk.trkseg.trkpt(settime).lon, 637, 406, sf)
         End If
 
-        ' "000" means no error; any other code is read as an index into the error text table.
-        If Main.MKGPX.trk.trkseg.trkpt(settime).ext.ErrorCode <> "000" Then
+        ' "000" means no error; any other code with a text is read as an index into the error text
+        ' table.
+        If Main.MKGPX.trk.trkseg.trkpt(settime).ext.ErrorCode <> "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
             DrawStringErr(Main.ErrorCodesNaviStrings(CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.ErrorCode)), 10, 380)
         End If
 

@@ -189,6 +189,10 @@ Public Class ParserFileMenuTests
         Next
         ' The one log sums the capacity used in the file.
         Assert.Contains("Capacity: 1800 mAh", Summary())
+        ' The grid and the OSD show a point whose code has no text.
+        Ui(Sub() Forms.Main.tsbOpenGridView.PerformClick())
+        Assert.Equal(40, Ui(Function() Forms.GridView.gView.Rows.Count))
+        Ui(Sub() Forms.OSD.UpdateOSD(0))
         Assert.Empty(Messages)
     End Sub
 End Class

@@ -12,11 +12,13 @@ Public Class StartWithIniTests
     <Fact>
     Public Sub StartAppliesTheIniAndCloseWritesItBack()
         ' A blank line, as hand editing leaves it, is passed over.
-        AppHost.Start("LogsDirectory=" & vbCrLf & vbCrLf & "MKToolWindowX/Y/W/H=40,30,900,700" & vbCrLf & "MKToolWindowSplitDist=222" & vbCrLf)
+        AppHost.Start("LogsDirectory=" & vbCrLf & vbCrLf & "MKToolWindowX/Y/W/H=40,30,900,700" & vbCrLf & "MKToolWindowSplitDist=222" & vbCrLf & "MKGraphFlagsValues=Free," & vbCrLf)
         Assert.DoesNotContain("IxdaNia.ini could not be opened properly!", Messages)
         Assert.False(Ui(Function() Forms.AboutDialog.Visible))
         Assert.Equal(New Size(900, 700), Ui(Function() Forms.Main.Size))
         Assert.Contains(Messages, Function(m) m.StartsWith("Can not access or find directory"))
+        ' The flags chart reads its series by item name: the flags left available are named as shown.
+        Assert.All(Ui(Function() Forms.Main._graphValues(10).lwAvail.Items.Cast(Of ListViewItem).ToList()), Sub(i) Assert.Equal(i.Text, i.Name))
         Ui(Sub() Forms.Main.Size = New Size(800, 600))
         AppHost.Stop()
         Assert.Contains("MKToolWindowX/Y/W/H=40,30,800,600", File.ReadAllText(Path.Combine(Dir, "IxdaNia.ini")))
