@@ -5,7 +5,7 @@ Partial Public Class Main
 
     ''' <summary>
     ''' Reads a GPX log of the navigation board into MKGPX, one element per line (see the layout in
-    ''' Main.7.vb). Values are stored raw; units are applied only when shown.
+    ''' Main.ParserHelpersAndToolbar.vb). Values are stored raw; units are applied only when shown.
     ''' options: keep only the tracks from LoadOptions' start track to its end track, every x-th.
     ''' singleLoad: False for a batch, which shows no message boxes, leaves the status bar and tsPb
     ''' to the caller and stops early when summloadabort is set (n of total is the caller's count).
@@ -28,7 +28,7 @@ Partial Public Class Main
 
         CurrentGPXFile = gpxFile
         BadGPXFile = False
-        ' The first file of an appended log starts from an empty track (Main.13.vb sets it Nothing).
+        ' The first file of an appended log starts from an empty track (Main.MultipleFilesAsOneLog.vb sets it Nothing).
         If Not append Or MKGPX.trk.trkseg.trkpt Is Nothing Then
             MKGPX = New _GPX
             corruptGPXLoaded = False
