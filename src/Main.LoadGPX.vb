@@ -67,10 +67,10 @@ Partial Public Class Main
                 Do
                     Dim line As String = reader.ReadLine()
                     If line Is Nothing Then Exit Do
-                    mkg = line.Trim
-                    If mkg = "" Then Continue Do
+                    gpxLine = line.Trim
+                    If gpxLine = "" Then Continue Do
 
-                    If mkg.StartsWith("<trkpt ") Then
+                    If gpxLine.StartsWith("<trkpt ") Then
                         ' A record that is still open when the next one begins was cut short.
                         If inTrkpt And keep Then AddProblem(gpsTime)
                         track += 1
@@ -94,7 +94,7 @@ Partial Public Class Main
                             If Not singleLoad And summloadabort Then Exit Sub
                         End If
 
-                    ElseIf mkg = "</trkpt>" Then
+                    ElseIf gpxLine = "</trkpt>" Then
                         If inTrkpt And keep Then
                             If corrupt Then
                                 AddProblem(gpsTime)
@@ -113,16 +113,16 @@ Partial Public Class Main
                             End Try
                         End If
 
-                    ElseIf mkg.StartsWith("<gpx ") Then
+                    ElseIf gpxLine.StartsWith("<gpx ") Then
                         isGPX = True
                         MKGPX.creator = gStrHeader("creator=", " version=")
                         MKGPX.version = gStrHeader("version=", "xmlns")
 
-                    ElseIf mkg.EndsWith("</gpx>") Then
+                    ElseIf gpxLine.EndsWith("</gpx>") Then
                         ended = True
 
-                    ElseIf mkg.StartsWith("<") And mkg.IndexOf(">") > 1 Then
-                        Dim tag As String = mkg.Substring(1, mkg.IndexOf(">") - 1)
+                    ElseIf gpxLine.StartsWith("<") And gpxLine.IndexOf(">") > 1 Then
+                        Dim tag As String = gpxLine.Substring(1, gpxLine.IndexOf(">") - 1)
                         Dim v As String = gStr("<" & tag & ">", "</" & tag & ">")
                         With MKGPX.metatata.extensions
                             Select Case tag
@@ -219,12 +219,12 @@ Partial Public Class Main
     End Function
 
     ''' <summary>
-    ''' Takes the value of one line of a track point (mkg) into pt. Throws on a value that is not a
+    ''' Takes the value of one line of a track point (gpxLine) into pt. Throws on a value that is not a
     ''' number where one is needed, which makes the record corrupt.
     ''' </summary>
     Private Sub ReadTrkptLine(ByRef pt As _TRKPT, ByRef gpsTime As String)
-        If Not mkg.StartsWith("<") Then Throw New FormatException("not an element: " & mkg)
-        Dim tag As String = mkg.Substring(1, mkg.IndexOf(">") - 1)
+        If Not gpxLine.StartsWith("<") Then Throw New FormatException("not an element: " & gpxLine)
+        Dim tag As String = gpxLine.Substring(1, gpxLine.IndexOf(">") - 1)
         If tag = "time" Then
             gpsTime = gStrHeader("<time>", "</time>")
             pt.time = Date.Parse(gpsTime, ci)

@@ -47,20 +47,20 @@ Partial Public Class Main
 
     ''' <summary>
     ''' Returns the text between sstart and the next send, with all quotes removed. mpos2 is always
-    ''' 0 here, so the search always starts at the beginning of mkg and finds the first match.
+    ''' 0 here, so the search always starts at the beginning of gpxLine and finds the first match.
     ''' Returns novalue if either marker is missing or the text is empty.
     ''' </summary>
     Private Function gStrHeader(ByRef sstart As String, ByRef send As String, Optional novalue As String = "") As String
         Dim mpos As Integer
         Dim mpos2 As Integer
 
-        mpos = mkg.IndexOf(sstart, mpos2) 'pos of start
+        mpos = gpxLine.IndexOf(sstart, mpos2) 'pos of start
         If mpos = -1 Then Return novalue
-        Dim epos As Integer = mkg.IndexOf(send, mpos) 'pos of end
+        Dim epos As Integer = gpxLine.IndexOf(send, mpos) 'pos of end
         If epos = -1 Then Return novalue
         mpos2 = epos
 
-        Dim s As String = mkg.Substring(mpos + Len(sstart), mpos2 - mpos - Len(sstart)).Replace("""", "")
+        Dim s As String = gpxLine.Substring(mpos + Len(sstart), mpos2 - mpos - Len(sstart)).Replace("""", "")
         'strip all " because in some versions the time attributes have ""
         If s = "" Then Return novalue
         Return s
@@ -72,13 +72,13 @@ Partial Public Class Main
     ''' </summary>
     Private Function gStr(ByRef sstart As String, ByRef send As String, Optional novalue As String = "") As String
         ' Returns the text between sstart and the next send, e.g. "0" of
-        ' "<gps_speed>0</gps_speed>", and novalue if either is missing. mkg is left unchanged.
-        If mkg = "" Then Return novalue
-        Dim mpos As Integer = mkg.IndexOf(sstart)
+        ' "<gps_speed>0</gps_speed>", and novalue if either is missing. gpxLine is left unchanged.
+        If gpxLine = "" Then Return novalue
+        Dim mpos As Integer = gpxLine.IndexOf(sstart)
         If mpos = -1 Then Return novalue
-        Dim epos As Integer = mkg.IndexOf(send, mpos + Len(sstart))
+        Dim epos As Integer = gpxLine.IndexOf(send, mpos + Len(sstart))
         If epos = -1 Then Return novalue
-        Return mkg.Substring(mpos + Len(sstart), epos - mpos - Len(sstart))
+        Return gpxLine.Substring(mpos + Len(sstart), epos - mpos - Len(sstart))
     End Function
 
 

@@ -223,7 +223,7 @@ Partial Public Class Main
     ''' </summary>
     Dim ci As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
     Public UNIT As Integer = 1
-    Dim mkg As String = ""
+    Dim gpxLine As String = ""
     ''' <summary>
     ''' (10) declares 11 slots, 0 to 10, matching _graphValues where slot 10 is the flight-track
     ''' graph.
