@@ -116,8 +116,8 @@ Partial Public Class Main
                         ' ones seen before it.
                         For fff = 0 To Math.Min(120, lines.Length - 1)
                             If lines(fff).StartsWith("<trkpt") Then
-                                TakeOffLatti = gStrHeaderx("lat=", " lon=", lines(fff))
-                                TakeOffLongi = gStrHeaderx("lon=", ">", lines(fff))
+                                TakeOffLatti = gStrHeaderOfLine("lat=", " lon=", lines(fff))
+                                TakeOffLongi = gStrHeaderOfLine("lon=", ">", lines(fff))
 
                             End If
 
@@ -239,27 +239,27 @@ Partial Public Class Main
     ''' Returns the text between the first sstart and the next send, with quotes removed. It returns
     ''' "" if either marker is missing. For example, lat="48.1" lon= gives 48.1.
     ''' </summary>
-    Private Function gStrHeaderx(ByRef sstart As String, ByRef send As String, ByVal mkg As String) As String
+    Private Function gStrHeaderOfLine(ByRef sstart As String, ByRef send As String, ByVal line As String) As String
 
         Dim lStart As Integer, lEnd As Integer
         Dim sHeader As String
 
         ' lEnd is still 0 here, so the search starts at the beginning.
-        lStart = mkg.IndexOf(sstart, lEnd)
+        lStart = line.IndexOf(sstart, lEnd)
         If lStart = -1 Then
-            gStrHeaderx = ""
+            gStrHeaderOfLine = ""
             Exit Function
         End If
 
-        lEnd = mkg.IndexOf(send, lStart)
+        lEnd = line.IndexOf(send, lStart)
         If lEnd = -1 Then
-            gStrHeaderx = ""
+            gStrHeaderOfLine = ""
         Else
-            sHeader = mkg.Substring(lStart + Len(sstart), lEnd - lStart - Len(sstart)).Replace("""", "")
+            sHeader = line.Substring(lStart + Len(sstart), lEnd - lStart - Len(sstart)).Replace("""", "")
             If sHeader = "" Then
-                gStrHeaderx = ""
+                gStrHeaderOfLine = ""
             Else
-                gStrHeaderx = sHeader
+                gStrHeaderOfLine = sHeader
             End If
         End If
     End Function

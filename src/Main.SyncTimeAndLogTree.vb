@@ -292,8 +292,8 @@ Partial Public Class Main
                     For i = 0 To Math.Min(120, strContents.Length - 1)
                         If strContents(i).StartsWith("<trkpt") Then
                             'Lat
-                            takeofflat = gStrHeaderx("lat=", " lon=", strContents(i))
-                            takeofflon = gStrHeaderx("lon=", ">", strContents(i))
+                            takeofflat = gStrHeaderOfLine("lat=", " lon=", strContents(i))
+                            takeofflon = gStrHeaderOfLine("lon=", ">", strContents(i))
                         End If
                         If strContents(i).StartsWith("<time>") Then
                             gpxstarttime = strContents(i).Replace("<time>", "").Replace("</time>", "")
