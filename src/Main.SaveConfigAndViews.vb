@@ -13,31 +13,31 @@ Partial Public Class Main
     ''' </summary>
     Private Sub SaveConfig(ByVal Setting As Integer)
         Dim FileHandle As FileStream = Nothing
-        Dim reader As StreamWriter = Nothing
+        Dim writer As StreamWriter = Nothing
         ' Addition binds tighter than &, so Setting + 1 is computed first; Setting = 2 gives "_3",
         ' i.e. IxdaNia_3.ini.
         Dim SaveSlot As String = "_" & Setting + 1
         If Setting = 0 Then SaveSlot = ""
         Try
             FileHandle = New FileStream(Application.StartupPath & "\IxdaNia.save", FileMode.Create, FileAccess.Write)
-            reader = New StreamWriter(FileHandle)
-            reader.WriteLine("LogsDirectory=" & FBDlog.SelectedPath)
-            reader.Write("GridViewValues=")
+            writer = New StreamWriter(FileHandle)
+            writer.WriteLine("LogsDirectory=" & FBDlog.SelectedPath)
+            writer.Write("GridViewValues=")
             Dim cmds As String = ""
             ' With no selected item the key is written with an empty list.
             For i As Integer = 0 To GridViewValues.lwSel.Items.Count - 1
                 cmds &= GridViewValues.lwSel.Items(i).Name & ","
             Next
             ' Drops the trailing comma left by the loop.
-            reader.WriteLine(cmds.TrimEnd(CChar(",")))
-            reader.WriteLine("MKToolWindowX/Y/W/H=" & MKToolPos.X & "," & MKToolPos.Y & "," & MKToolSiz.Width & "," & MKToolSiz.Height)
-            reader.WriteLine("MKToolWindowSplitDist=" & SplitContainer1.SplitterDistance)
+            writer.WriteLine(cmds.TrimEnd(CChar(",")))
+            writer.WriteLine("MKToolWindowX/Y/W/H=" & MKToolPos.X & "," & MKToolPos.Y & "," & MKToolSiz.Width & "," & MKToolSiz.Height)
+            writer.WriteLine("MKToolWindowSplitDist=" & SplitContainer1.SplitterDistance)
             ' CInt of a Boolean is -1 for True, so the stored flag is 0 for visible and 1 for
             ' hidden; the same encoding is used for every VIS, SMOOTH, FitX and TrackBars field in
             ' this file.
-            reader.WriteLine("MKGridWindowX/Y/W/H/VIS=" & MKGridPos.X & "," & MKGridPos.Y & "," & MKGridSiz.Width & "," & MKGridSiz.Height & "," & CInt(GridView.Visible) + 1)
-            reader.WriteLine("MKOSDWindowX/Y/W/H/VIS=" & MKOSDPos.X & "," & MKOSDPos.Y & "," & MKOSDSiz.Width & "," & MKOSDSiz.Height & "," & CInt(VirtualOSD.Visible) + 1)
-            reader.WriteLine("MKCourseWindowX/Y/W/H/VIS=" & MKCoursePos.X & "," & MKCoursePos.Y & "," & MKCourseSiz.Width & "," & MKCourseSiz.Height & "," & CInt(Map.Visible) + 1)
+            writer.WriteLine("MKGridWindowX/Y/W/H/VIS=" & MKGridPos.X & "," & MKGridPos.Y & "," & MKGridSiz.Width & "," & MKGridSiz.Height & "," & CInt(GridView.Visible) + 1)
+            writer.WriteLine("MKOSDWindowX/Y/W/H/VIS=" & MKOSDPos.X & "," & MKOSDPos.Y & "," & MKOSDSiz.Width & "," & MKOSDSiz.Height & "," & CInt(VirtualOSD.Visible) + 1)
+            writer.WriteLine("MKCourseWindowX/Y/W/H/VIS=" & MKCoursePos.X & "," & MKCoursePos.Y & "," & MKCourseSiz.Width & "," & MKCourseSiz.Height & "," & CInt(Map.Visible) + 1)
             Dim MapSettingsStr As String = ""
             Dim MapSets = Me.MapSettings
             ' Built here but written only after the recent map lines, so the key order in the file
@@ -45,16 +45,16 @@ Partial Public Class Main
             For i As Integer = 0 To Me.MapSettings.Length - 1
                 MapSettingsStr &= MapSets(i) & ","
             Next
-            reader.WriteLine("MKCourseCustomMapFile=" & Map.OpenFileDialog2.FileName)
+            writer.WriteLine("MKCourseCustomMapFile=" & Map.OpenFileDialog2.FileName)
             ' Always writes exactly ten recent map lines, one key repeated per entry.
             For i As Integer = 0 To 9
-                reader.WriteLine("MKCourseRecentMapFile=" & CStr(Map.RecentMaps(i)))
+                writer.WriteLine("MKCourseRecentMapFile=" & CStr(Map.RecentMaps(i)))
             Next
-            reader.WriteLine("MKCourseSettings=" & MapSettingsStr.Substring(0, MapSettingsStr.Length - 1))
-            reader.WriteLine("MKPlayerWindowX/Y/VIS=" & MKPlayerPos.X & "," & MKPlayerPos.Y & "," & CInt(Player.Visible) + 1)
+            writer.WriteLine("MKCourseSettings=" & MapSettingsStr.Substring(0, MapSettingsStr.Length - 1))
+            writer.WriteLine("MKPlayerWindowX/Y/VIS=" & MKPlayerPos.X & "," & MKPlayerPos.Y & "," & CInt(Player.Visible) + 1)
             For i As Integer = 0 To 9
-                reader.WriteLine("MKGraphWindow" & i + 1 & "X/Y/W/H/VIS/SMOOTH=" & MKGraphPos(i).X & "," & MKGraphPos(i).Y & "," & MKGraphSiz(i).Width & "," & MKGraphSiz(i).Height & "," & CInt(_graphView(i).Visible) + 1 & "," & CInt(_graphValues(i).cbSmoothing.Checked) + 1)
-                reader.Write("MKGraphValues" & i + 1 & "=")
+                writer.WriteLine("MKGraphWindow" & i + 1 & "X/Y/W/H/VIS/SMOOTH=" & MKGraphPos(i).X & "," & MKGraphPos(i).Y & "," & MKGraphSiz(i).Width & "," & MKGraphSiz(i).Height & "," & CInt(_graphView(i).Visible) + 1 & "," & CInt(_graphValues(i).cbSmoothing.Checked) + 1)
+                writer.Write("MKGraphValues" & i + 1 & "=")
                 cmds = ""
                 ' A missing or empty value list still writes the key and an empty line, so each
                 ' graph keeps the same line layout.
@@ -63,18 +63,18 @@ Partial Public Class Main
                         For j As Integer = 0 To _graphValues(i).lwSel.Items.Count - 1
                             cmds &= _graphValues(i).lwSel.Items(j).Name & ","
                         Next
-                        reader.WriteLine(cmds.Substring(0, cmds.Length - 1))
+                        writer.WriteLine(cmds.Substring(0, cmds.Length - 1))
                     Else
-                        reader.WriteLine()
+                        writer.WriteLine()
                     End If
                 Else
-                    reader.WriteLine(cmds)
+                    writer.WriteLine(cmds)
                 End If
-                reader.WriteLine("GraphViewFitX" & i + 1 & "=" & CInt(_graphView(i).tsbFitX.Checked) + 1)
+                writer.WriteLine("GraphViewFitX" & i + 1 & "=" & CInt(_graphView(i).tsbFitX.Checked) + 1)
             Next
 
             cmds = ""
-            reader.Write("MKGraphNames=")
+            writer.Write("MKGraphNames=")
             ' Always emits ten fields, one per graph slot, with an empty field for a missing view;
             ' commas inside a name become §§ so they cannot split the list.
             For i As Integer = 0 To 9
@@ -85,12 +85,12 @@ Partial Public Class Main
                 End If
             Next
             ' Safe even when every view is missing, because the loop always adds ten commas.
-            reader.WriteLine(cmds.Substring(0, cmds.Length - 1))
+            writer.WriteLine(cmds.Substring(0, cmds.Length - 1))
 
             ' Index 10 of the graph position, size and value arrays belongs to the status flags
             ' graph, not to the ten numbered graphs.
-            reader.WriteLine("MKGraphFlagsWindowX/Y/W/H/VIS=" & MKGraphPos(10).X & "," & MKGraphPos(10).Y & "," & MKGraphSiz(10).Width & "," & MKGraphSiz(10).Height & "," & CInt(GraphViewFlags.Visible) + 1)
-            reader.Write("MKGraphFlagsValues=")
+            writer.WriteLine("MKGraphFlagsWindowX/Y/W/H/VIS=" & MKGraphPos(10).X & "," & MKGraphPos(10).Y & "," & MKGraphSiz(10).Width & "," & MKGraphSiz(10).Height & "," & CInt(GraphViewFlags.Visible) + 1)
+            writer.Write("MKGraphFlagsValues=")
             cmds = ""
             If _graphValues(10) IsNot Nothing Then
                 If _graphValues(10).lwSel.Items.Count > 0 Then
@@ -99,34 +99,34 @@ Partial Public Class Main
                         ' item Name.
                         cmds &= _graphValues(10).lwSel.Items(j).Text & ","
                     Next
-                    reader.WriteLine(cmds.Substring(0, cmds.Length - 1))
+                    writer.WriteLine(cmds.Substring(0, cmds.Length - 1))
                 Else
-                    reader.WriteLine()
+                    writer.WriteLine()
                 End If
             Else
-                reader.WriteLine(cmds)
+                writer.WriteLine(cmds)
             End If
-            reader.WriteLine("SticksPotisX/Y/Mode/TrackBars/VIS=" & MKSticksPotisPos.X & "," & MKSticksPotisPos.Y & "," & CInt(SticksPotis.Mode) & "," & CInt(SticksPotis.ShowTrackBars) + 1 & "," & CInt(SticksPotis.Visible) + 1)
-            reader.WriteLine("UNIT(0=RAW/1=METRIC/2=INCH)=" & CStr(UNIT))
-            reader.WriteLine("BorderlesGraphs=" & CStr(BorderlessGraphViewsToolStripMenuItem.Checked))
-            reader.WriteLine("AutoCopyLogs=" & CStr(AutoMoveNewLogsToolStripMenuItem.Checked))
-            reader.WriteLine("ShowFlightTimeInLogDir=" & CStr(tsmCalculateFlightTimes.Checked))
-            reader.WriteLine("UseGPSforLOS=" & CStr(UseGPSElevationForLOSToolStripMenuItem.Checked))
-            reader.WriteLine("UseRawGPSforOSD=" & CStr(UseRAWGPSaltitudeForOSDToolStripMenuItem.Checked))
-            reader.WriteLine("UseAlternateGroundSpeedUnit=" & CStr(UseAlternateGroundSpeedUnitToolStripMenuItem.Checked))
-            reader.WriteLine("MKFTPAddress=" & ImportFTP.txtIP.Text & ":" & ImportFTP.txtPort.Text)
-            reader.WriteLine("MKFTPUser=" & ImportFTP.txtUserName.Text)
-            reader.WriteLine("MKFTPPass=" & ImportFTP.txtPassword.Text)
-            reader.WriteLine("Outputcsv=" & CStr(tsmOutputcsv.Checked))
+            writer.WriteLine("SticksPotisX/Y/Mode/TrackBars/VIS=" & MKSticksPotisPos.X & "," & MKSticksPotisPos.Y & "," & CInt(SticksPotis.Mode) & "," & CInt(SticksPotis.ShowTrackBars) + 1 & "," & CInt(SticksPotis.Visible) + 1)
+            writer.WriteLine("UNIT(0=RAW/1=METRIC/2=INCH)=" & CStr(UNIT))
+            writer.WriteLine("BorderlesGraphs=" & CStr(BorderlessGraphViewsToolStripMenuItem.Checked))
+            writer.WriteLine("AutoCopyLogs=" & CStr(AutoMoveNewLogsToolStripMenuItem.Checked))
+            writer.WriteLine("ShowFlightTimeInLogDir=" & CStr(tsmCalculateFlightTimes.Checked))
+            writer.WriteLine("UseGPSforLOS=" & CStr(UseGPSElevationForLOSToolStripMenuItem.Checked))
+            writer.WriteLine("UseRawGPSforOSD=" & CStr(UseRAWGPSaltitudeForOSDToolStripMenuItem.Checked))
+            writer.WriteLine("UseAlternateGroundSpeedUnit=" & CStr(UseAlternateGroundSpeedUnitToolStripMenuItem.Checked))
+            writer.WriteLine("MKFTPAddress=" & ImportFTP.txtIP.Text & ":" & ImportFTP.txtPort.Text)
+            writer.WriteLine("MKFTPUser=" & ImportFTP.txtUserName.Text)
+            writer.WriteLine("MKFTPPass=" & ImportFTP.txtPassword.Text)
+            writer.WriteLine("Outputcsv=" & CStr(tsmOutputcsv.Checked))
             ' Both streams must be closed before the file is deleted or renamed below.
-            reader.Close()
+            writer.Close()
             FileHandle.Close()
             ' Rename fails if the target exists, so the old .ini is deleted first.
             If File.Exists(Application.StartupPath & "\IxdaNia" & SaveSlot & ".ini") Then Kill(Application.StartupPath & "\IxdaNia" & SaveSlot & ".ini")
             Rename(Application.StartupPath & "\IxdaNia.save", Application.StartupPath & "\IxdaNia" & SaveSlot & ".ini")
         Catch ex As Exception
             ' Closes whatever was opened so the partial temporary file can be deleted.
-            If reader IsNot Nothing Then reader.Close()
+            If writer IsNot Nothing Then writer.Close()
             If FileHandle IsNot Nothing Then FileHandle.Close()
             MsgBox("Error writing configuration:" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "MK GPXTool - Error")
             If File.Exists(Application.StartupPath & "\IxdaNia.save") Then Kill(Application.StartupPath & "\IxdaNia.save")
