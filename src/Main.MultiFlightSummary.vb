@@ -140,10 +140,10 @@ Partial Public Class Main
         ReDim ErrorCodesNavi(ErrorCodesNaviStrings.Length - 1)
         ' Three counters: flag 4 of FCFlags2(0), flag 5 of FCFlags2(0), and flag 2 of FCFlags2(1).
         ReDim FCFlagsCounter(2)
-        ' Despite the names, MaxElevationRaw keeps the smallest nonzero raw value and
-        ' MinElevationRaw the largest. The starting value doubles as the "no raw data" marker
+        ' MinElevationRaw keeps the smallest nonzero raw value and MaxElevationRaw the
+        ' largest. The starting value doubles as the "no raw data" marker
         ' tested in the output.
-        MaxElevationRaw = 99999999999.0
+        MinElevationRaw = 99999999999.0
 
         firstGoodGPS = -1
 
@@ -350,8 +350,8 @@ Partial Public Class Main
                                     End If
 
                                     If Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw = 0 Then
-                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw < MaxElevationRaw Then MaxElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
-                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw > MinElevationRaw Then MinElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
+                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw < MinElevationRaw Then MinElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
+                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw > MaxElevationRaw Then MaxElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
                                         AvgElevationRaw += MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
                                     End If
 
@@ -461,7 +461,7 @@ Partial Public Class Main
                 txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
                 ' Prints the smallest raw value first and the largest last, matching the order
                 ' above. The line is skipped when no point had a nonzero raw value.
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MaxElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MinElevationRaw & " m" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
                 txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
                 txtStats.Text &= "Vertical speed:   " & MinVSpeed & "    " & Math.Round(AvgVSpeed / (FlightTime + 1), 2) & "  " & MaxVSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max speed:        " & MaxSpeed & " cm/s" & vbNewLine
@@ -470,7 +470,7 @@ Partial Public Class Main
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1
                 txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MaxElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MinElevationRaw & " m" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
                 txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
                 txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (FlightTime + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
@@ -479,7 +479,7 @@ Partial Public Class Main
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2
                 txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (FlightTime + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MaxElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MinElevationRaw * 3.28083, 3) & " ft" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MinElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MaxElevationRaw * 3.28083, 3) & " ft" & vbNewLine
                 txtStats.Text &= "Altitude(Barom.): " & Math.Round(MinBaroHeight * 5 * 0.0328083, 2) & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
                 txtStats.Text &= "Vertical speed  : " & Math.Round(MinVSpeed * 0.0328084, 2) & "  " & Math.Round((AvgVSpeed / (FlightTime + 1)) * 0.0328084, 2) & "  " & Math.Round(MaxVSpeed * 0.0328084, 2) & " ft/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
