@@ -80,11 +80,11 @@ Partial Public Class Main
         End If
 
         'Find how many logs are checked
-        For CountI As Integer = 0 To TVLog.Nodes.Count - 1
-            For ActualGPX As Integer = 0 To TVLog.Nodes(CountI).Nodes.Count - 1
-                For TrackI As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes.Count - 1
-                    For TotalTime As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes.Count - 1
-                        If TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Checked Then TotalCount = TotalCount + 1
+        For YearI As Integer = 0 To TVLog.Nodes.Count - 1
+            For MonthI As Integer = 0 To TVLog.Nodes(YearI).Nodes.Count - 1
+                For DayI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes.Count - 1
+                    For FileI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes.Count - 1
+                        If TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Checked Then TotalCount = TotalCount + 1
                     Next
                 Next
             Next
@@ -155,11 +155,11 @@ Partial Public Class Main
 
         'Need to check each track - could be time consuming for multi-track flights!
         'Start by finding the log file that is checked
-        For CountI As Integer = 0 To TVLog.Nodes.Count - 1
-            For ActualGPX As Integer = 0 To TVLog.Nodes(CountI).Nodes.Count - 1
-                For TrackI As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes.Count - 1
-                    For TotalTime As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes.Count - 1
-                        If TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Checked Then
+        For YearI As Integer = 0 To TVLog.Nodes.Count - 1
+            For MonthI As Integer = 0 To TVLog.Nodes(YearI).Nodes.Count - 1
+                For DayI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes.Count - 1
+                    For FileI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes.Count - 1
+                        If TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Checked Then
                             ' Counts every checked log reached, including bad ones, unlike
                             ' ParsedCounter.
                             LogNumber = LogNumber + 1
@@ -167,7 +167,7 @@ Partial Public Class Main
 
                             ' The results of this load are read back from MKGPX, BadGPXFile and
                             ' summloadabort.
-                            LoadGPX(TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Name, False, False, LogNumber, TotalCount, False)
+                            LoadGPX(TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Name, False, False, LogNumber, TotalCount, False)
 
                             ' On abort the UI is restored and the loaded log released.
                             ' summloadabort is reset so the next run starts fresh, and no summary
