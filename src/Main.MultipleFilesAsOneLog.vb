@@ -148,8 +148,8 @@ Partial Public Class Main
         MaxBaroHeight = 0
         BAROElevationMin = 999999999999999999
         TargetDistMax = 0
-        SatsMin = "0"
-        SatsMax = "255"
+        SatsMax = "0"
+        SatsMin = "255"
         SatsAvg = "0"
         SpeedAvg = "0"
         VoltMin = "99999"
@@ -275,11 +275,11 @@ Partial Public Class Main
                         VertSpeedAvg += MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed
 
                         If MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance > TargetDistMax Then TargetDistMax = MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance
-                        ' SatsMin starts at "0" and keeps the largest count, and SatsMax starts at
-                        ' "255" and keeps the smallest. The output prints SatsMax first and
-                        ' SatsMin last to give min/avg/max order.
-                        If MKGPX.trk.trkseg.trkpt(i).sat > SatsMin Then SatsMin = MKGPX.trk.trkseg.trkpt(i).sat
-                        If MKGPX.trk.trkseg.trkpt(i).sat < SatsMax Then SatsMax = MKGPX.trk.trkseg.trkpt(i).sat
+                        ' SatsMax starts at "0" and keeps the largest count, and SatsMin starts at
+                        ' "255" and keeps the smallest. The output prints SatsMin first and
+                        ' SatsMax last to give min/avg/max order.
+                        If MKGPX.trk.trkseg.trkpt(i).sat > SatsMax Then SatsMax = MKGPX.trk.trkseg.trkpt(i).sat
+                        If MKGPX.trk.trkseg.trkpt(i).sat < SatsMin Then SatsMin = MKGPX.trk.trkseg.trkpt(i).sat
                         SatsAvg += MKGPX.trk.trkseg.trkpt(i).sat
                         If MKGPX.trk.trkseg.trkpt(i).ext.Voltage < VoltMin Then VoltMin = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
                         If MKGPX.trk.trkseg.trkpt(i).ext.Voltage > VoltMax Then VoltMax = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
@@ -455,7 +455,7 @@ nächste:
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(FlightDistanceWithAlt * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
         End Select
         'sats
-        txtStats.Text &= "Sats    : " & SatsMax & "  " & Math.Round(CDbl(SatsAvg) / (totalcount + 1), 0) & "  " & SatsMin & vbNewLine
+        txtStats.Text &= "Sats    : " & SatsMin & "  " & Math.Round(CDbl(SatsAvg) / (totalcount + 1), 0) & "  " & SatsMax & vbNewLine
         txtStats.Text &= "Voltage : min. " & VoltMin & ", max. " & VoltMax & " V" & vbNewLine
         txtStats.Text &= "Current : " & CurrMin & "  " & Math.Round(CDbl(CurrAvg / (totalcount + 1)), 0) & "  " & CurrMax & " A" & vbNewLine
         txtStats.Text &= "Wattage : " & Math.Round(wattsMin, 0) & "  " & wattAvg & "  " & wattMax & " W" & vbNewLine
