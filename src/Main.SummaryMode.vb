@@ -31,7 +31,7 @@ Partial Public Class Main
                 ' so only nodes below the root can be ticked.
                 Dim hItem As New TVITEM
                 hItem.hItem = TVLog.Nodes(0).Handle
-                hItem.mask = 8
+                hItem.mask = TVIF_STATE
                 hItem.stateMask = TVIS_STATEIMAGEMASK
                 hItem.state = 0
 
@@ -42,7 +42,7 @@ Partial Public Class Main
                 Marshal.StructureToPtr(hItem, _ptr, False)
 
                 ' send the message..
-                Call SendMessage(TVLog.Handle, 4415UI, IntPtr.Zero, _ptr)
+                Call SendMessage(TVLog.Handle, TVM_SETITEM, IntPtr.Zero, _ptr)
                 Marshal.FreeHGlobal(_ptr)
                 Call ClearAllViews(True)
             End If
