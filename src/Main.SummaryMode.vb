@@ -29,17 +29,17 @@ Partial Public Class Main
 
                 ' A state of 0 under the state-image mask removes the root node's checkbox image,
                 ' so only nodes below the root can be ticked.
-                Dim hItem As New TVITEM
-                hItem.hItem = TVLog.Nodes(0).Handle
-                hItem.mask = TVIF_STATE
-                hItem.stateMask = TVIS_STATEIMAGEMASK
-                hItem.state = 0
+                Dim rootItem As New TVITEM
+                rootItem.hItem = TVLog.Nodes(0).Handle
+                rootItem.mask = TVIF_STATE
+                rootItem.stateMask = TVIS_STATEIMAGEMASK
+                rootItem.state = 0
 
                 ' pointer to the struct
-                Dim _ptr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(hItem))
+                Dim _ptr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(rootItem))
 
                 ' marshal it to the pointer
-                Marshal.StructureToPtr(hItem, _ptr, False)
+                Marshal.StructureToPtr(rootItem, _ptr, False)
 
                 ' send the message..
                 Call SendMessage(TVLog.Handle, TVM_SETITEM, IntPtr.Zero, _ptr)
