@@ -8,7 +8,7 @@ Partial Public Class Main
     Private Sub btnCalcSumm_Click(sender As System.Object, e As System.EventArgs) Handles btnCalcSumm.Click
         Dim BadGPXCounter As Long
         Dim TotalCount As Long
-        Dim FlightTime As Long
+        Dim PointCount As Long
         Dim LogNumber As Long
         Dim ParsedCounter As Integer
         Dim MaxHeight As Double
@@ -199,10 +199,10 @@ Partial Public Class Main
                             ' The whole track is used, from point 0 to the last point.
                             LastGoodGPSIndex = MKGPX.trk.trkseg.trkpt.Length - 1
 
-                            ' FlightTime counts trackpoints, not seconds. It is the divisor for
+                            ' PointCount counts trackpoints, not seconds. It is the divisor for
                             ' every average, so two logs of 300 points each give 600, and the
                             ' averages divide by 601.
-                            FlightTime += LastGoodGPSIndex + 1
+                            PointCount += LastGoodGPSIndex + 1
                             ' Battery time comes from the logger's own FlightTime counter, last
                             ' point minus first. TimeSpent below comes from the timestamps
                             ' instead.
@@ -435,14 +435,14 @@ Partial Public Class Main
             Next
         Next
         'get average vars
-        AvgWatt = AvgWatt \ (FlightTime + 1)
-        AvgMagnet = AvgMagnet \ (FlightTime + 1)
-        AvgMagnetInc = AvgMagnetInc \ (FlightTime + 1)
-        AvgElevationRaw = AvgElevationRaw / (FlightTime + 1)
+        AvgWatt = AvgWatt \ (PointCount + 1)
+        AvgMagnet = AvgMagnet \ (PointCount + 1)
+        AvgMagnetInc = AvgMagnetInc \ (PointCount + 1)
+        AvgElevationRaw = AvgElevationRaw / (PointCount + 1)
 
         For MotorI As Integer = 0 To motorcount - 1
-            AvgMotorCurr(MotorI) = AvgMotorCurr(MotorI) / (FlightTime + 1)
-            AvgMotorTemp(MotorI) = AvgMotorTemp(MotorI) / (FlightTime + 1)
+            AvgMotorCurr(MotorI) = AvgMotorCurr(MotorI) / (PointCount + 1)
+            AvgMotorTemp(MotorI) = AvgMotorTemp(MotorI) / (PointCount + 1)
         Next
 
         '### Create output ###
@@ -458,39 +458,39 @@ Partial Public Class Main
         ' km/h or 22.4 mph, and the barometer steps are ×5 cm, then ×0.0328083 ft per cm.
         Select Case UNIT
             Case 0
-                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (PointCount + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
                 ' Prints the smallest raw value first and the largest last, matching the order
                 ' above. The line is skipped when no point had a nonzero raw value.
                 If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
-                txtStats.Text &= "Vertical speed:   " & MinVSpeed & "    " & Math.Round(AvgVSpeed / (FlightTime + 1), 2) & "  " & MaxVSpeed & " cm/s" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight & "  " & Math.Round(AvgBaroHeight / (PointCount + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
+                txtStats.Text &= "Vertical speed:   " & MinVSpeed & "    " & Math.Round(AvgVSpeed / (PointCount + 1), 2) & "  " & MaxVSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max speed:        " & MaxSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist & " cm" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1
-                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (PointCount + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
                 If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
-                txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (FlightTime + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (PointCount + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
+                txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (PointCount + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2
-                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (FlightTime + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (PointCount + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
                 If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MinElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MaxElevationRaw * 3.28083, 3) & " ft" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & Math.Round(MinBaroHeight * 5 * 0.0328083, 2) & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
-                txtStats.Text &= "Vertical speed  : " & Math.Round(MinVSpeed * 0.0328084, 2) & "  " & Math.Round((AvgVSpeed / (FlightTime + 1)) * 0.0328084, 2) & "  " & Math.Round(MaxVSpeed * 0.0328084, 2) & " ft/s" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & Math.Round(MinBaroHeight * 5 * 0.0328083, 2) & "  " & Math.Round(AvgBaroHeight / (PointCount + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
+                txtStats.Text &= "Vertical speed  : " & Math.Round(MinVSpeed * 0.0328084, 2) & "  " & Math.Round((AvgVSpeed / (PointCount + 1)) * 0.0328084, 2) & "  " & Math.Round(MaxVSpeed * 0.0328084, 2) & " ft/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist * 0.0328083 & " ft" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget * 3.28083, 1) & " ft" & " / " & Math.Round(DistLOS * 3.28083, 1) & " ft" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(ElevationDelta * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
         End Select
 
-        txtStats.Text &= "Sats    : " & MinSat & "  " & Math.Round(AvgSat / (FlightTime + 1), 0) & "  " & MaxSat & vbNewLine
+        txtStats.Text &= "Sats    : " & MinSat & "  " & Math.Round(AvgSat / (PointCount + 1), 0) & "  " & MaxSat & vbNewLine
         txtStats.Text &= "Voltage : min. " & MinVolt & ", max. " & MaxVolt & " V" & vbNewLine
-        txtStats.Text &= "Current : " & MinCurr & "  " & Math.Round(AvgCurr / (FlightTime + 1), 0) & "  " & MaxCurr & " A" & vbNewLine
+        txtStats.Text &= "Current : " & MinCurr & "  " & Math.Round(AvgCurr / (PointCount + 1), 0) & "  " & MaxCurr & " A" & vbNewLine
         txtStats.Text &= "Wattage : " & Math.Round(MinWatt, 0) & "  " & AvgWatt & "  " & MaxWatt & " W" & vbNewLine
         txtStats.Text &= "Capacity: " & MaxCapacity & " mAh" & vbNewLine & vbNewLine
 
