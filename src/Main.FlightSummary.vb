@@ -11,12 +11,12 @@ Partial Public Class Main
     Private Sub ShowGPXData()
         Dim Elevation As Double
         Dim AltBaro As Long
-        Dim CurrentAvg, Current As Single
+        Dim CurrentAvg, CurrentMax As Single
         Dim Wattage, WattageMax, WattageAvg As Double
         Dim VSpeedMax, VSpeedAvg As Long
-        Dim MagnetField As Integer
+        Dim MagnetFieldMax As Integer
         Dim MagnetFieldAvg As Long
-        Dim MagnetInclin, MagnetInclinAvg As Double
+        Dim MagnetInclinMax, MagnetInclinAvg As Double
         Dim ShowCurrentGPXFile As String
         Dim LaserMeasurements, LaserMeasurementsMax As Double
         Dim EleRawMin, EleRawMax, EleRawAvg As Double
@@ -185,7 +185,7 @@ Partial Public Class Main
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage > CDbl(VoltageMax) Then VoltageMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage, String)
 
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current < CurrentMin Then CurrentMin = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
-            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current > Current Then Current = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
+            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current > CurrentMax Then CurrentMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
             CurrentAvg += MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current
             'Wattage calculation
             Wattage = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage * MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current
@@ -196,13 +196,13 @@ Partial Public Class Main
             ' An empty magnet field string is skipped, so it does not pull the minimum to zero.
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField <> "" Then
                 If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) < MagnetFieldMinInt Then MagnetFieldMinInt = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
-                If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) > MagnetField Then MagnetField = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
+                If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) > MagnetFieldMax Then MagnetFieldMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
                 MagnetFieldAvg += CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField)
             End If
             ' A value equal to Nothing is taken as no reading and left out of min, max and sum.
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) <> Nothing Then
                 If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) < MagnetInclinMin Then MagnetInclinMin = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
-                If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) > MagnetInclin Then MagnetInclin = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
+                If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) > MagnetInclinMax Then MagnetInclinMax = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
                 MagnetInclinAvg += MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
             End If
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ele_raw <> Nothing Then
@@ -375,7 +375,7 @@ Partial Public Class Main
             End Select
             txtStats.Text &= "Sats    : " & SatsMin & "  " & Math.Round((CDbl(SatsAvg) / (endSelected - startSelected + 1)), 0) & "  " & SatsMax & vbCrLf
             txtStats.Text &= "Voltage : min. " & VoltageMin & ", max. " & VoltageMax & " V" & vbCrLf
-            txtStats.Text &= "Current : " & CurrentMin & "  " & Math.Round(CurrentAvg / (endSelected - startSelected + 1), 0) & "  " & Current & " A" & vbCrLf
+            txtStats.Text &= "Current : " & CurrentMin & "  " & Math.Round(CurrentAvg / (endSelected - startSelected + 1), 0) & "  " & CurrentMax & " A" & vbCrLf
             txtStats.Text &= "Wattage : " & Math.Round(WattageMin, 0) & "  " & WattageAvg & "  " & WattageMax & " W" & vbCrLf
             txtStats.Text &= "Capacity: " & MKGPX.trk.trkseg.trkpt(endSelected).ext.Capacity & " mAh" & vbCrLf & vbCrLf
             Dim MotorBLTempFormatedStringTemp As String
@@ -400,13 +400,13 @@ Partial Public Class Main
             Next
             Dim MagnetFieldOkNok As String = " (ok)"
             ' The field is flagged when any reading is above 120 % or below 80 %.
-            If MagnetField > 120 Or MagnetFieldMinInt < 80 Then MagnetFieldOkNok = " (!)"
-            txtStats.Text &= vbCrLf & "Magnet Field:        " & MagnetFieldMinInt & "  " & MagnetFieldAvg & "  " & MagnetField & " %" & MagnetFieldOkNok & vbCrLf
+            If MagnetFieldMax > 120 Or MagnetFieldMinInt < 80 Then MagnetFieldOkNok = " (!)"
+            txtStats.Text &= vbCrLf & "Magnet Field:        " & MagnetFieldMinInt & "  " & MagnetFieldAvg & "  " & MagnetFieldMax & " %" & MagnetFieldOkNok & vbCrLf
             ' 99999 is still the starting value only if no inclination reading was counted.
             If MagnetInclinMin = 99999 Then
                 txtStats.Text &= "Magnet Inclination:  -" & vbCrLf & vbCrLf
             Else
-                txtStats.Text &= "Magnet Inclination:  " & MagnetInclinMin & "  " & MagnetInclinAvg & "  " & MagnetInclin & " deg" & vbCrLf & vbCrLf
+                txtStats.Text &= "Magnet Inclination:  " & MagnetInclinMin & "  " & MagnetInclinAvg & "  " & MagnetInclinMax & " deg" & vbCrLf & vbCrLf
             End If
             'add list of errors
             If corruptGPXLoaded Then
