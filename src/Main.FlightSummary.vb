@@ -378,23 +378,23 @@ Partial Public Class Main
             txtStats.Text &= "Current : " & CurrentMin & "  " & Math.Round(CurrentAvg / (endSelected - startSelected + 1), 0) & "  " & CurrentMax & " A" & vbCrLf
             txtStats.Text &= "Wattage : " & Math.Round(WattageMin, 0) & "  " & WattageAvg & "  " & WattageMax & " W" & vbCrLf
             txtStats.Text &= "Capacity: " & MKGPX.trk.trkseg.trkpt(endSelected).ext.Capacity & " mAh" & vbCrLf & vbCrLf
-            Dim MotorBLTempFormatedStringTemp As String
-            Dim MotorBLTempFormatedString As String
+            Dim MotorBLTempAvgText As String
+            Dim MotorCurrentText As String
             For k = 0 To motorcount - 1
                 ' A motor line is left out only when its average current equals -1.
                 If MotorCurSum(k) <> -1 Then
-                    MotorBLTempFormatedStringTemp = CType(Math.Round(MotorBLTempSum(k), 0), String)
+                    MotorBLTempAvgText = CType(Math.Round(MotorBLTempSum(k), 0), String)
                     ' An average temperature that rounds to -1 is shown as 0.
-                    If MotorBLTempFormatedStringTemp = "-1" Then MotorBLTempFormatedStringTemp = "0"
+                    If MotorBLTempAvgText = "-1" Then MotorBLTempAvgText = "0"
                     ' Motor currents are stored in tenths of an ampere; 125 prints as 12.5 A.
-                    MotorBLTempFormatedString = "Motor" & k + 1 & ": " & Format((MotorCurMin(k) / 10), "0.0") & "  " & Format(Math.Round(MotorCurSum(k) / 10, 1), "0.0") & "  " & Format((MotorCurMax(k) / 10), "0.0") & " A"
+                    MotorCurrentText = "Motor" & k + 1 & ": " & Format((MotorCurMin(k) / 10), "0.0") & "  " & Format(Math.Round(MotorCurSum(k) / 10, 1), "0.0") & "  " & Format((MotorCurMax(k) / 10), "0.0") & " A"
                     Select Case UNIT
                         Case 0, 1
                             ' The label is padded to column 30 so the temperature columns line up.
-                            txtStats.Text &= MotorBLTempFormatedString & Space(30 - MotorBLTempFormatedString.Length) & "Temp: " & MotorBLTempMin(k) & "  " & MotorBLTempFormatedStringTemp & "  " & MotorBLTempMax(k) & " °C" & vbCrLf
+                            txtStats.Text &= MotorCurrentText & Space(30 - MotorCurrentText.Length) & "Temp: " & MotorBLTempMin(k) & "  " & MotorBLTempAvgText & "  " & MotorBLTempMax(k) & " °C" & vbCrLf
                         Case 2
                             ' Fahrenheit is 1.8 * C + 32; 50 °C prints as 122 °F.
-                            txtStats.Text &= MotorBLTempFormatedString & Space(30 - MotorBLTempFormatedString.Length) & "Temp: " & Math.Round(1.8 * MotorBLTempMin(k) + 32) & "  " & Math.Round(1.8 * CDbl(MotorBLTempFormatedStringTemp) + 32) & "  " & Math.Round(1.8 * MotorBLTempMax(k) + 32) & " °F" & vbCrLf
+                            txtStats.Text &= MotorCurrentText & Space(30 - MotorCurrentText.Length) & "Temp: " & Math.Round(1.8 * MotorBLTempMin(k) + 32) & "  " & Math.Round(1.8 * CDbl(MotorBLTempAvgText) + 32) & "  " & Math.Round(1.8 * MotorBLTempMax(k) + 32) & " °F" & vbCrLf
                     End Select
                 End If
             Next
