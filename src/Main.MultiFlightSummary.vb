@@ -51,8 +51,8 @@ Partial Public Class Main
         Dim DistLOS As Double
         Dim DistTarget As Double
         Dim ErrorStatus As Boolean
-        Dim tdt1 As New DateTime(2300, 12, 31)
-        Dim tdt2 As New DateTime(1000, 12, 31)
+        Dim StartDate As New DateTime(2300, 12, 31)
+        Dim EndDate As New DateTime(1000, 12, 31)
         Dim TimeSpent As Long
         Dim TimeSpentBatt As Long
 
@@ -404,10 +404,10 @@ Partial Public Class Main
                                 Next 'For ActualTrack = ActualTrackIndex To LastGoodGPSIndex
 
                                 ' Set the start date, if that of the current log is smaller
-                                If tdt1 > MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time Then tdt1 = MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time
+                                If StartDate > MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time Then StartDate = MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time
 
                                 ' Set the end date, if that of the current log is larger
-                                If tdt2 < MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time Then tdt2 = MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time
+                                If EndDate < MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time Then EndDate = MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time
 
                                 ' add the duration of the current log to the total duration of all logs
                                 TimeSpent = TimeSpent + DateDiff(DateInterval.Second, MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time, MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time)
@@ -449,7 +449,7 @@ Partial Public Class Main
         txtStats.Text &= "Flight summary of " & CStr(TotalCount - BadGPXCounter) & " GPX logs" & vbNewLine
         txtStats.Text &= StrDup(txtStats.Text.Length - 1, "-") & vbNewLine
 
-        txtStats.Text &= "Flight date span: " & tdt1 & " - " & tdt2 & vbNewLine
+        txtStats.Text &= "Flight date span: " & StartDate & " - " & EndDate & vbNewLine
 
         txtStats.Text &= "Total duration  : " & TimeSpent & " secs, " & TimeSpan.FromSeconds(TimeSpent).ToString & vbNewLine
         txtStats.Text &= "Batt. time      : " & TimeSpentBatt & " secs, " & TimeSpan.FromSeconds(TimeSpentBatt).ToString & vbNewLine & vbNewLine
