@@ -47,7 +47,7 @@ Partial Public Class Main
         Dim ErrorCodesNavi() As Integer
         Dim FCFlagsCounter() As Integer
         Dim NCFlagNotLSB As Integer
-        Dim tmpDbl2 As Double
+        Dim Watt As Double
         Dim DistLOS As Double
         Dim DistTarget As Double
         Dim ErrorStatus As Boolean
@@ -329,10 +329,10 @@ Partial Public Class Main
                                     AvgCurr = AvgCurr + MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
 
                                     'calculate wattages
-                                    tmpDbl2 = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Voltage * MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
-                                    If MinWatt > tmpDbl2 Then MinWatt = tmpDbl2
-                                    If MaxWatt < tmpDbl2 Then MaxWatt = tmpDbl2
-                                    AvgWatt = AvgWatt + tmpDbl2
+                                    Watt = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Voltage * MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
+                                    If MinWatt > Watt Then MinWatt = Watt
+                                    If MaxWatt < Watt Then MaxWatt = Watt
+                                    AvgWatt = AvgWatt + Watt
 
                                     ' An empty magnet field, a zero inclination and a zero raw
                                     ' elevation are treated as absent and left out of min/max/sum.
