@@ -99,8 +99,8 @@ Partial Public Class Main
         ' If either grid bound is set, only the selected rows are summarised; otherwise the whole
         ' track, from index 0 to the last point.
         If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-            startSelected = CType(GridView.firstselected, Long)
-            endSelected = CType(GridView.lastselected, Long)
+            startSelected = GridView.firstselected
+            endSelected = GridView.lastselected
         Else
             startSelected = 0
             endSelected = CType(MKGPX.trk.trkseg.trkpt.Length - 1, Long)

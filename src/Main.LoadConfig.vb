@@ -304,7 +304,7 @@ Partial Public Class Main
                 Else
                     ' Without any settings file, the About dialog is shown unless the tool was
                     ' started with a command line.
-                    If cmdline = "" Then AboutDialog.Show(CType(Me, IWin32Window))
+                    If cmdline = "" Then AboutDialog.Show(Me)
                 End If
 
             Catch ex As Exception

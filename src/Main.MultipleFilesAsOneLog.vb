@@ -434,7 +434,7 @@ nächste:
                 End If
                 txtStats.Text &= "Vertical speed  : " & VertSpeedMin / 100 & "  " & Math.Round(CDbl(VertSpeedAvg) / CDbl(totalcount + 1) / 100, 2) & "  " & VertSpeedMax / 100 & " m/s" & vbNewLine
                 ' cm/s * 3.6 / 100 gives km/h. For example, 1000 cm/s gives 36 km/h.
-                txtStats.Text &= "Max speed       : " & Math.Round(CDbl(MaxSpeed) * 3.6 / 100, 1) & " km/h" & vbNewLine
+                txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & TargetDistMax / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
@@ -449,7 +449,7 @@ nächste:
                 End If
                 txtStats.Text &= "Vertical speed  : " & Math.Round(VertSpeedMin * 0.0328084, 2) & "  " & Math.Round(CDbl(VertSpeedAvg) / CDbl(totalcount + 1) * 0.0328084, 2) & "  " & Math.Round(VertSpeedMax * 0.0328084, 2) & " ft/s" & vbNewLine
                 ' cm/s * 2.236936 / 100 gives mph. For example, 1000 cm/s gives about 22.4 mph.
-                txtStats.Text &= "Max speed       : " & Math.Round(CDbl(MaxSpeed) * 2.236936 / 100, 1) & " mph" & vbNewLine
+                txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & TargetDistMax * 0.0328083 & " ft" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance * 3.28083, 1) & " ft / " & Math.Round(MaxDistanceWithAlt * 3.28083, 1) & " ft" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(FlightDistanceWithAlt * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine

@@ -48,7 +48,7 @@ Partial Public Class Main
             writer.WriteLine("MKCourseCustomMapFile=" & Map.OpenFileDialog2.FileName)
             ' Always writes exactly ten recent map lines, one key repeated per entry.
             For i As Integer = 0 To 9
-                writer.WriteLine("MKCourseRecentMapFile=" & CStr(Map.RecentMaps(i)))
+                writer.WriteLine("MKCourseRecentMapFile=" & Map.RecentMaps(i))
             Next
             writer.WriteLine("MKCourseSettings=" & MapSettingsStr.Substring(0, MapSettingsStr.Length - 1))
             writer.WriteLine("MKPlayerWindowX/Y/VIS=" & MKPlayerPos.X & "," & MKPlayerPos.Y & "," & CInt(Player.Visible) + 1)
@@ -382,7 +382,7 @@ Partial Public Class Main
         If msgret <> Windows.Forms.DialogResult.Cancel Then
 
             Me.TVLog.Enabled = False
-            CType(Player, Form).Text = "Player"
+            Player.Text = "Player"
             If Player.TimerPlayer.Enabled = True Then Player.btnStop_Click()
 
             TVLog.Cursor = Cursors.WaitCursor
