@@ -261,14 +261,13 @@ Partial Public Class Main
 
         isUpdatingTV = True
         Try
-            Dim tvupdate As TreeView = TVLog
             Dim c As Long
             For Each l As _LOGDIR In LogFiles
                 ' The placeholder entry counts as one log, so an empty GPX folder adds 1 to the
                 ' total shown in lblLogsStat.
                 c += l.logfile.Length
             Next
-            With tvupdate
+            With TVLog
                 .SuspendLayout()
                 Me.pbReload.Visible = False
                 TVLog.Nodes.Clear()
@@ -323,7 +322,6 @@ Partial Public Class Main
             Catch ex As Exception
             End Try
 
-            tvupdate = Nothing
             Application.DoEvents()
         Catch ex As Exception
             MsgBox("Error while creating Treeview" & vbNewLine & "Error:" & vbNewLine & ex.Message.ToString, MsgBoxStyle.Critical, "MK GPXTool - Error")
