@@ -98,8 +98,8 @@ Partial Public Class Main
                     TouchdownDate = Date.MinValue
 
 
-                    Dim StreamTest As FileStream = New FileStream(flight.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
-                    Dim LogReader As StreamReader = New StreamReader(StreamTest, System.Text.Encoding.UTF8)
+                    Dim LogStream As FileStream = New FileStream(flight.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
+                    Dim LogReader As StreamReader = New StreamReader(LogStream, System.Text.Encoding.UTF8)
 
                     Dim fff As Long
                     Try
@@ -144,7 +144,7 @@ Partial Public Class Main
                         TotalNumberOfFiles = TotalNumberOfFiles + 1
 
                         LogReader.Close()
-                        StreamTest.Close()
+                        LogStream.Close()
 
                         If LogDirsParsing = False Then
                             tsPb.Visible = False
@@ -155,7 +155,7 @@ Partial Public Class Main
                     Catch ex As Exception
 
                         LogReader.Close()
-                        StreamTest.Close()
+                        LogStream.Close()
 
                     End Try
 
