@@ -101,7 +101,7 @@ Partial Public Class Main
                     Dim LogStream As FileStream = New FileStream(flight.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
                     Dim LogReader As StreamReader = New StreamReader(LogStream, System.Text.Encoding.UTF8)
 
-                    Dim fff As Long
+                    Dim LineIndex As Long
                     Try
 
                         Application.DoEvents()
@@ -114,19 +114,19 @@ Partial Public Class Main
                         ' Only the first 121 lines (all of a shorter file) are scanned, and the loop
                         ' stops at the first <ele_raw>. The position and time kept are the last
                         ' ones seen before it.
-                        For fff = 0 To Math.Min(120, lines.Length - 1)
-                            If lines(fff).StartsWith("<trkpt") Then
-                                TakeOffLatti = gStrHeaderOfLine("lat=", " lon=", lines(fff))
-                                TakeOffLongi = gStrHeaderOfLine("lon=", ">", lines(fff))
+                        For LineIndex = 0 To Math.Min(120, lines.Length - 1)
+                            If lines(LineIndex).StartsWith("<trkpt") Then
+                                TakeOffLatti = gStrHeaderOfLine("lat=", " lon=", lines(LineIndex))
+                                TakeOffLongi = gStrHeaderOfLine("lon=", ">", lines(LineIndex))
 
                             End If
 
 
-                            If lines(fff).StartsWith("<time>") Then TakeoffDate = CDate(lines(fff).Replace("<time>", "").Replace("</time>", ""))
+                            If lines(LineIndex).StartsWith("<time>") Then TakeoffDate = CDate(lines(LineIndex).Replace("<time>", "").Replace("</time>", ""))
 
-                            If lines(fff).StartsWith("<ele_raw>") Then
+                            If lines(LineIndex).StartsWith("<ele_raw>") Then
 
-                                TakeOffAltit = ToDouble(lines(fff).Replace("ele_raw", "").Replace("<", "").Replace("/", "").Replace(">", ""))
+                                TakeOffAltit = ToDouble(lines(LineIndex).Replace("ele_raw", "").Replace("<", "").Replace("/", "").Replace(">", ""))
                                 ' Converts metres to feet, so 100 m gives 328.083 ft.
                                 If UNIT = 2 Then TakeOffAltit = Math.Round(CDbl(TakeOffAltit) * 3.28083, 3)
                                 Exit For
