@@ -46,7 +46,7 @@ Partial Public Class Main
         Dim AvgMagnetInc As Double
         Dim ErrorCodesNavi() As Integer
         Dim FCFlagsCounter() As Integer
-        Dim NCFlagNotLSB As Integer
+        Dim NCRangeLimitCounter As Integer
         Dim Watt As Double
         Dim DistLOS As Double
         Dim DistTarget As Double
@@ -396,9 +396,9 @@ Partial Public Class Main
 
                                     'Get the NCFlag Navi Problem
                                     If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.StartsWith("0x") Then
-                                        If (CInt(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCFlagNotLSB += 1
+                                        If (CInt(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCRangeLimitCounter += 1
                                     Else
-                                        If (CInt("&H" & MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCFlagNotLSB += 1
+                                        If (CInt("&H" & MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCRangeLimitCounter += 1
                                     End If
 
                                 Next 'For ActualTrack = ActualTrackIndex To LastGoodGPSIndex
@@ -594,10 +594,10 @@ Partial Public Class Main
             ErrorStatus = True
         End If
 
-        'Print out NotLSB errors
-        If NCFlagNotLSB > 0 Then
+        'Print out NC range limit errors
+        If NCRangeLimitCounter > 0 Then
             If ErrorStatus = False Then txtStats.Text &= "Errors / warnings:"
-            txtStats.Text &= vbNewLine & "NC-Flag """ & NCFlagsStrings(3) & """ (2) occured " & NCFlagNotLSB & " times!"
+            txtStats.Text &= vbNewLine & "NC-Flag """ & NCFlagsStrings(3) & """ (2) occured " & NCRangeLimitCounter & " times!"
             ErrorStatus = True
         End If
 
