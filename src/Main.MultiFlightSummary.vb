@@ -56,7 +56,7 @@ Partial Public Class Main
         Dim TimeSpent As Long
         Dim TimeSpentBatt As Long
 
-        Dim ElevationDelta As Double
+        Dim FlightDistanceWithAlt As Double
         Dim ActualTrackIndex As Long
         Dim LastGoodGPSIndex As Long
         Dim ActualTrack As Long
@@ -294,10 +294,10 @@ Partial Public Class Main
                                             End If
 
                                             ' FlightDistance sums the ground distance only, while
-                                            ' ElevationDelta sums the 3D path including the height
+                                            ' FlightDistanceWithAlt sums the 3D path including the height
                                             ' change.
                                             FlightDistance = FlightDistance + dz
-                                            ElevationDelta = ElevationDelta + elevationNew
+                                            FlightDistanceWithAlt = FlightDistanceWithAlt + elevationNew
 
                                         End If
                                     End If
@@ -467,7 +467,7 @@ Partial Public Class Main
                 txtStats.Text &= "Max speed:        " & MaxSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist & " cm" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1
                 txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (PointCount + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
                 If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
@@ -476,7 +476,7 @@ Partial Public Class Main
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2
                 txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (PointCount + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
                 If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MinElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MaxElevationRaw * 3.28083, 3) & " ft" & vbNewLine
@@ -485,7 +485,7 @@ Partial Public Class Main
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist * 0.0328083 & " ft" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget * 3.28083, 1) & " ft" & " / " & Math.Round(DistLOS * 3.28083, 1) & " ft" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(ElevationDelta * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(FlightDistanceWithAlt * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
         End Select
 
         txtStats.Text &= "Sats    : " & MinSat & "  " & Math.Round(AvgSat / (PointCount + 1), 0) & "  " & MaxSat & vbNewLine
