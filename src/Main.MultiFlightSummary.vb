@@ -222,8 +222,8 @@ Partial Public Class Main
                                         Dim dx As Double
                                         Dim dz As Double
                                         Dim latdiff As Double
-                                        Dim elevationNew As Double
-                                        Dim elevationTarget As Double
+                                        Dim segmentWithAlt As Double
+                                        Dim losDistance As Double
                                         Dim elevationDiff As Double
 
 
@@ -248,19 +248,19 @@ Partial Public Class Main
                                             ' distance and the height. In barometer mode the raw
                                             ' altimeter unit is 5 cm, so a raw value of 400 is 20
                                             ' m, and with dz = 30 m the line of sight is 36.1 m.
-                                            elevationTarget = Math.Pow((Math.Pow(dz, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(ActualTrack).ele, 2)), 0.5)
+                                            losDistance = Math.Pow((Math.Pow(dz, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(ActualTrack).ele, 2)), 0.5)
 
                                             ' Barometer elevation used for LOS
                                         Else
-                                            elevationTarget = Math.Pow((Math.Pow(dz, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Altimeter(0)) * 5 / 100), 2)), 0.5)
+                                            losDistance = Math.Pow((Math.Pow(dz, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Altimeter(0)) * 5 / 100), 2)), 0.5)
                                         End If
 
                                         ' Too large measurement values usually indicates a wrong or non functional GPS sensor
                                         If dz > 5000 Then dz = 0
-                                        If elevationTarget > 5000 Then elevationTarget = 0
+                                        If losDistance > 5000 Then losDistance = 0
 
                                         If DistTarget < dz Then DistTarget = dz
-                                        If DistLOS < elevationTarget Then DistLOS = elevationTarget
+                                        If DistLOS < losDistance Then DistLOS = losDistance
 
                                         ' A segment is added only when the previous point exists
                                         ' and lies at or after the first valid fix. Segment
@@ -282,7 +282,7 @@ Partial Public Class Main
                                                     elevationDiff = elevationDiff * -1
                                                 End If
 
-                                                elevationNew = Math.Pow((Math.Pow(dz, 2) + Math.Pow(elevationDiff, 2)), 0.5)
+                                                segmentWithAlt = Math.Pow((Math.Pow(dz, 2) + Math.Pow(elevationDiff, 2)), 0.5)
 
                                                 ' Barometer elevation used for LOS
                                             Else
@@ -290,14 +290,14 @@ Partial Public Class Main
                                                 If elevationDiff < 0 Then
                                                     elevationDiff = elevationDiff * -1
                                                 End If
-                                                elevationNew = Math.Pow((Math.Pow(dz, 2) + Math.Pow((elevationDiff * 5 / 100), 2)), 0.5)
+                                                segmentWithAlt = Math.Pow((Math.Pow(dz, 2) + Math.Pow((elevationDiff * 5 / 100), 2)), 0.5)
                                             End If
 
                                             ' FlightDistance sums the ground distance only, while
                                             ' FlightDistanceWithAlt sums the 3D path including the height
                                             ' change.
                                             FlightDistance = FlightDistance + dz
-                                            FlightDistanceWithAlt = FlightDistanceWithAlt + elevationNew
+                                            FlightDistanceWithAlt = FlightDistanceWithAlt + segmentWithAlt
 
                                         End If
                                     End If
