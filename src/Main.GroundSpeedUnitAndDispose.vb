@@ -22,7 +22,7 @@ Partial Public Class Main
 
         ' Both arrays need at least ten entries, and index p pairs each selection list with its
         ' view.
-        For p As Integer = 0 To 9
+        For p As Integer = 0 To _graphView.Length - 1
             For i As Integer = 0 To _graphValues(p).lwSel.Items.Count - 1
                 ' A view redraws once per matching item, so a duplicate "GroundSpeed" entry
                 ' redraws it again.

@@ -30,7 +30,7 @@ Partial Public Class Main
 
                 ' Resets all ten graph views and the flags view (index 10) to their defaults
                 ' first. Keys missing from the file then keep the defaults.
-                For g As Integer = 0 To 9
+                For g As Integer = 0 To _graphView.Length - 1
                     _graphValues(g).btnDefault_Click(Me, Nothing)
                 Next
                 _graphValues(10).btnDefault_Click(Me, Nothing)
@@ -259,7 +259,7 @@ Partial Public Class Main
                                         ' raises an exception here, which ends in the error
                                         ' dialog. Without MKGraphValues10 the defaults stay.
                                         If i = 9 Then
-                                            For gv As Integer = 0 To 9
+                                            For gv As Integer = 0 To _graphView.Length - 1
                                                 _graphValues(gv).ClearItems()
                                                 For j As Integer = 0 To garray(gv).garray.Length - 1
                                                     If garray(gv).garray(j) <> "" Then
@@ -297,7 +297,7 @@ Partial Public Class Main
                     ' Only forces sizable borders. When the option is checked, the views keep
                     ' their current style.
                     If Not BorderlessGraphViewsToolStripMenuItem.Checked Then
-                        For k As Integer = 0 To 9
+                        For k As Integer = 0 To _graphView.Length - 1
                             _graphView(k).FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
                         Next
                     End If

@@ -8,7 +8,7 @@ Partial Public Class Main
     Private Sub RestoreAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RestoreAllToolStripMenuItem.Click
         ' Ten graph windows, indices 0 to 9. DoEvents lets each window redraw before the next is
         ' restored.
-        For x As Integer = 0 To 9
+        For x As Integer = 0 To _graphView.Length - 1
             If _graphView(x).Visible Then
                 _graphView(x).WindowState = FormWindowState.Normal
             End If

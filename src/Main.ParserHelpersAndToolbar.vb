@@ -215,7 +215,7 @@ Partial Public Class Main
         GraphViewFlags.Visible = False
 
         ' Assumes exactly ten graph views, one for each menu item.
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To _graphView.Length - 1
             _graphView(i).Visible = False
         Next
         UpdateOpenGraphsIndicator()

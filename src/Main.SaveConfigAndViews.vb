@@ -52,7 +52,7 @@ Partial Public Class Main
             Next
             writer.WriteLine("MKCourseSettings=" & MapSettingsStr.Substring(0, MapSettingsStr.Length - 1))
             writer.WriteLine("MKPlayerWindowX/Y/VIS=" & MKPlayerPos.X & "," & MKPlayerPos.Y & "," & CInt(Player.Visible) + 1)
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To _graphView.Length - 1
                 writer.WriteLine("MKGraphWindow" & i + 1 & "X/Y/W/H/VIS/SMOOTH=" & MKGraphPos(i).X & "," & MKGraphPos(i).Y & "," & MKGraphSiz(i).Width & "," & MKGraphSiz(i).Height & "," & CInt(_graphView(i).Visible) + 1 & "," & CInt(_graphValues(i).cbSmoothing.Checked) + 1)
                 writer.Write("MKGraphValues" & i + 1 & "=")
                 cmds = ""
@@ -77,7 +77,7 @@ Partial Public Class Main
             writer.Write("MKGraphNames=")
             ' Always emits ten fields, one per graph slot, with an empty field for a missing view;
             ' commas inside a name become §§ so they cannot split the list.
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To _graphView.Length - 1
                 If _graphView(i) IsNot Nothing Then
                     cmds &= _graphView(i).GVName.Replace(",", "§§") & ","
                 Else
@@ -183,7 +183,7 @@ Partial Public Class Main
         ' Views are redrawn only when a track is loaded; minimized or hidden graphs are skipped.
         If MKGPX.trk.trkseg.trkpt IsNot Nothing Then
             ShowGPXData()
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To _graphView.Length - 1
                 If _graphView(i).Visible = True And _graphView(i).WindowState <> FormWindowState.Minimized Then _graphView(i).UpdateGraph(True, True, True)
             Next
             If GridView.Visible Then
@@ -310,7 +310,7 @@ Partial Public Class Main
         ' The two branches add and subtract the same border amounts, so toggling twice restores
         ' the original window size.
         If BorderlessGraphViewsToolStripMenuItem.Checked = True Then
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To _graphView.Length - 1
                 ' Layout is suspended so the style and size changes are laid out once.
                 _graphView(i).SuspendLayout()
                 _graphView(i).FormBorderStyle = Windows.Forms.FormBorderStyle.None
@@ -319,7 +319,7 @@ Partial Public Class Main
                 _graphView(i).ResumeLayout()
             Next
         Else
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To _graphView.Length - 1
                 _graphView(i).SuspendLayout()
                 _graphView(i).FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
                 _graphView(i).Height -= WindowBoarderHeight
@@ -409,7 +409,7 @@ Partial Public Class Main
     Private Sub UpdateViews()
         ' The status text timer is off while views redraw and switched back on at the end.
         TimerResetStatusText.Enabled = False
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To _graphView.Length - 1
             If _graphView(i).Visible = True And _graphView(i).WindowState <> FormWindowState.Minimized Then _graphView(i).UpdateGraph(True, True, True)
         Next
         If GridView.Visible Then
@@ -433,7 +433,7 @@ Partial Public Class Main
 
 
     Private Sub MinimizeAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MinimizeAllToolStripMenuItem.Click
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To _graphView.Length - 1
             If _graphView(i).Visible = True Then _graphView(i).WindowState = FormWindowState.Minimized
             ' DoEvents lets each window process its minimize before the next one is changed.
             Application.DoEvents()

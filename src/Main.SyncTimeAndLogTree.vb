@@ -35,7 +35,7 @@ Partial Public Class Main
                 End If
                 ' A view is never re-synced if it raised the change. When one graph view is the
                 ' sender, every other graph view is synced even if hidden or minimized.
-                For i As Integer = 0 To 9
+                For i As Integer = 0 To _graphView.Length - 1
                     If sender.Name <> "GraphView" And _graphView(i).Visible = True And _graphView(i).WindowState <> FormWindowState.Minimized Then _graphView(i).SyncTime()
                     If sender.Name = "GraphView" AndAlso sender.Index <> i Then _graphView(i).SyncTime()
                 Next
@@ -205,7 +205,7 @@ Partial Public Class Main
         GridView.tsbExportCSV.Enabled = False
 
         ' Only graph views that are shown are cleared.
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To _graphView.Length - 1
             If _graphView(i).Visible = True And _graphView(i).WindowState <> FormWindowState.Minimized Then _graphView(i).Clear()
         Next
         If Player.TimerPlayer.Enabled = True Then Player.btnStop_Click()

@@ -287,7 +287,7 @@ Partial Public Class Main
         AboutDialog.Text = Me.Text
 
         'only used when starting main -> dialog not yet exist!
-        For j = 0 To 9
+        For j = 0 To _graphView.Length - 1
             ' All graph windows are created up front, so later code can index _graphView(0–9) and
             ' _graphValues(0–10) without null checks.
             _graphView(j) = New GraphView
