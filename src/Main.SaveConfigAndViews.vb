@@ -47,7 +47,7 @@ Partial Public Class Main
             Next
             writer.WriteLine("MKCourseCustomMapFile=" & Map.OpenFileDialog2.FileName)
             ' Always writes exactly ten recent map lines, one key repeated per entry.
-            For i As Integer = 0 To 9
+            For i As Integer = 0 To Map.RecentMaps.Length - 1
                 writer.WriteLine("MKCourseRecentMapFile=" & Map.RecentMaps(i))
             Next
             writer.WriteLine("MKCourseSettings=" & MapSettingsStr.Substring(0, MapSettingsStr.Length - 1))
