@@ -501,7 +501,7 @@ SetDir:
             Dim fs As FileStream = Nothing
             Dim sr As StreamReader = Nothing
             Dim tmpstr As String = ""
-            For z = 1 To 5
+            For z = 1 To ConfigPaths.Length
                 If z = 1 Then
                     tmpstr = Application.StartupPath & "\IxdaNia.ini"
                 Else
@@ -535,7 +535,7 @@ SetDir:
     ''' Expects exactly five drop-down items in slot order and at least five entries in ConfigPaths.
     ''' </summary>
     Public Sub UpdateConfigPaths()
-        For x = 0 To 4
+        For x = 0 To ConfigPaths.Length - 1
             If Not ConfigPaths(x) = "" Then
                 tsddbConfig.DropDownItems(x).Text = "Config " & x + 1 & " (" & ConfigPaths(x) & ")"
             Else
