@@ -60,7 +60,7 @@ Partial Public Class Main
                     ' Indexes 0 to 9 buffer the ten graph views' values, and only fgarray(10) is
                     ' used, for the flags view.
                     Dim garray(10), fgarray(10) As garray
-                    Dim tmpbool As Boolean = False
+                    Dim isSelected As Boolean = False
 
                     Do Until SRinf.EndOfStream
                         ' Each line is written into slot 0 of whatever array tmpstr currently
@@ -84,15 +84,15 @@ Partial Public Class Main
                                     ' out-of-range entry throws.
                                     GridViewValues.lwSel.Items.Add(SingleValues(i), DataValueNames(CInt(SingleValues(i))), SingleValues(i)).ToolTipText = DataValueDesc(CInt(SingleValues(i)))
                                 Next
-                                tmpbool = False
+                                isSelected = False
                                 ' Every index not listed as selected goes to the available list.
-                                ' tmpbool is cleared for each index.
+                                ' isSelected is cleared for each index.
                                 For j As Integer = 0 To DataValueNames.Length - 1
                                     For Each Str As String In SingleValues
-                                        If CDbl(Str) = j Then tmpbool = True : Exit For
+                                        If CDbl(Str) = j Then isSelected = True : Exit For
                                     Next
-                                    If Not tmpbool Then GridViewValues.lwAvail.Items.Add(j.ToString, DataValueNames(j), j).ToolTipText = DataValueDesc(j)
-                                    tmpbool = False
+                                    If Not isSelected Then GridViewValues.lwAvail.Items.Add(j.ToString, DataValueNames(j), j).ToolTipText = DataValueDesc(j)
+                                    isSelected = False
                                 Next
                             Case "MKToolWindowX/Y/W/H"
                                 tmpstr = tmpstr(0).Replace("MKToolWindowX/Y/W/H=", "").Split(CChar(","))
@@ -186,10 +186,10 @@ Partial Public Class Main
                                 Next
                                 For k As Integer = 0 To GraphFlagsNames.Length - 1
                                     For Each Str As String In fgarray(10).garray
-                                        If Str <> "" AndAlso Str = GraphFlagsNames(k) Then tmpbool = True : Exit For
+                                        If Str <> "" AndAlso Str = GraphFlagsNames(k) Then isSelected = True : Exit For
                                     Next
-                                    If Not tmpbool Then _graphValues(10).lwAvail.Items.Add(GraphFlagsNames(k), GraphFlagsNames(k), k)
-                                    tmpbool = False
+                                    If Not isSelected Then _graphValues(10).lwAvail.Items.Add(GraphFlagsNames(k), GraphFlagsNames(k), k)
+                                    isSelected = False
                                 Next
                             Case "UNIT(0=RAW/1=METRIC/2=INCH)"
                                 ' UNIT is stored even when it is not 0, 1 or 2, but then no unit
@@ -269,10 +269,10 @@ Partial Public Class Main
                                                 ' Reuses i, which is not read again after this loop.
                                                 For i = 0 To GraphValuesNames.Length - 1
                                                     For Each Str As String In garray(gv).garray
-                                                        If Str <> "" AndAlso CDbl(Str) = i Then tmpbool = True : Exit For
+                                                        If Str <> "" AndAlso CDbl(Str) = i Then isSelected = True : Exit For
                                                     Next
-                                                    If Not tmpbool Then _graphValues(gv).lwAvail.Items.Add(i.ToString, GraphValuesNames(i), i)
-                                                    tmpbool = False
+                                                    If Not isSelected Then _graphValues(gv).lwAvail.Items.Add(i.ToString, GraphValuesNames(i), i)
+                                                    isSelected = False
                                                 Next
                                             Next
                                         End If
