@@ -20,19 +20,15 @@ Partial Public Class Main
         Dim filecount As Long
         Dim totalcount As Long
         Dim totalbattduration As Long
-        Dim StartDate, EndDate As Date
         Dim MultiLogDuration As Long
         'Statistikken
         Dim GPSElevationMin As Double 'Min Elevation [m]
         Dim GPSElevationMax As Double 'Max Elevation [m]
-        Dim GPSElevationAvg As Double 'Avg Elevation [m]
         Dim BAROElevationMin As Long 'Min Altitude [m]
-        Dim BAROElevationMax As Long 'Max Altitude [m]
         Dim BAROElevationAvg As Long
         Dim SatsMin As String
         Dim SatsMax As String
         Dim SatsAvg As String
-        Dim SpeedAvg As String
         Dim VoltMin As String
         Dim VoltMax As String
         Dim CurrMin As Single
@@ -44,8 +40,6 @@ Partial Public Class Main
         Dim motorTempMin() As Double
         Dim motorTempMax() As Double
         Dim motorTempAvg() As Double
-        Dim videoDuration As Long
-        Dim ProblemsfoundStr As String
         Dim watts As Double
         Dim wattsMin As Double
         Dim wattMax As Double
@@ -65,8 +59,6 @@ Partial Public Class Main
         Dim MagnetInclinatioMin As Double = 99999
         Dim MagnetInclinatioMax As Double
         Dim MagnetInclinatioAvg As Double
-        Dim GPSDistance As Double
-        Dim GPSDistanceWithAlt As Double
         Dim DIST As Double
         Dim DIST2 As Double
         Dim MaxDistance As Double
@@ -76,24 +68,18 @@ Partial Public Class Main
         'temp vars
         Dim GPSElevationAvgConst As Double
         Dim ff As Long
-        Dim motorCurrentAvgConst() As Double
         Dim StartDateComp As New DateTime
         Dim EndDateComp As New DateTime
         Dim GPSElevationRAWMIN, GPSElevationRAWMax, GPSElevationRAWAvg As Double
         Dim GPSElevationRAWCount As Long
-        Dim BatDurationAccumulated As Long
         Dim CapacityAccumulated As Long
         Dim FC_I2C_ErrorCounter_Accu As Long
         Dim FC_SPI_ErrorCounter_Accu As Long
         Dim errorCodes(ErrorCodesNaviStrings.Length - 1) As Integer
-        Dim gpsMode(7) As Integer
         NCFlags = 0
         ' Sentinel compared again in the output to hide the raw GPS line when no nonzero ele_raw
         ' was seen.
         GPSElevationRAWMIN = 99999999999
-        Dim BatWattMin As Double = 0
-        Dim TotalBatWattLogCalc As Double = 0
-        Dim TotalBatWattTrackCount As Long = 0
 
         ' Sentinels: a start far in the future and an end far in the past, so the first loaded
         ' file replaces both.
@@ -151,7 +137,6 @@ Partial Public Class Main
         SatsMax = "0"
         SatsMin = "255"
         SatsAvg = "0"
-        SpeedAvg = "0"
         VoltMin = "99999"
         VoltMax = "0"
         CurrMin = 99999
@@ -165,7 +150,6 @@ Partial Public Class Main
         ReDim motorTempMin(12 - 1)
         ReDim motorTempMax(12 - 1)
         ReDim motorTempAvg(12 - 1)
-        ReDim motorCurrentAvgConst(12 - 1)
         wattsMin = 99999
         VertSpeedMin = 999999999999999999
         MagnetMin = 99999
