@@ -67,9 +67,6 @@ Partial Public Class Main
         Dim MotorBLTempMin(11) As Double
         Dim MotorBLTempSum(11) As Double
         Dim MotorBLTempMax(11) As Double
-        'minimum for the current throttle value
-        Dim MotorMinThrottle(11) As Double
-        Dim MotorMaxThrottle(11) As Double
         'Wattage
         Dim WattageMin As Double = 99999
         Dim VSpeedMin As Long = 999999999999999999
@@ -78,7 +75,6 @@ Partial Public Class Main
         Dim LaserMeasurementMin As Double
         'ErrorCodesNaviStrings
         Dim ErrorCodesNaviStringsCount(0 To ErrorCodesNaviStrings.Length - 1) As Integer
-        Dim FCFlagsStringsCount(0 To 7) As Integer
         Dim FCFlags2StringsCount(0 To 2) As Integer
         Dim NCFlagsStringsCount As Integer
 

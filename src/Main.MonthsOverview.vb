@@ -20,7 +20,6 @@ Partial Public Class Main
         Dim TakeoffDate As Date
         Dim TouchdownDate As Date
         Dim TotalFlightTimeInSecs As Long
-        Dim TotalFileSizeInMB As Double
         Dim TotalNumberOfFiles As Long
         Dim ShowHeaders As Boolean
         Dim UnitX As String
