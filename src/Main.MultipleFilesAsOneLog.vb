@@ -66,7 +66,7 @@ Partial Public Class Main
         Dim FlightDistance As Double
         Dim FlightDistanceWithAlt As Double
         'temp vars
-        Dim GPSElevationAvgConst As Double
+        Dim GPSElevationAvg As Double
         Dim ff As Long
         Dim StartDateComp As New DateTime
         Dim EndDateComp As New DateTime
@@ -241,7 +241,7 @@ Partial Public Class Main
                         '1st method
                         If MKGPX.trk.trkseg.trkpt(i).ele > GPSElevationMax Then GPSElevationMax = MKGPX.trk.trkseg.trkpt(i).ele
                         If MKGPX.trk.trkseg.trkpt(i).ele < GPSElevationMin Then GPSElevationMin = MKGPX.trk.trkseg.trkpt(i).ele
-                        GPSElevationAvgConst += MKGPX.trk.trkseg.trkpt(i).ele
+                        GPSElevationAvg += MKGPX.trk.trkseg.trkpt(i).ele
                         'laser
                         If HasLaser Then
                             If MKGPX.trk.trkseg.trkpt(i).ext.Laser > LaserMax Then LaserMax = MKGPX.trk.trkseg.trkpt(i).ext.Laser
@@ -397,7 +397,7 @@ nächste:
         ' them to metres, m/s and km/h. Case 2 converts them to feet, ft/s and mph.
         Select Case UNIT
             Case 0  '=metric
-                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & GPSElevationRAWMIN & "  " & Math.Round(GPSElevationRAWAvg, 3) & "  " & GPSElevationRAWMax & " m" & vbNewLine
                 txtStats.Text &= "Altitude(Barom.): " & BAROElevationMin & "  " & Math.Round(BAROElevationAvg / (totalcount + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
                 If HasLaser Then
@@ -409,7 +409,7 @@ nächste:
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1 ' metric
-                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & GPSElevationRAWMIN & "  " & Math.Round(GPSElevationRAWAvg, 3) & "  " & GPSElevationRAWMax & " m" & vbNewLine
                 ' Baro counts * 5 / 100 gives metres. For example, 300 counts gives 15 m.
                 txtStats.Text &= "Altitude(Barom.): " & BAROElevationMin * 5 / 100 & "  " & Math.Round(CDbl(BAROElevationAvg) / CDbl(totalcount + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
@@ -424,7 +424,7 @@ nächste:
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2  '= us
                 ' 3.28083 ft per metre.
-                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(GPSElevationMin * 3.28083, 2) & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1) * 3.28083, 2) & "  " & Math.Round(GPSElevationMax * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(GPSElevationMin * 3.28083, 2) & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1) * 3.28083, 2) & "  " & Math.Round(GPSElevationMax * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round((GPSElevationRAWMIN * 3.28083), 3) & "  " & Math.Round((GPSElevationRAWAvg * 3.28083), 3) & "  " & Math.Round((GPSElevationRAWMax * 3.28083), 3) & " ft" & vbNewLine
                 ' 5 cm per count * 0.0328083 ft per cm.
                 txtStats.Text &= "Altitude(Barom.): " & Math.Round(BAROElevationMin * 5 * 0.0328083, 2) & "  " & Math.Round(CDbl(BAROElevationAvg) / CDbl(totalcount + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
