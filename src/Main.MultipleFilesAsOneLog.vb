@@ -59,8 +59,8 @@ Partial Public Class Main
         Dim MagnetInclinatioMin As Double = 99999
         Dim MagnetInclinatioMax As Double
         Dim MagnetInclinatioAvg As Double
-        Dim DIST As Double
-        Dim DIST2 As Double
+        Dim Distance As Double
+        Dim DistanceWithAlt As Double
         Dim MaxDistance As Double
         Dim MaxDistanceWithAlt As Double
         Dim FlightDistance As Double
@@ -204,38 +204,38 @@ Partial Public Class Main
                             Dim dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
                             Dim bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
                             Dim dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
-                            DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
+                            Distance = Math.Sqrt(dx * dx + dy * dy) * 1000
                             If UseGPSElevationForLOSToolStripMenuItem.Checked Then
                                 'use gps height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(i).ele, 2), 0.5)
+                                DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(i).ele, 2), 0.5)
                             Else
                                 'use baro height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
+                                DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
                             End If
                             'fix gps track jumping to zero (could happend with 48 sat version)
                             ' >5000 m >5000m alt (skip gps)
-                            If DIST > 5000 Then DIST = 0
-                            If DIST2 > 5000 Then DIST2 = 0
+                            If Distance > 5000 Then Distance = 0
+                            If DistanceWithAlt > 5000 Then DistanceWithAlt = 0
                             'max dist
-                            If MaxDistance < DIST Then MaxDistance = DIST
-                            If MaxDistanceWithAlt < DIST2 Then MaxDistanceWithAlt = DIST2
+                            If MaxDistance < Distance Then MaxDistance = Distance
+                            If MaxDistanceWithAlt < DistanceWithAlt Then MaxDistanceWithAlt = DistanceWithAlt
 
                             'distance
                             If i > l And i > firstGoodGPS Then
                                 dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
                                 bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
                                 dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
-                                DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
+                                Distance = Math.Sqrt(dx * dx + dy * dy) * 1000
                                 If UseGPSElevationForLOSToolStripMenuItem.Checked Then
                                     Dim ca = Math.Abs(MKGPX.trk.trkseg.trkpt(i).ele - MKGPX.trk.trkseg.trkpt(i - 1).ele)
-                                    DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(ca, 2), 0.5)
+                                    DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow(ca, 2), 0.5)
                                 Else
                                     Dim ca = Math.Abs(ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) - ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).ext.Altimeter(0)))
-                                    DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ca * 5 / 100), 2), 0.5)
+                                    DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow((ca * 5 / 100), 2), 0.5)
                                 End If
                                 'distance
-                                FlightDistance += DIST
-                                FlightDistanceWithAlt += DIST2
+                                FlightDistance += Distance
+                                FlightDistanceWithAlt += DistanceWithAlt
                             End If
                         End If
                         '1st method
