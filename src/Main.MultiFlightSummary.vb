@@ -8,7 +8,7 @@ Partial Public Class Main
     Private Sub btnCalcSumm_Click(sender As System.Object, e As System.EventArgs) Handles btnCalcSumm.Click
         Dim BadGPXCounter As Long
         Dim TotalCount As Long
-        Dim FlightTime As Long
+        Dim PointCount As Long
         Dim LogNumber As Long
         Dim ParsedCounter As Integer
         Dim MaxHeight As Double
@@ -46,17 +46,17 @@ Partial Public Class Main
         Dim AvgMagnetInc As Double
         Dim ErrorCodesNavi() As Integer
         Dim FCFlagsCounter() As Integer
-        Dim NCFlagNotLSB As Integer
-        Dim tmpDbl2 As Double
+        Dim NCRangeLimitCounter As Integer
+        Dim Watt As Double
         Dim DistLOS As Double
         Dim DistTarget As Double
         Dim ErrorStatus As Boolean
-        Dim tdt1 As New DateTime(2300, 12, 31)
-        Dim tdt2 As New DateTime(1000, 12, 31)
+        Dim StartDate As New DateTime(2300, 12, 31)
+        Dim EndDate As New DateTime(1000, 12, 31)
         Dim TimeSpent As Long
         Dim TimeSpentBatt As Long
 
-        Dim ElevationDelta As Double
+        Dim FlightDistanceWithAlt As Double
         Dim ActualTrackIndex As Long
         Dim LastGoodGPSIndex As Long
         Dim ActualTrack As Long
@@ -80,11 +80,11 @@ Partial Public Class Main
         End If
 
         'Find how many logs are checked
-        For CountI As Integer = 0 To TVLog.Nodes.Count - 1
-            For ActualGPX As Integer = 0 To TVLog.Nodes(CountI).Nodes.Count - 1
-                For TrackI As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes.Count - 1
-                    For TotalTime As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes.Count - 1
-                        If TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Checked Then TotalCount = TotalCount + 1
+        For YearI As Integer = 0 To TVLog.Nodes.Count - 1
+            For MonthI As Integer = 0 To TVLog.Nodes(YearI).Nodes.Count - 1
+                For DayI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes.Count - 1
+                    For FileI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes.Count - 1
+                        If TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Checked Then TotalCount = TotalCount + 1
                     Next
                 Next
             Next
@@ -140,10 +140,10 @@ Partial Public Class Main
         ReDim ErrorCodesNavi(ErrorCodesNaviStrings.Length - 1)
         ' Three counters: flag 4 of FCFlags2(0), flag 5 of FCFlags2(0), and flag 2 of FCFlags2(1).
         ReDim FCFlagsCounter(2)
-        ' Despite the names, MaxElevationRaw keeps the smallest nonzero raw value and
-        ' MinElevationRaw the largest. The starting value doubles as the "no raw data" marker
+        ' MinElevationRaw keeps the smallest nonzero raw value and MaxElevationRaw the
+        ' largest. The starting value doubles as the "no raw data" marker
         ' tested in the output.
-        MaxElevationRaw = 99999999999.0
+        MinElevationRaw = 99999999999.0
 
         firstGoodGPS = -1
 
@@ -155,11 +155,11 @@ Partial Public Class Main
 
         'Need to check each track - could be time consuming for multi-track flights!
         'Start by finding the log file that is checked
-        For CountI As Integer = 0 To TVLog.Nodes.Count - 1
-            For ActualGPX As Integer = 0 To TVLog.Nodes(CountI).Nodes.Count - 1
-                For TrackI As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes.Count - 1
-                    For TotalTime As Integer = 0 To TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes.Count - 1
-                        If TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Checked Then
+        For YearI As Integer = 0 To TVLog.Nodes.Count - 1
+            For MonthI As Integer = 0 To TVLog.Nodes(YearI).Nodes.Count - 1
+                For DayI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes.Count - 1
+                    For FileI As Integer = 0 To TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes.Count - 1
+                        If TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Checked Then
                             ' Counts every checked log reached, including bad ones, unlike
                             ' ParsedCounter.
                             LogNumber = LogNumber + 1
@@ -167,7 +167,7 @@ Partial Public Class Main
 
                             ' The results of this load are read back from MKGPX, BadGPXFile and
                             ' summloadabort.
-                            LoadGPX(TVLog.Nodes(CountI).Nodes(ActualGPX).Nodes(TrackI).Nodes(TotalTime).Name, False, False, LogNumber, TotalCount, False)
+                            LoadGPX(TVLog.Nodes(YearI).Nodes(MonthI).Nodes(DayI).Nodes(FileI).Name, False, False, LogNumber, TotalCount, False)
 
                             ' On abort the UI is restored and the loaded log released.
                             ' summloadabort is reset so the next run starts fresh, and no summary
@@ -199,10 +199,10 @@ Partial Public Class Main
                             ' The whole track is used, from point 0 to the last point.
                             LastGoodGPSIndex = MKGPX.trk.trkseg.trkpt.Length - 1
 
-                            ' FlightTime counts trackpoints, not seconds. It is the divisor for
+                            ' PointCount counts trackpoints, not seconds. It is the divisor for
                             ' every average, so two logs of 300 points each give 600, and the
                             ' averages divide by 601.
-                            FlightTime += LastGoodGPSIndex + 1
+                            PointCount += LastGoodGPSIndex + 1
                             ' Battery time comes from the logger's own FlightTime counter, last
                             ' point minus first. TimeSpent below comes from the timestamps
                             ' instead.
@@ -222,8 +222,8 @@ Partial Public Class Main
                                         Dim dx As Double
                                         Dim dz As Double
                                         Dim latdiff As Double
-                                        Dim elevationNew As Double
-                                        Dim elevationTarget As Double
+                                        Dim segmentWithAlt As Double
+                                        Dim losDistance As Double
                                         Dim elevationDiff As Double
 
 
@@ -248,19 +248,19 @@ Partial Public Class Main
                                             ' distance and the height. In barometer mode the raw
                                             ' altimeter unit is 5 cm, so a raw value of 400 is 20
                                             ' m, and with dz = 30 m the line of sight is 36.1 m.
-                                            elevationTarget = Math.Pow((Math.Pow(dz, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(ActualTrack).ele, 2)), 0.5)
+                                            losDistance = Math.Pow((Math.Pow(dz, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(ActualTrack).ele, 2)), 0.5)
 
                                             ' Barometer elevation used for LOS
                                         Else
-                                            elevationTarget = Math.Pow((Math.Pow(dz, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Altimeter(0)) * 5 / 100), 2)), 0.5)
+                                            losDistance = Math.Pow((Math.Pow(dz, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Altimeter(0)) * 5 / 100), 2)), 0.5)
                                         End If
 
                                         ' Too large measurement values usually indicates a wrong or non functional GPS sensor
                                         If dz > 5000 Then dz = 0
-                                        If elevationTarget > 5000 Then elevationTarget = 0
+                                        If losDistance > 5000 Then losDistance = 0
 
                                         If DistTarget < dz Then DistTarget = dz
-                                        If DistLOS < elevationTarget Then DistLOS = elevationTarget
+                                        If DistLOS < losDistance Then DistLOS = losDistance
 
                                         ' A segment is added only when the previous point exists
                                         ' and lies at or after the first valid fix. Segment
@@ -282,7 +282,7 @@ Partial Public Class Main
                                                     elevationDiff = elevationDiff * -1
                                                 End If
 
-                                                elevationNew = Math.Pow((Math.Pow(dz, 2) + Math.Pow(elevationDiff, 2)), 0.5)
+                                                segmentWithAlt = Math.Pow((Math.Pow(dz, 2) + Math.Pow(elevationDiff, 2)), 0.5)
 
                                                 ' Barometer elevation used for LOS
                                             Else
@@ -290,14 +290,14 @@ Partial Public Class Main
                                                 If elevationDiff < 0 Then
                                                     elevationDiff = elevationDiff * -1
                                                 End If
-                                                elevationNew = Math.Pow((Math.Pow(dz, 2) + Math.Pow((elevationDiff * 5 / 100), 2)), 0.5)
+                                                segmentWithAlt = Math.Pow((Math.Pow(dz, 2) + Math.Pow((elevationDiff * 5 / 100), 2)), 0.5)
                                             End If
 
                                             ' FlightDistance sums the ground distance only, while
-                                            ' ElevationDelta sums the 3D path including the height
+                                            ' FlightDistanceWithAlt sums the 3D path including the height
                                             ' change.
                                             FlightDistance = FlightDistance + dz
-                                            ElevationDelta = ElevationDelta + elevationNew
+                                            FlightDistanceWithAlt = FlightDistanceWithAlt + segmentWithAlt
 
                                         End If
                                     End If
@@ -329,10 +329,10 @@ Partial Public Class Main
                                     AvgCurr = AvgCurr + MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
 
                                     'calculate wattages
-                                    tmpDbl2 = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Voltage * MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
-                                    If MinWatt > tmpDbl2 Then MinWatt = tmpDbl2
-                                    If MaxWatt < tmpDbl2 Then MaxWatt = tmpDbl2
-                                    AvgWatt = AvgWatt + tmpDbl2
+                                    Watt = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Voltage * MKGPX.trk.trkseg.trkpt(ActualTrack).ext.Current
+                                    If MinWatt > Watt Then MinWatt = Watt
+                                    If MaxWatt < Watt Then MaxWatt = Watt
+                                    AvgWatt = AvgWatt + Watt
 
                                     ' An empty magnet field, a zero inclination and a zero raw
                                     ' elevation are treated as absent and left out of min/max/sum.
@@ -350,8 +350,8 @@ Partial Public Class Main
                                     End If
 
                                     If Not MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw = 0 Then
-                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw < MaxElevationRaw Then MaxElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
-                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw > MinElevationRaw Then MinElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
+                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw < MinElevationRaw Then MinElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
+                                        If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw > MaxElevationRaw Then MaxElevationRaw = MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
                                         AvgElevationRaw += MKGPX.trk.trkseg.trkpt(ActualTrack).ext.ele_raw
                                     End If
 
@@ -396,18 +396,18 @@ Partial Public Class Main
 
                                     'Get the NCFlag Navi Problem
                                     If MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.StartsWith("0x") Then
-                                        If (CInt(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCFlagNotLSB += 1
+                                        If (CInt(MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.Replace("0x", "&H")) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCRangeLimitCounter += 1
                                     Else
-                                        If (CInt("&H" & MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCFlagNotLSB += 1
+                                        If (CInt("&H" & MKGPX.trk.trkseg.trkpt(ActualTrack).ext.NCFlag.ToLower) And ErrorCodesBits(3)) = ErrorCodesBits(3) Then NCRangeLimitCounter += 1
                                     End If
 
                                 Next 'For ActualTrack = ActualTrackIndex To LastGoodGPSIndex
 
                                 ' Set the start date, if that of the current log is smaller
-                                If tdt1 > MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time Then tdt1 = MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time
+                                If StartDate > MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time Then StartDate = MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time
 
                                 ' Set the end date, if that of the current log is larger
-                                If tdt2 < MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time Then tdt2 = MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time
+                                If EndDate < MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time Then EndDate = MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time
 
                                 ' add the duration of the current log to the total duration of all logs
                                 TimeSpent = TimeSpent + DateDiff(DateInterval.Second, MKGPX.trk.trkseg.trkpt(ActualTrackIndex).time, MKGPX.trk.trkseg.trkpt(LastGoodGPSIndex).time)
@@ -435,21 +435,21 @@ Partial Public Class Main
             Next
         Next
         'get average vars
-        AvgWatt = AvgWatt \ (FlightTime + 1)
-        AvgMagnet = AvgMagnet \ (FlightTime + 1)
-        AvgMagnetInc = AvgMagnetInc \ (FlightTime + 1)
-        AvgElevationRaw = AvgElevationRaw / (FlightTime + 1)
+        AvgWatt = AvgWatt \ (PointCount + 1)
+        AvgMagnet = AvgMagnet \ (PointCount + 1)
+        AvgMagnetInc = AvgMagnetInc \ (PointCount + 1)
+        AvgElevationRaw = AvgElevationRaw / (PointCount + 1)
 
         For MotorI As Integer = 0 To motorcount - 1
-            AvgMotorCurr(MotorI) = AvgMotorCurr(MotorI) / (FlightTime + 1)
-            AvgMotorTemp(MotorI) = AvgMotorTemp(MotorI) / (FlightTime + 1)
+            AvgMotorCurr(MotorI) = AvgMotorCurr(MotorI) / (PointCount + 1)
+            AvgMotorTemp(MotorI) = AvgMotorTemp(MotorI) / (PointCount + 1)
         Next
 
         '### Create output ###
         txtStats.Text &= "Flight summary of " & CStr(TotalCount - BadGPXCounter) & " GPX logs" & vbNewLine
         txtStats.Text &= StrDup(txtStats.Text.Length - 1, "-") & vbNewLine
 
-        txtStats.Text &= "Flight date span: " & tdt1 & " - " & tdt2 & vbNewLine
+        txtStats.Text &= "Flight date span: " & StartDate & " - " & EndDate & vbNewLine
 
         txtStats.Text &= "Total duration  : " & TimeSpent & " secs, " & TimeSpan.FromSeconds(TimeSpent).ToString & vbNewLine
         txtStats.Text &= "Batt. time      : " & TimeSpentBatt & " secs, " & TimeSpan.FromSeconds(TimeSpentBatt).ToString & vbNewLine & vbNewLine
@@ -458,39 +458,39 @@ Partial Public Class Main
         ' km/h or 22.4 mph, and the barometer steps are ×5 cm, then ×0.0328083 ft per cm.
         Select Case UNIT
             Case 0
-                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (PointCount + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
                 ' Prints the smallest raw value first and the largest last, matching the order
                 ' above. The line is skipped when no point had a nonzero raw value.
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MaxElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MinElevationRaw & " m" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
-                txtStats.Text &= "Vertical speed:   " & MinVSpeed & "    " & Math.Round(AvgVSpeed / (FlightTime + 1), 2) & "  " & MaxVSpeed & " cm/s" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight & "  " & Math.Round(AvgBaroHeight / (PointCount + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
+                txtStats.Text &= "Vertical speed:   " & MinVSpeed & "    " & Math.Round(AvgVSpeed / (PointCount + 1), 2) & "  " & MaxVSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max speed:        " & MaxSpeed & " cm/s" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist & " cm" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1
-                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (FlightTime + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MaxElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MinElevationRaw & " m" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
-                txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (FlightTime + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & MinHeight & "  " & Math.Round((AvgHeight / (PointCount + 1)), 2) & "  " & MaxHeight & " m (min/avg/max)" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & MinElevationRaw & "  " & Math.Round(AvgElevationRaw, 3) & "  " & MaxElevationRaw & " m" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & MinBaroHeight * 5 / 100 & "  " & Math.Round(AvgBaroHeight / (PointCount + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
+                txtStats.Text &= "Vertical speed  : " & MinVSpeed / 100 & "  " & Math.Round(AvgVSpeed / (PointCount + 1) / 100, 2) & "  " & MaxVSpeed / 100 & " m/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget, 1) & " m" & " / " & Math.Round(DistLOS, 1) & " m" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(ElevationDelta, 1) & " m (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2
-                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (FlightTime + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
-                If MaxElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MaxElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MinElevationRaw * 3.28083, 3) & " ft" & vbNewLine
-                txtStats.Text &= "Altitude(Barom.): " & Math.Round(MinBaroHeight * 5 * 0.0328083, 2) & "  " & Math.Round(AvgBaroHeight / (FlightTime + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
-                txtStats.Text &= "Vertical speed  : " & Math.Round(MinVSpeed * 0.0328084, 2) & "  " & Math.Round((AvgVSpeed / (FlightTime + 1)) * 0.0328084, 2) & "  " & Math.Round(MaxVSpeed * 0.0328084, 2) & " ft/s" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(MinHeight * 3.28083, 2) & "  " & Math.Round((AvgHeight / (PointCount + 1) * 3.28083), 2) & "  " & Math.Round(MaxHeight * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
+                If MinElevationRaw <> 99999999999.0 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round(MinElevationRaw * 3.28083, 3) & "  " & Math.Round(AvgElevationRaw * 3.28083, 3) & "  " & Math.Round(MaxElevationRaw * 3.28083, 3) & " ft" & vbNewLine
+                txtStats.Text &= "Altitude(Barom.): " & Math.Round(MinBaroHeight * 5 * 0.0328083, 2) & "  " & Math.Round(AvgBaroHeight / (PointCount + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
+                txtStats.Text &= "Vertical speed  : " & Math.Round(MinVSpeed * 0.0328084, 2) & "  " & Math.Round((AvgVSpeed / (PointCount + 1)) * 0.0328084, 2) & "  " & Math.Round(MaxVSpeed * 0.0328084, 2) & " ft/s" & vbNewLine
                 txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & MaxTargetDist * 0.0328083 & " ft" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(DistTarget * 3.28083, 1) & " ft" & " / " & Math.Round(DistLOS * 3.28083, 1) & " ft" & vbNewLine
-                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(ElevationDelta * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
+                txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(FlightDistanceWithAlt * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
         End Select
 
-        txtStats.Text &= "Sats    : " & MinSat & "  " & Math.Round(AvgSat / (FlightTime + 1), 0) & "  " & MaxSat & vbNewLine
+        txtStats.Text &= "Sats    : " & MinSat & "  " & Math.Round(AvgSat / (PointCount + 1), 0) & "  " & MaxSat & vbNewLine
         txtStats.Text &= "Voltage : min. " & MinVolt & ", max. " & MaxVolt & " V" & vbNewLine
-        txtStats.Text &= "Current : " & MinCurr & "  " & Math.Round(AvgCurr / (FlightTime + 1), 0) & "  " & MaxCurr & " A" & vbNewLine
+        txtStats.Text &= "Current : " & MinCurr & "  " & Math.Round(AvgCurr / (PointCount + 1), 0) & "  " & MaxCurr & " A" & vbNewLine
         txtStats.Text &= "Wattage : " & Math.Round(MinWatt, 0) & "  " & AvgWatt & "  " & MaxWatt & " W" & vbNewLine
         txtStats.Text &= "Capacity: " & MaxCapacity & " mAh" & vbNewLine & vbNewLine
 
@@ -594,10 +594,10 @@ Partial Public Class Main
             ErrorStatus = True
         End If
 
-        'Print out NotLSB errors
-        If NCFlagNotLSB > 0 Then
+        'Print out NC range limit errors
+        If NCRangeLimitCounter > 0 Then
             If ErrorStatus = False Then txtStats.Text &= "Errors / warnings:"
-            txtStats.Text &= vbNewLine & "NC-Flag """ & NCFlagsStrings(3) & """ (2) occured " & NCFlagNotLSB & " times!"
+            txtStats.Text &= vbNewLine & "NC-Flag """ & NCFlagsStrings(3) & """ (2) occured " & NCRangeLimitCounter & " times!"
             ErrorStatus = True
         End If
 

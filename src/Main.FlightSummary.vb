@@ -11,12 +11,12 @@ Partial Public Class Main
     Private Sub ShowGPXData()
         Dim Elevation As Double
         Dim AltBaro As Long
-        Dim CurrentAvg, Current As Single
+        Dim CurrentAvg, CurrentMax As Single
         Dim Wattage, WattageMax, WattageAvg As Double
         Dim VSpeedMax, VSpeedAvg As Long
-        Dim MagnetField As Integer
+        Dim MagnetFieldMax As Integer
         Dim MagnetFieldAvg As Long
-        Dim MagnetInclin, MagnetInclinAvg As Double
+        Dim MagnetInclinMax, MagnetInclinAvg As Double
         Dim ShowCurrentGPXFile As String
         Dim LaserMeasurements, LaserMeasurementsMax As Double
         Dim EleRawMin, EleRawMax, EleRawAvg As Double
@@ -67,9 +67,6 @@ Partial Public Class Main
         Dim MotorBLTempMin(11) As Double
         Dim MotorBLTempSum(11) As Double
         Dim MotorBLTempMax(11) As Double
-        'minimum for the current throttle value
-        Dim MotorMinThrottle(11) As Double
-        Dim MotorMaxThrottle(11) As Double
         'Wattage
         Dim WattageMin As Double = 99999
         Dim VSpeedMin As Long = 999999999999999999
@@ -78,7 +75,6 @@ Partial Public Class Main
         Dim LaserMeasurementMin As Double
         'ErrorCodesNaviStrings
         Dim ErrorCodesNaviStringsCount(0 To ErrorCodesNaviStrings.Length - 1) As Integer
-        Dim FCFlagsStringsCount(0 To 7) As Integer
         Dim FCFlags2StringsCount(0 To 2) As Integer
         Dim NCFlagsStringsCount As Integer
 
@@ -99,8 +95,8 @@ Partial Public Class Main
         ' If either grid bound is set, only the selected rows are summarised; otherwise the whole
         ' track, from index 0 to the last point.
         If GridView.firstselected <> Nothing Or GridView.lastselected <> Nothing Then
-            startSelected = CType(GridView.firstselected, Long)
-            endSelected = CType(GridView.lastselected, Long)
+            startSelected = GridView.firstselected
+            endSelected = GridView.lastselected
         Else
             startSelected = 0
             endSelected = CType(MKGPX.trk.trkseg.trkpt.Length - 1, Long)
@@ -185,7 +181,7 @@ Partial Public Class Main
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage > CDbl(VoltageMax) Then VoltageMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage, String)
 
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current < CurrentMin Then CurrentMin = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
-            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current > Current Then Current = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
+            If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current > CurrentMax Then CurrentMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current, Single)
             CurrentAvg += MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current
             'Wattage calculation
             Wattage = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Voltage * MKGPX.trk.trkseg.trkpt(TrackIndex).ext.Current
@@ -196,13 +192,13 @@ Partial Public Class Main
             ' An empty magnet field string is skipped, so it does not pull the minimum to zero.
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField <> "" Then
                 If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) < MagnetFieldMinInt Then MagnetFieldMinInt = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
-                If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) > MagnetField Then MagnetField = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
+                If CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField) > MagnetFieldMax Then MagnetFieldMax = CType(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField, Int32)
                 MagnetFieldAvg += CDbl(MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetField)
             End If
             ' A value equal to Nothing is taken as no reading and left out of min, max and sum.
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) <> Nothing Then
                 If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) < MagnetInclinMin Then MagnetInclinMin = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
-                If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) > MagnetInclin Then MagnetInclin = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
+                If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0) > MagnetInclinMax Then MagnetInclinMax = MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
                 MagnetInclinAvg += MKGPX.trk.trkseg.trkpt(TrackIndex).ext.MagnetInclination(0)
             End If
             If MKGPX.trk.trkseg.trkpt(TrackIndex).ext.ele_raw <> Nothing Then
@@ -375,38 +371,38 @@ Partial Public Class Main
             End Select
             txtStats.Text &= "Sats    : " & SatsMin & "  " & Math.Round((CDbl(SatsAvg) / (endSelected - startSelected + 1)), 0) & "  " & SatsMax & vbCrLf
             txtStats.Text &= "Voltage : min. " & VoltageMin & ", max. " & VoltageMax & " V" & vbCrLf
-            txtStats.Text &= "Current : " & CurrentMin & "  " & Math.Round(CurrentAvg / (endSelected - startSelected + 1), 0) & "  " & Current & " A" & vbCrLf
+            txtStats.Text &= "Current : " & CurrentMin & "  " & Math.Round(CurrentAvg / (endSelected - startSelected + 1), 0) & "  " & CurrentMax & " A" & vbCrLf
             txtStats.Text &= "Wattage : " & Math.Round(WattageMin, 0) & "  " & WattageAvg & "  " & WattageMax & " W" & vbCrLf
             txtStats.Text &= "Capacity: " & MKGPX.trk.trkseg.trkpt(endSelected).ext.Capacity & " mAh" & vbCrLf & vbCrLf
-            Dim MotorBLTempFormatedStringTemp As String
-            Dim MotorBLTempFormatedString As String
+            Dim MotorBLTempAvgText As String
+            Dim MotorCurrentText As String
             For k = 0 To motorcount - 1
                 ' A motor line is left out only when its average current equals -1.
                 If MotorCurSum(k) <> -1 Then
-                    MotorBLTempFormatedStringTemp = CType(Math.Round(MotorBLTempSum(k), 0), String)
+                    MotorBLTempAvgText = CType(Math.Round(MotorBLTempSum(k), 0), String)
                     ' An average temperature that rounds to -1 is shown as 0.
-                    If MotorBLTempFormatedStringTemp = "-1" Then MotorBLTempFormatedStringTemp = "0"
+                    If MotorBLTempAvgText = "-1" Then MotorBLTempAvgText = "0"
                     ' Motor currents are stored in tenths of an ampere; 125 prints as 12.5 A.
-                    MotorBLTempFormatedString = "Motor" & k + 1 & ": " & Format((MotorCurMin(k) / 10), "0.0") & "  " & Format(Math.Round(MotorCurSum(k) / 10, 1), "0.0") & "  " & Format((MotorCurMax(k) / 10), "0.0") & " A"
+                    MotorCurrentText = "Motor" & k + 1 & ": " & Format((MotorCurMin(k) / 10), "0.0") & "  " & Format(Math.Round(MotorCurSum(k) / 10, 1), "0.0") & "  " & Format((MotorCurMax(k) / 10), "0.0") & " A"
                     Select Case UNIT
                         Case 0, 1
                             ' The label is padded to column 30 so the temperature columns line up.
-                            txtStats.Text &= MotorBLTempFormatedString & Space(30 - MotorBLTempFormatedString.Length) & "Temp: " & MotorBLTempMin(k) & "  " & MotorBLTempFormatedStringTemp & "  " & MotorBLTempMax(k) & " °C" & vbCrLf
+                            txtStats.Text &= MotorCurrentText & Space(30 - MotorCurrentText.Length) & "Temp: " & MotorBLTempMin(k) & "  " & MotorBLTempAvgText & "  " & MotorBLTempMax(k) & " °C" & vbCrLf
                         Case 2
                             ' Fahrenheit is 1.8 * C + 32; 50 °C prints as 122 °F.
-                            txtStats.Text &= MotorBLTempFormatedString & Space(30 - MotorBLTempFormatedString.Length) & "Temp: " & Math.Round(1.8 * MotorBLTempMin(k) + 32) & "  " & Math.Round(1.8 * CDbl(MotorBLTempFormatedStringTemp) + 32) & "  " & Math.Round(1.8 * MotorBLTempMax(k) + 32) & " °F" & vbCrLf
+                            txtStats.Text &= MotorCurrentText & Space(30 - MotorCurrentText.Length) & "Temp: " & Math.Round(1.8 * MotorBLTempMin(k) + 32) & "  " & Math.Round(1.8 * CDbl(MotorBLTempAvgText) + 32) & "  " & Math.Round(1.8 * MotorBLTempMax(k) + 32) & " °F" & vbCrLf
                     End Select
                 End If
             Next
             Dim MagnetFieldOkNok As String = " (ok)"
             ' The field is flagged when any reading is above 120 % or below 80 %.
-            If MagnetField > 120 Or MagnetFieldMinInt < 80 Then MagnetFieldOkNok = " (!)"
-            txtStats.Text &= vbCrLf & "Magnet Field:        " & MagnetFieldMinInt & "  " & MagnetFieldAvg & "  " & MagnetField & " %" & MagnetFieldOkNok & vbCrLf
+            If MagnetFieldMax > 120 Or MagnetFieldMinInt < 80 Then MagnetFieldOkNok = " (!)"
+            txtStats.Text &= vbCrLf & "Magnet Field:        " & MagnetFieldMinInt & "  " & MagnetFieldAvg & "  " & MagnetFieldMax & " %" & MagnetFieldOkNok & vbCrLf
             ' 99999 is still the starting value only if no inclination reading was counted.
             If MagnetInclinMin = 99999 Then
                 txtStats.Text &= "Magnet Inclination:  -" & vbCrLf & vbCrLf
             Else
-                txtStats.Text &= "Magnet Inclination:  " & MagnetInclinMin & "  " & MagnetInclinAvg & "  " & MagnetInclin & " deg" & vbCrLf & vbCrLf
+                txtStats.Text &= "Magnet Inclination:  " & MagnetInclinMin & "  " & MagnetInclinAvg & "  " & MagnetInclinMax & " deg" & vbCrLf & vbCrLf
             End If
             'add list of errors
             If corruptGPXLoaded Then

@@ -20,7 +20,6 @@ Partial Public Class Main
         Dim TakeoffDate As Date
         Dim TouchdownDate As Date
         Dim TotalFlightTimeInSecs As Long
-        Dim TotalFileSizeInMB As Double
         Dim TotalNumberOfFiles As Long
         Dim ShowHeaders As Boolean
         Dim UnitX As String
@@ -98,10 +97,10 @@ Partial Public Class Main
                     TouchdownDate = Date.MinValue
 
 
-                    Dim StreamTest As FileStream = New FileStream(flight.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
-                    Dim LogReader As StreamReader = New StreamReader(StreamTest, System.Text.Encoding.UTF8)
+                    Dim LogStream As FileStream = New FileStream(flight.FullName, FileMode.Open, FileAccess.Read, FileShare.Read)
+                    Dim LogReader As StreamReader = New StreamReader(LogStream, System.Text.Encoding.UTF8)
 
-                    Dim fff As Long
+                    Dim LineIndex As Long
                     Try
 
                         Application.DoEvents()
@@ -114,19 +113,19 @@ Partial Public Class Main
                         ' Only the first 121 lines (all of a shorter file) are scanned, and the loop
                         ' stops at the first <ele_raw>. The position and time kept are the last
                         ' ones seen before it.
-                        For fff = 0 To Math.Min(120, lines.Length - 1)
-                            If lines(fff).StartsWith("<trkpt") Then
-                                TakeOffLatti = gStrHeaderx("lat=", " lon=", lines(fff))
-                                TakeOffLongi = gStrHeaderx("lon=", ">", lines(fff))
+                        For LineIndex = 0 To Math.Min(120, lines.Length - 1)
+                            If lines(LineIndex).StartsWith("<trkpt") Then
+                                TakeOffLatti = gStrHeaderOfLine("lat=", " lon=", lines(LineIndex))
+                                TakeOffLongi = gStrHeaderOfLine("lon=", ">", lines(LineIndex))
 
                             End If
 
 
-                            If lines(fff).StartsWith("<time>") Then TakeoffDate = CDate(lines(fff).Replace("<time>", "").Replace("</time>", ""))
+                            If lines(LineIndex).StartsWith("<time>") Then TakeoffDate = CDate(lines(LineIndex).Replace("<time>", "").Replace("</time>", ""))
 
-                            If lines(fff).StartsWith("<ele_raw>") Then
+                            If lines(LineIndex).StartsWith("<ele_raw>") Then
 
-                                TakeOffAltit = ToDouble(lines(fff).Replace("ele_raw", "").Replace("<", "").Replace("/", "").Replace(">", ""))
+                                TakeOffAltit = ToDouble(lines(LineIndex).Replace("ele_raw", "").Replace("<", "").Replace("/", "").Replace(">", ""))
                                 ' Converts metres to feet, so 100 m gives 328.083 ft.
                                 If UNIT = 2 Then TakeOffAltit = Math.Round(CDbl(TakeOffAltit) * 3.28083, 3)
                                 Exit For
@@ -144,7 +143,7 @@ Partial Public Class Main
                         TotalNumberOfFiles = TotalNumberOfFiles + 1
 
                         LogReader.Close()
-                        StreamTest.Close()
+                        LogStream.Close()
 
                         If LogDirsParsing = False Then
                             tsPb.Visible = False
@@ -155,7 +154,7 @@ Partial Public Class Main
                     Catch ex As Exception
 
                         LogReader.Close()
-                        StreamTest.Close()
+                        LogStream.Close()
 
                     End Try
 
@@ -239,27 +238,27 @@ Partial Public Class Main
     ''' Returns the text between the first sstart and the next send, with quotes removed. It returns
     ''' "" if either marker is missing. For example, lat="48.1" lon= gives 48.1.
     ''' </summary>
-    Private Function gStrHeaderx(ByRef sstart As String, ByRef send As String, ByVal mkg As String) As String
+    Private Function gStrHeaderOfLine(ByRef sstart As String, ByRef send As String, ByVal line As String) As String
 
         Dim lStart As Integer, lEnd As Integer
         Dim sHeader As String
 
         ' lEnd is still 0 here, so the search starts at the beginning.
-        lStart = mkg.IndexOf(sstart, lEnd)
+        lStart = line.IndexOf(sstart, lEnd)
         If lStart = -1 Then
-            gStrHeaderx = ""
+            gStrHeaderOfLine = ""
             Exit Function
         End If
 
-        lEnd = mkg.IndexOf(send, lStart)
+        lEnd = line.IndexOf(send, lStart)
         If lEnd = -1 Then
-            gStrHeaderx = ""
+            gStrHeaderOfLine = ""
         Else
-            sHeader = mkg.Substring(lStart + Len(sstart), lEnd - lStart - Len(sstart)).Replace("""", "")
+            sHeader = line.Substring(lStart + Len(sstart), lEnd - lStart - Len(sstart)).Replace("""", "")
             If sHeader = "" Then
-                gStrHeaderx = ""
+                gStrHeaderOfLine = ""
             Else
-                gStrHeaderx = sHeader
+                gStrHeaderOfLine = sHeader
             End If
         End If
     End Function

@@ -223,7 +223,7 @@ Partial Public Class Main
     ''' </summary>
     Dim ci As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
     Public UNIT As Integer = 1
-    Dim mkg As String = ""
+    Dim gpxLine As String = ""
     ''' <summary>
     ''' (10) declares 11 slots, 0 to 10, matching _graphValues where slot 10 is the flight-track
     ''' graph.
@@ -287,7 +287,7 @@ Partial Public Class Main
         AboutDialog.Text = Me.Text
 
         'only used when starting main -> dialog not yet exist!
-        For j = 0 To 9
+        For j = 0 To _graphView.Length - 1
             ' All graph windows are created up front, so later code can index _graphView(0–9) and
             ' _graphValues(0–10) without null checks.
             _graphView(j) = New GraphView

@@ -20,19 +20,15 @@ Partial Public Class Main
         Dim filecount As Long
         Dim totalcount As Long
         Dim totalbattduration As Long
-        Dim StartDate, EndDate As Date
         Dim MultiLogDuration As Long
         'Statistikken
         Dim GPSElevationMin As Double 'Min Elevation [m]
         Dim GPSElevationMax As Double 'Max Elevation [m]
-        Dim GPSElevationAvg As Double 'Avg Elevation [m]
         Dim BAROElevationMin As Long 'Min Altitude [m]
-        Dim BAROElevationMax As Long 'Max Altitude [m]
         Dim BAROElevationAvg As Long
         Dim SatsMin As String
         Dim SatsMax As String
         Dim SatsAvg As String
-        Dim SpeedAvg As String
         Dim VoltMin As String
         Dim VoltMax As String
         Dim CurrMin As Single
@@ -44,8 +40,6 @@ Partial Public Class Main
         Dim motorTempMin() As Double
         Dim motorTempMax() As Double
         Dim motorTempAvg() As Double
-        Dim videoDuration As Long
-        Dim ProblemsfoundStr As String
         Dim watts As Double
         Dim wattsMin As Double
         Dim wattMax As Double
@@ -65,35 +59,27 @@ Partial Public Class Main
         Dim MagnetInclinatioMin As Double = 99999
         Dim MagnetInclinatioMax As Double
         Dim MagnetInclinatioAvg As Double
-        Dim GPSDistance As Double
-        Dim GPSDistanceWithAlt As Double
-        Dim DIST As Double
-        Dim DIST2 As Double
+        Dim Distance As Double
+        Dim DistanceWithAlt As Double
         Dim MaxDistance As Double
         Dim MaxDistanceWithAlt As Double
         Dim FlightDistance As Double
         Dim FlightDistanceWithAlt As Double
         'temp vars
-        Dim GPSElevationAvgConst As Double
+        Dim GPSElevationAvg As Double
         Dim ff As Long
-        Dim motorCurrentAvgConst() As Double
         Dim StartDateComp As New DateTime
         Dim EndDateComp As New DateTime
         Dim GPSElevationRAWMIN, GPSElevationRAWMax, GPSElevationRAWAvg As Double
         Dim GPSElevationRAWCount As Long
-        Dim BatDurationAccumulated As Long
         Dim CapacityAccumulated As Long
         Dim FC_I2C_ErrorCounter_Accu As Long
         Dim FC_SPI_ErrorCounter_Accu As Long
         Dim errorCodes(ErrorCodesNaviStrings.Length - 1) As Integer
-        Dim gpsMode(7) As Integer
         NCFlags = 0
         ' Sentinel compared again in the output to hide the raw GPS line when no nonzero ele_raw
         ' was seen.
         GPSElevationRAWMIN = 99999999999
-        Dim BatWattMin As Double = 0
-        Dim TotalBatWattLogCalc As Double = 0
-        Dim TotalBatWattTrackCount As Long = 0
 
         ' Sentinels: a start far in the future and an end far in the past, so the first loaded
         ' file replaces both.
@@ -148,10 +134,9 @@ Partial Public Class Main
         MaxBaroHeight = 0
         BAROElevationMin = 999999999999999999
         TargetDistMax = 0
-        SatsMin = "0"
-        SatsMax = "255"
+        SatsMax = "0"
+        SatsMin = "255"
         SatsAvg = "0"
-        SpeedAvg = "0"
         VoltMin = "99999"
         VoltMax = "0"
         CurrMin = 99999
@@ -165,7 +150,6 @@ Partial Public Class Main
         ReDim motorTempMin(12 - 1)
         ReDim motorTempMax(12 - 1)
         ReDim motorTempAvg(12 - 1)
-        ReDim motorCurrentAvgConst(12 - 1)
         wattsMin = 99999
         VertSpeedMin = 999999999999999999
         MagnetMin = 99999
@@ -220,44 +204,44 @@ Partial Public Class Main
                             Dim dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
                             Dim bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
                             Dim dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(firstGoodGPS).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
-                            DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
+                            Distance = Math.Sqrt(dx * dx + dy * dy) * 1000
                             If UseGPSElevationForLOSToolStripMenuItem.Checked Then
                                 'use gps height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(i).ele, 2), 0.5)
+                                DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow(MKGPX.trk.trkseg.trkpt(i).ele, 2), 0.5)
                             Else
                                 'use baro height in los calc.
-                                DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
+                                DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow((ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) * 5 / 100), 2), 0.5)
                             End If
                             'fix gps track jumping to zero (could happend with 48 sat version)
                             ' >5000 m >5000m alt (skip gps)
-                            If DIST > 5000 Then DIST = 0
-                            If DIST2 > 5000 Then DIST2 = 0
+                            If Distance > 5000 Then Distance = 0
+                            If DistanceWithAlt > 5000 Then DistanceWithAlt = 0
                             'max dist
-                            If MaxDistance < DIST Then MaxDistance = DIST
-                            If MaxDistanceWithAlt < DIST2 Then MaxDistanceWithAlt = DIST2
+                            If MaxDistance < Distance Then MaxDistance = Distance
+                            If MaxDistanceWithAlt < DistanceWithAlt Then MaxDistanceWithAlt = DistanceWithAlt
 
                             'distance
                             If i > l And i > firstGoodGPS Then
                                 dy = 111.32387156969608 * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lat))
                                 bx = ((ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lat) + ToDouble(MKGPX.trk.trkseg.trkpt(i).lat)) / 2) * 0.01745
                                 dx = 111.32387156969608 * Math.Cos(bx) * (ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).lon) - ToDouble(MKGPX.trk.trkseg.trkpt(i).lon))
-                                DIST = Math.Sqrt(dx * dx + dy * dy) * 1000
+                                Distance = Math.Sqrt(dx * dx + dy * dy) * 1000
                                 If UseGPSElevationForLOSToolStripMenuItem.Checked Then
                                     Dim ca = Math.Abs(MKGPX.trk.trkseg.trkpt(i).ele - MKGPX.trk.trkseg.trkpt(i - 1).ele)
-                                    DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow(ca, 2), 0.5)
+                                    DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow(ca, 2), 0.5)
                                 Else
                                     Dim ca = Math.Abs(ToDouble(MKGPX.trk.trkseg.trkpt(i).ext.Altimeter(0)) - ToDouble(MKGPX.trk.trkseg.trkpt(i - 1).ext.Altimeter(0)))
-                                    DIST2 = Math.Pow(Math.Pow(DIST, 2) + Math.Pow((ca * 5 / 100), 2), 0.5)
+                                    DistanceWithAlt = Math.Pow(Math.Pow(Distance, 2) + Math.Pow((ca * 5 / 100), 2), 0.5)
                                 End If
                                 'distance
-                                FlightDistance += DIST
-                                FlightDistanceWithAlt += DIST2
+                                FlightDistance += Distance
+                                FlightDistanceWithAlt += DistanceWithAlt
                             End If
                         End If
                         '1st method
                         If MKGPX.trk.trkseg.trkpt(i).ele > GPSElevationMax Then GPSElevationMax = MKGPX.trk.trkseg.trkpt(i).ele
                         If MKGPX.trk.trkseg.trkpt(i).ele < GPSElevationMin Then GPSElevationMin = MKGPX.trk.trkseg.trkpt(i).ele
-                        GPSElevationAvgConst += MKGPX.trk.trkseg.trkpt(i).ele
+                        GPSElevationAvg += MKGPX.trk.trkseg.trkpt(i).ele
                         'laser
                         If HasLaser Then
                             If MKGPX.trk.trkseg.trkpt(i).ext.Laser > LaserMax Then LaserMax = MKGPX.trk.trkseg.trkpt(i).ext.Laser
@@ -275,11 +259,11 @@ Partial Public Class Main
                         VertSpeedAvg += MKGPX.trk.trkseg.trkpt(i).ext.VerticalSpeed
 
                         If MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance > TargetDistMax Then TargetDistMax = MKGPX.trk.trkseg.trkpt(i).ext.TargetDistance
-                        ' SatsMin starts at "0" and keeps the largest count, and SatsMax starts at
-                        ' "255" and keeps the smallest. The output prints SatsMax first and
-                        ' SatsMin last to give min/avg/max order.
-                        If MKGPX.trk.trkseg.trkpt(i).sat > SatsMin Then SatsMin = MKGPX.trk.trkseg.trkpt(i).sat
-                        If MKGPX.trk.trkseg.trkpt(i).sat < SatsMax Then SatsMax = MKGPX.trk.trkseg.trkpt(i).sat
+                        ' SatsMax starts at "0" and keeps the largest count, and SatsMin starts at
+                        ' "255" and keeps the smallest. The output prints SatsMin first and
+                        ' SatsMax last to give min/avg/max order.
+                        If MKGPX.trk.trkseg.trkpt(i).sat > SatsMax Then SatsMax = MKGPX.trk.trkseg.trkpt(i).sat
+                        If MKGPX.trk.trkseg.trkpt(i).sat < SatsMin Then SatsMin = MKGPX.trk.trkseg.trkpt(i).sat
                         SatsAvg += MKGPX.trk.trkseg.trkpt(i).sat
                         If MKGPX.trk.trkseg.trkpt(i).ext.Voltage < VoltMin Then VoltMin = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
                         If MKGPX.trk.trkseg.trkpt(i).ext.Voltage > VoltMax Then VoltMax = MKGPX.trk.trkseg.trkpt(i).ext.Voltage
@@ -413,7 +397,7 @@ nächste:
         ' them to metres, m/s and km/h. Case 2 converts them to feet, ft/s and mph.
         Select Case UNIT
             Case 0  '=metric
-                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & GPSElevationRAWMIN & "  " & Math.Round(GPSElevationRAWAvg, 3) & "  " & GPSElevationRAWMax & " m" & vbNewLine
                 txtStats.Text &= "Altitude(Barom.): " & BAROElevationMin & "  " & Math.Round(BAROElevationAvg / (totalcount + 1), 2) & "  " & MaxBaroHeight & " (1=5cm)" & vbNewLine
                 If HasLaser Then
@@ -425,7 +409,7 @@ nächste:
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 1 ' metric
-                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & GPSElevationMin & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1), 2) & "  " & GPSElevationMax & " m (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & GPSElevationRAWMIN & "  " & Math.Round(GPSElevationRAWAvg, 3) & "  " & GPSElevationRAWMax & " m" & vbNewLine
                 ' Baro counts * 5 / 100 gives metres. For example, 300 counts gives 15 m.
                 txtStats.Text &= "Altitude(Barom.): " & BAROElevationMin * 5 / 100 & "  " & Math.Round(CDbl(BAROElevationAvg) / CDbl(totalcount + 1) * 5 / 100, 2) & "  " & MaxBaroHeight * 5 / 100 & " m" & vbNewLine
@@ -434,13 +418,13 @@ nächste:
                 End If
                 txtStats.Text &= "Vertical speed  : " & VertSpeedMin / 100 & "  " & Math.Round(CDbl(VertSpeedAvg) / CDbl(totalcount + 1) / 100, 2) & "  " & VertSpeedMax / 100 & " m/s" & vbNewLine
                 ' cm/s * 3.6 / 100 gives km/h. For example, 1000 cm/s gives 36 km/h.
-                txtStats.Text &= "Max speed       : " & Math.Round(CDbl(MaxSpeed) * 3.6 / 100, 1) & " km/h" & vbNewLine
+                txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 3.6 / 100, 1) & " km/h" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & TargetDistMax / 100 & " m" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance, 1) & " m / " & Math.Round(MaxDistanceWithAlt, 1) & " m" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance, 1) & " m (ground) /" & Math.Round(FlightDistanceWithAlt, 1) & " m (+alt)" & vbNewLine & vbNewLine
             Case 2  '= us
                 ' 3.28083 ft per metre.
-                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(GPSElevationMin * 3.28083, 2) & "  " & Math.Round((GPSElevationAvgConst) / (totalcount + 1) * 3.28083, 2) & "  " & Math.Round(GPSElevationMax * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
+                txtStats.Text &= "Elevation(GPS)  : " & Math.Round(GPSElevationMin * 3.28083, 2) & "  " & Math.Round((GPSElevationAvg) / (totalcount + 1) * 3.28083, 2) & "  " & Math.Round(GPSElevationMax * 3.28083, 2) & " ft (min/avg/max)" & vbNewLine
                 If GPSElevationRAWMIN <> 99999999999 Then txtStats.Text &= "GPS alt. (raw)  : " & Math.Round((GPSElevationRAWMIN * 3.28083), 3) & "  " & Math.Round((GPSElevationRAWAvg * 3.28083), 3) & "  " & Math.Round((GPSElevationRAWMax * 3.28083), 3) & " ft" & vbNewLine
                 ' 5 cm per count * 0.0328083 ft per cm.
                 txtStats.Text &= "Altitude(Barom.): " & Math.Round(BAROElevationMin * 5 * 0.0328083, 2) & "  " & Math.Round(CDbl(BAROElevationAvg) / CDbl(totalcount + 1) * 5 * 0.0328083, 2) & "  " & Math.Round(MaxBaroHeight * 5 * 0.0328083, 2) & " ft" & vbNewLine
@@ -449,13 +433,13 @@ nächste:
                 End If
                 txtStats.Text &= "Vertical speed  : " & Math.Round(VertSpeedMin * 0.0328084, 2) & "  " & Math.Round(CDbl(VertSpeedAvg) / CDbl(totalcount + 1) * 0.0328084, 2) & "  " & Math.Round(VertSpeedMax * 0.0328084, 2) & " ft/s" & vbNewLine
                 ' cm/s * 2.236936 / 100 gives mph. For example, 1000 cm/s gives about 22.4 mph.
-                txtStats.Text &= "Max speed       : " & Math.Round(CDbl(MaxSpeed) * 2.236936 / 100, 1) & " mph" & vbNewLine
+                txtStats.Text &= "Max speed       : " & Math.Round(MaxSpeed * 2.236936 / 100, 1) & " mph" & vbNewLine
                 txtStats.Text &= "Max target dist.: " & TargetDistMax * 0.0328083 & " ft" & vbNewLine
                 txtStats.Text &= "Max distance/LOS: " & Math.Round(MaxDistance * 3.28083, 1) & " ft / " & Math.Round(MaxDistanceWithAlt * 3.28083, 1) & " ft" & vbNewLine
                 txtStats.Text &= "Flight distance : " & Math.Round(FlightDistance * 3.28083, 1) & " ft (ground) /" & Math.Round(FlightDistanceWithAlt * 3.28083, 1) & " ft (+alt)" & vbNewLine & vbNewLine
         End Select
         'sats
-        txtStats.Text &= "Sats    : " & SatsMax & "  " & Math.Round(CDbl(SatsAvg) / (totalcount + 1), 0) & "  " & SatsMin & vbNewLine
+        txtStats.Text &= "Sats    : " & SatsMin & "  " & Math.Round(CDbl(SatsAvg) / (totalcount + 1), 0) & "  " & SatsMax & vbNewLine
         txtStats.Text &= "Voltage : min. " & VoltMin & ", max. " & VoltMax & " V" & vbNewLine
         txtStats.Text &= "Current : " & CurrMin & "  " & Math.Round(CDbl(CurrAvg / (totalcount + 1)), 0) & "  " & CurrMax & " A" & vbNewLine
         txtStats.Text &= "Wattage : " & Math.Round(wattsMin, 0) & "  " & wattAvg & "  " & wattMax & " W" & vbNewLine
