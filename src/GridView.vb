@@ -35,7 +35,7 @@ Public Class GridView
         ' Public flag that is True only while the grid is being rebuilt.
         suspend = True
         Dim oCultureInfo As CultureInfo = CultureInfo.InvariantCulture
-        Dim TimeStampFormat As String
+        Dim RowNumberFormat As String
         SuspendControl(Me.gView)
         With gView
             .SuspendLayout()
@@ -68,17 +68,17 @@ Public Class GridView
             ' The "#" column holds text, so numbers are zero-padded to sort correctly, e.g. with
             ' 1500 points row 15 becomes "00015".
             If Main.MKGPX.trk.trkseg.trkpt.Length - 1 >= 10000 Then
-                TimeStampFormat = "000000"
+                RowNumberFormat = "000000"
             ElseIf Main.MKGPX.trk.trkseg.trkpt.Length - 1 >= 1000 Then
-                TimeStampFormat = "00000"
+                RowNumberFormat = "00000"
             ElseIf Main.MKGPX.trk.trkseg.trkpt.Length - 1 >= 100 Then
-                TimeStampFormat = "0000"
+                RowNumberFormat = "0000"
             ElseIf Main.MKGPX.trk.trkseg.trkpt.Length - 1 >= 10 Then
-                TimeStampFormat = "000"
+                RowNumberFormat = "000"
             End If
 
             For val = 0 To Main.MKGPX.trk.trkseg.trkpt.Length - 1
-                .Rows.Add(New String() {(val + 1).ToString(TimeStampFormat)})
+                .Rows.Add(New String() {(val + 1).ToString(RowNumberFormat)})
             Next
 
 
@@ -322,13 +322,13 @@ Public Class GridView
                             .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag
                         Case 28
                             Dim lineData As String = ""
-                            For KeyCode As Integer = 0 To 7
+                            For bit As Integer = 0 To 7
                                 ' The flag is stored as "0x.." text; replacing the prefix with
                                 ' "&H" lets CInt read it as hex before each of the eight bits is
                                 ' tested.
-                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(KeyCode)) = Main.ErrorCodesBits(KeyCode) Then
-                                    lineData = lineData & Main.NCFlagsStrings(KeyCode) & ", "
-                                    If KeyCode = 3 Then .Item(i + 1, pnt).Style.BackColor = Color.Orange
+                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(bit)) = Main.ErrorCodesBits(bit) Then
+                                    lineData = lineData & Main.NCFlagsStrings(bit) & ", "
+                                    If bit = 3 Then .Item(i + 1, pnt).Style.BackColor = Color.Orange
                                 End If
                             Next
 
@@ -355,17 +355,17 @@ Public Class GridView
                             End If
                         Case 32
                             Dim lineData As String = ""
-                            For KeyCode As Integer = 0 To 7
-                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(KeyCode)) = Main.ErrorCodesBits(KeyCode) Then
-                                    lineData = lineData & Main.FCFlagsStrings(KeyCode) & ", "
-                                    If KeyCode = 4 Or KeyCode = 5 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
+                            For bit As Integer = 0 To 7
+                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(bit)) = Main.ErrorCodesBits(bit) Then
+                                    lineData = lineData & Main.FCFlagsStrings(bit) & ", "
+                                    If bit = 4 Or bit = 5 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
                                 End If
                             Next
 
-                            For KeyCode As Integer = 0 To 7
-                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(KeyCode)) = Main.ErrorCodesBits(KeyCode) Then
-                                    lineData = lineData & Main.FCFlagsStrings2(KeyCode) & ", "
-                                    If KeyCode = 2 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
+                            For bit As Integer = 0 To 7
+                                If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(bit)) = Main.ErrorCodesBits(bit) Then
+                                    lineData = lineData & Main.FCFlagsStrings2(bit) & ", "
+                                    If bit = 2 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
                                 End If
                             Next
 
@@ -463,25 +463,25 @@ Public Class GridView
                                 Dim gpsdata As String() = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.GPSInfo.Split(","c)
                                 If gpsdata.Length = 3 Then
                                     Dim gpsflags As String = ""
-                                    Dim BitMegaString As String = ""
+                                    Dim flagSeparator As String = ""
                                     If (CLng(gpsdata(1)) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then
                                         gpsflags = Main.GPSData_Flags(0)
-                                        BitMegaString = "/"
+                                        flagSeparator = "/"
                                     End If
                                     If (CLng(gpsdata(1)) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then
-                                        gpsflags = gpsflags & BitMegaString & Main.GPSData_Flags(1)
-                                        BitMegaString = "/"
+                                        gpsflags = gpsflags & flagSeparator & Main.GPSData_Flags(1)
+                                        flagSeparator = "/"
                                     End If
                                     If (CLng(gpsdata(1)) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then
-                                        gpsflags = gpsflags & BitMegaString & Main.GPSData_Flags(2)
-                                        BitMegaString = "/"
+                                        gpsflags = gpsflags & flagSeparator & Main.GPSData_Flags(2)
+                                        flagSeparator = "/"
                                     End If
                                     If (CLng(gpsdata(1)) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then
-                                        gpsflags = gpsflags & BitMegaString & Main.GPSData_Flags(3)
-                                        BitMegaString = "/"
+                                        gpsflags = gpsflags & flagSeparator & Main.GPSData_Flags(3)
+                                        flagSeparator = "/"
                                     End If
                                     If (CLng(gpsdata(1)) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then
-                                        gpsflags = gpsflags & BitMegaString & Main.GPSData_Flags(4)
+                                        gpsflags = gpsflags & flagSeparator & Main.GPSData_Flags(4)
                                     End If
                                     .Item(i + 1, pnt).Value = gpsdata(0) & ", " & gpsflags & ", " & Main.GPSData_SatFix(CInt(gpsdata(2)))
                                 End If
@@ -553,7 +553,7 @@ Public Class GridView
 
     End Sub
 
-    Private Sub DataGridView1_ColumnDisplayIndexChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewColumnEventArgs) Handles gView.ColumnDisplayIndexChanged
+    Private Sub gView_ColumnDisplayIndexChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewColumnEventArgs) Handles gView.ColumnDisplayIndexChanged
 
         ' This handler acts only on every second ColumnDisplayIndexChanged event, then rebuilds
         ' lwSel from the columns in display order so the value list follows a dragged column.
@@ -673,7 +673,7 @@ Public Class GridView
         Player.UpdatePlayer()
     End Sub
 
-    Private Sub DataGridView1_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gView.SelectionChanged
+    Private Sub gView_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles gView.SelectionChanged
         If gView.SelectedRows.Count = 0 Then Exit Sub
         ' Only selections made while the grid has focus sync the other views, so selection changes
         ' made by other code while the grid is unfocused do not call SyncToTime.
@@ -733,15 +733,15 @@ Public Class GridView
                 LineString = ""
 
                 For line = start To ende
-                    For row = 0 To gView.ColumnCount - 1
+                    For column = 0 To gView.ColumnCount - 1
 
                         ' Empty cells, such as flag columns with no flag set, still write a
                         ' delimiter so fields stay aligned.
-                        If Not gView.Item(row, line).Value Is Nothing Then
-                            If gView.Item(row, line).Value.ToString.Contains(delim) Then
-                                LineString = LineString & Chr(34) & gView.Item(row, line).Value & Chr(34) & delim
+                        If Not gView.Item(column, line).Value Is Nothing Then
+                            If gView.Item(column, line).Value.ToString.Contains(delim) Then
+                                LineString = LineString & Chr(34) & gView.Item(column, line).Value & Chr(34) & delim
                             Else
-                                LineString = LineString & gView.Item(row, line).Value & delim
+                                LineString = LineString & gView.Item(column, line).Value & delim
 
                             End If
                         Else
@@ -775,36 +775,36 @@ Public Class GridView
                 Clipboard.SetDataObject(gView.GetClipboardContent())
             ElseIf e.ClickedItem.Tag = "RSP" Then
 
-                Dim NAZStr As String = ""
+                Dim waypointText As String = ""
                 ' The point is the one in the row's "#" column, also when the grid is sorted.
                 Dim pnt As Integer = CInt(gView.SelectedRows.Item(0).Cells(0).Value) - 1
-                NAZStr = "[General]" & vbCrLf
+                waypointText = "[General]" & vbCrLf
                 ' The waypoint name is the row number zero-padded to 9 digits, e.g. row 42 gives
                 ' "000000042".
-                NAZStr = NAZStr & "Name=" & StrDup(9 - (gView.SelectedRows.Item(0).Index + 1).ToString.Length, "0") & gView.SelectedRows.Item(0).Index + 1 & vbCrLf
-                NAZStr = NAZStr & "FileVersion=3" & vbCrLf
-                NAZStr = NAZStr & "NumberOfWaypoints=1" & vbCrLf
-                NAZStr = NAZStr & "[Point1]" & vbCrLf
-                NAZStr = NAZStr & "Latitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lat & vbCrLf
-                NAZStr = NAZStr & "Longitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lon & vbCrLf
-                NAZStr = NAZStr & "Radius=3" & vbCrLf
+                waypointText = waypointText & "Name=" & StrDup(9 - (gView.SelectedRows.Item(0).Index + 1).ToString.Length, "0") & gView.SelectedRows.Item(0).Index + 1 & vbCrLf
+                waypointText = waypointText & "FileVersion=3" & vbCrLf
+                waypointText = waypointText & "NumberOfWaypoints=1" & vbCrLf
+                waypointText = waypointText & "[Point1]" & vbCrLf
+                waypointText = waypointText & "Latitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lat & vbCrLf
+                waypointText = waypointText & "Longitude=" & Main.MKGPX.trk.trkseg.trkpt(pnt).lon & vbCrLf
+                waypointText = waypointText & "Radius=3" & vbCrLf
                 ' Same 5 cm conversion as the Altitude column in metric mode.
-                NAZStr = NAZStr & "Altitude=" & CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Altimeter(0)) * 5 / 100.0 & vbCrLf
-                NAZStr = NAZStr & "ClimbRate=255" & vbCrLf
-                NAZStr = NAZStr & "DelayTime=2" & vbCrLf
-                NAZStr = NAZStr & "WP_Event_Channel_Value=0" & vbCrLf
+                waypointText = waypointText & "Altitude=" & CDbl(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Altimeter(0)) * 5 / 100.0 & vbCrLf
+                waypointText = waypointText & "ClimbRate=255" & vbCrLf
+                waypointText = waypointText & "DelayTime=2" & vbCrLf
+                waypointText = waypointText & "WP_Event_Channel_Value=0" & vbCrLf
                 ' With more than two compass values the fourth is used as heading, otherwise the
                 ' first.
                 If Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass.Length > 2 Then
-                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(3) & vbCrLf
+                    waypointText = waypointText & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(3) & vbCrLf
                 Else
-                    NAZStr = NAZStr & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(0) & vbCrLf
+                    waypointText = waypointText & "Heading=" & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Compass(0) & vbCrLf
                 End If
-                NAZStr = NAZStr & "Speed=50" & vbCrLf
-                NAZStr = NAZStr & "CAM-Nick=0" & vbCrLf
-                NAZStr = NAZStr & "Type=1" & vbCrLf
-                NAZStr = NAZStr & "Prefix=SPT" & vbCrLf
-                Clipboard.SetText(NAZStr)
+                waypointText = waypointText & "Speed=50" & vbCrLf
+                waypointText = waypointText & "CAM-Nick=0" & vbCrLf
+                waypointText = waypointText & "Type=1" & vbCrLf
+                waypointText = waypointText & "Prefix=SPT" & vbCrLf
+                Clipboard.SetText(waypointText)
             Else
                 Clipboard.SetText(e.ClickedItem.Text)
             End If
