@@ -281,7 +281,7 @@ Public Class GridView
                             .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MagnetInclination(0) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MagnetInclination(1)
                         Case 22
                             For ma = 0 To Main.motorcount - 1
-                                mkList = mkList & CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MotorCurrent(ma), Integer)
+                                mkList = mkList & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MotorCurrent(ma)
                                 If ma < Main.motorcount - 1 Then
                                     mkList = mkList & ","
                                 End If
@@ -295,7 +295,7 @@ Public Class GridView
                             For ma = 0 To Main.motorcount - 1
                                 Select Case Main.UNIT
                                     Case 0, 1
-                                        mkList = mkList & CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.BL_Temperature(ma), Integer)
+                                        mkList = mkList & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.BL_Temperature(ma)
                                     Case 2
                                         ' Celsius to Fahrenheit; & binds more loosely than +, so
                                         ' the whole 1.8 * C + 32 is appended, e.g. 40 becomes 104.
@@ -337,7 +337,7 @@ Public Class GridView
                                 .Item(i + 1, pnt).Value = lineData.Substring(0, lineData.Length - 2)
                             End If
                         Case 29
-                            .Item(i + 1, pnt).Value = CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(0), Integer) & "," & CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(1), Integer) & "," & CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(2), Integer)
+                            .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(0) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(1) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.Servo(2)
                         Case 30
                             .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.WP(0) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.WP(1) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.WP(2) & "," & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.WP(3)
                         Case 31
@@ -427,7 +427,7 @@ Public Class GridView
                             For ma = 0 To Main.motorcount - 1
                                 'Check, if we have these functions in our logfile
                                 If Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MotorNOK.Length - 1 >= ma Then
-                                    mkList = mkList & CType(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MotorNOK(ma), Integer)
+                                    mkList = mkList & Main.MKGPX.trk.trkseg.trkpt(pnt).ext.MotorNOK(ma)
                                     If ma < Main.motorcount - 1 Then
                                         mkList = mkList & ","
                                     End If
@@ -716,7 +716,7 @@ Public Class GridView
                 ' the decimal mark, so the file opens in a local spreadsheet.
                 Dim delim As String = CultureInfo.CurrentCulture.TextInfo.ListSeparator
                 fs = New FileStream(SaveFileDialog1.FileName, FileMode.Create, FileAccess.Write)
-                sw = New StreamWriter(CType(fs, System.IO.Stream))
+                sw = New StreamWriter(fs)
                 Dim LineString As String = ""
                 ' Columns are written in index order, not display order; every line ends with a
                 ' delimiter.
