@@ -322,7 +322,7 @@ Public Class GridView
                             .Item(i + 1, pnt).Value = Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag
                         Case 28
                             Dim lineData As String = ""
-                            For bit As Integer = 0 To 7
+                            For bit As Integer = 0 To Main.ErrorCodesBits.Length - 1
                                 ' The flag is stored as "0x.." text; replacing the prefix with
                                 ' "&H" lets CInt read it as hex before each of the eight bits is
                                 ' tested.
@@ -355,14 +355,14 @@ Public Class GridView
                             End If
                         Case 32
                             Dim lineData As String = ""
-                            For bit As Integer = 0 To 7
+                            For bit As Integer = 0 To Main.ErrorCodesBits.Length - 1
                                 If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(bit)) = Main.ErrorCodesBits(bit) Then
                                     lineData = lineData & Main.FCFlagsStrings(bit) & ", "
                                     If bit = 4 Or bit = 5 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
                                 End If
                             Next
 
-                            For bit As Integer = 0 To 7
+                            For bit As Integer = 0 To Main.ErrorCodesBits.Length - 1
                                 If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(bit)) = Main.ErrorCodesBits(bit) Then
                                     lineData = lineData & Main.FCFlagsStrings2(bit) & ", "
                                     If bit = 2 Then .Item(i + 1, pnt).Style.BackColor = Color.Red
@@ -815,7 +815,7 @@ Public Class GridView
     Private Sub TimerRedrawViews_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerRedrawViews.Tick
         ' Disabled first so the timer works as a one-shot after each restart.
         TimerRedrawViews.Enabled = False
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To Main._graphView.Length - 1
             ' Hidden or minimized graph views are skipped; the flags graph below is always
             ' updated.
             If Main._graphView(i).Visible = True And Not Main._graphView(i).WindowState = FormWindowState.Minimized Then
