@@ -36,7 +36,7 @@ Public Class GridViewValues
         Next
     End Sub
 
-    Private Sub GridViewRows_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub GridViewValues_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Closing is cancelled and routed through OK, so the form only hides, keeps both lists and
         ' still rebuilds the grid; application exit and Windows shutdown close it.
         If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
