@@ -80,70 +80,70 @@ Public Class GraphValues
     Public Sub btnDefault_Click(sender As Object, e As EventArgs) Handles btnDefault.Click
         lwAvail.Items.Clear()
         lwSel.Items.Clear()
-        Dim list As Integer() = New Integer() {}
-        Dim list2 As String() = New String() {}
+        Dim valuePreset As Integer() = New Integer() {}
+        Dim flagPreset As String() = New String() {}
         ' Each chart has its own preset; the numbers index Main.GraphValuesNames and also serve as
         ' item key and image index.
         Select Case Index
             Case 0
-                list = New Integer() {4, 12, 62}
+                valuePreset = New Integer() {4, 12, 62}
             Case 1
-                list = New Integer() {3, 4}
+                valuePreset = New Integer() {3, 4}
             Case 2
-                list = New Integer() {15, 16, 17, 18}
+                valuePreset = New Integer() {15, 16, 17, 18}
             Case 3
-                list = New Integer() {9, 10}
+                valuePreset = New Integer() {9, 10}
             Case 4
-                list = New Integer() {11}
+                valuePreset = New Integer() {11}
             Case 5
-                list = New Integer() {7}
+                valuePreset = New Integer() {7}
             Case 6
-                list = New Integer() {5, 4}
+                valuePreset = New Integer() {5, 4}
             Case 7
-                list = New Integer() {59, 60, 61}
+                valuePreset = New Integer() {59, 60, 61}
             Case 8
-                list = New Integer() {24, 25, 26, 27}
+                valuePreset = New Integer() {24, 25, 26, 27}
             Case 9
-                list = New Integer() {36, 37, 38, 39}
+                valuePreset = New Integer() {36, 37, 38, 39}
             Case 10
                 ' The flags chart takes its preset by flag name rather than by number.
-                list2 = New String() {"Start", "Motor Run", "Fly", "Free", "Manual Control", "Carefree", "Alt Hold", "Position Hold", "Coming Home", "Target Reached", "GPS OK", "Calibrate", "Vario trim up", "Vario trim down", "ErrorCode", "LowBat", "Failsafe", "Emerg. Landing", "Range Limit", "No Serial Link"}
+                flagPreset = New String() {"Start", "Motor Run", "Fly", "Free", "Manual Control", "Carefree", "Alt Hold", "Position Hold", "Coming Home", "Target Reached", "GPS OK", "Calibrate", "Vario trim up", "Vario trim down", "ErrorCode", "LowBat", "Failsafe", "Emerg. Landing", "Range Limit", "No Serial Link"}
         End Select
-        Dim f As Boolean = False
+        Dim inPreset As Boolean = False
         ClearItems()
         If Index < 10 Then
-            For i = 0 To list.Length - 1
-                lwSel.Items.Add(list(i).ToString, Main.GraphValuesNames(list(i)), list(i))
+            For i = 0 To valuePreset.Length - 1
+                lwSel.Items.Add(valuePreset(i).ToString, Main.GraphValuesNames(valuePreset(i)), valuePreset(i))
             Next
             ' Every value not in the preset goes to the available list, e.g. preset {3, 4} leaves
             ' all other indices there.
             For i = 0 To Main.GraphValuesNames.Length - 1
-                For Each item In list
+                For Each item In valuePreset
                     If CStr(item) = i Then
-                        f = True
+                        inPreset = True
                         Exit For
                     End If
                 Next
-                If f = False Then
+                If inPreset = False Then
                     lwAvail.Items.Add(i.ToString, Main.GraphValuesNames(i), i)
                 End If
-                f = False
+                inPreset = False
             Next
         Else
-            For i = 0 To list2.Length - 1
-                lwSel.Items.Add(list2(i).ToString, list2(i), 0).Text = list2(i)
+            For i = 0 To flagPreset.Length - 1
+                lwSel.Items.Add(flagPreset(i).ToString, flagPreset(i), 0).Text = flagPreset(i)
             Next
             For i = 0 To Main.GraphFlagsNames.Length - 1
-                For Each item In list2
+                For Each item In flagPreset
                     If item = Main.GraphFlagsNames(i) Then
-                        f = True
+                        inPreset = True
                         Exit For
                     End If
                 Next
-                If f = False Then
+                If inPreset = False Then
                     lwAvail.Items.Add(Main.GraphFlagsNames(i), Main.GraphFlagsNames(i), i)
                 End If
-                f = False
+                inPreset = False
             Next
         End If
     End Sub
