@@ -119,7 +119,7 @@ Public Class GraphValues
             ' all other indices there.
             For i = 0 To Main.GraphValuesNames.Length - 1
                 For Each item In valuePreset
-                    If CStr(item) = i Then
+                    If item = i Then
                         inPreset = True
                         Exit For
                     End If
@@ -131,7 +131,7 @@ Public Class GraphValues
             Next
         Else
             For i = 0 To flagPreset.Length - 1
-                lwSel.Items.Add(flagPreset(i).ToString, flagPreset(i), 0).Text = flagPreset(i)
+                lwSel.Items.Add(flagPreset(i), flagPreset(i), 0).Text = flagPreset(i)
             Next
             For i = 0 To Main.GraphFlagsNames.Length - 1
                 For Each item In flagPreset
