@@ -6,7 +6,7 @@ Public Class GraphValues
     Public Index As Integer
     Private Sub OK_Button_Click() Handles OK_Button.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
-        If Index < 10 Then
+        If Index < Main._graphView.Length Then
             ' Titles and menus show the 1-based number, e.g. Index 2 with name "Alt" gives
             ' "GraphView 3 (Alt)".
             Main._graphView(Index).GVName = txtGraphName.Text
@@ -30,7 +30,7 @@ Public Class GraphValues
         Me.Visible = False
     End Sub
     Public Sub InitValues()
-        If Index < 10 Then
+        If Index < Main._graphView.Length Then
             For i = 0 To Main.GraphValuesNames.Length - 1
                 lwSel.Items.Add(i.ToString, Main.GraphValuesNames(i), 0)
             Next
@@ -44,7 +44,7 @@ Public Class GraphValues
         ' Value charts refuse further additions once twelve or more values are selected; the flags
         ' chart has no such cap.
         For Each itm As ListViewItem In lwAvail.SelectedItems
-            If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
+            If lwSel.Items.Count > 11 And Index < Main._graphView.Length Then Exit Sub
             lwSel.Items.Add(itm.Clone)
             lwSel.Items(lwSel.Items.Count - 1).Name = itm.Name
             lwSel.Items(lwSel.Items.Count - 1).Text = itm.Text
@@ -111,7 +111,7 @@ Public Class GraphValues
         End Select
         Dim inPreset As Boolean = False
         ClearItems()
-        If Index < 10 Then
+        If Index < Main._graphView.Length Then
             For i = 0 To valuePreset.Length - 1
                 lwSel.Items.Add(valuePreset(i).ToString, Main.GraphValuesNames(valuePreset(i)), valuePreset(i))
             Next
@@ -151,7 +151,7 @@ Public Class GraphValues
     Public Sub btnNone_Click(sender As Object, e As EventArgs) Handles btnNone.Click
         lwSel.Items.Clear()
         lwAvail.Items.Clear()
-        If Index < 10 Then
+        If Index < Main._graphView.Length Then
             For i = 0 To Main.GraphValuesNames.Length - 1
                 lwAvail.Items.Add(i.ToString, Main.GraphValuesNames(i), i)
             Next
@@ -165,7 +165,7 @@ Public Class GraphValues
     End Sub
 
     Private Sub GraphValues_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        If Index = 10 Then
+        If Index = Main._graphView.Length Then
             ' The flags chart's name cannot be edited.
             txtGraphName.Enabled = False
             Text = "Settings for Status Flags GraphView..."
@@ -176,7 +176,7 @@ Public Class GraphValues
 
     Private Sub lwAvail_DoubleClick(sender As Object, e As EventArgs) Handles lwAvail.DoubleClick
         For Each itm As ListViewItem In lwAvail.SelectedItems
-            If lwSel.Items.Count > 11 And Index < 10 Then Exit Sub
+            If lwSel.Items.Count > 11 And Index < Main._graphView.Length Then Exit Sub
             lwSel.Items.Add(itm.Clone)
             lwSel.Items(lwSel.Items.Count - 1).Name = itm.Name
             lwSel.Items(lwSel.Items.Count - 1).Text = itm.Text
