@@ -437,7 +437,7 @@ Public Class GraphView
         gfxT.DrawString(CStr(lastSeg + 1), axisFont, Brushes.Magenta, xa + 3, 0, stfm)
 
         'labels
-        Dim brushme As Brush = Nothing
+        Dim labelBrush As Brush = Nothing
         Dim lastlabelpos As Integer = 0
         Dim labelypos As Integer = 10
         Dim unittxt As String
@@ -445,8 +445,8 @@ Public Class GraphView
         ' Series labels go on the lower rows of pbT (y 10, then 20), each in its curve's colour.
         For j = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
             unittxt = ""
-            If brushme IsNot Nothing Then brushme.Dispose()
-            brushme = New SolidBrush(GetColor(j))
+            If labelBrush IsNot Nothing Then labelBrush.Dispose()
+            labelBrush = New SolidBrush(GetColor(j))
 
             Select Case Main._graphValues(Index).lwSel.Items(j).Text
 
@@ -517,7 +517,7 @@ Public Class GraphView
 
             End Select
 
-            gfxT.DrawString("[" & Main._graphValues(Index).lwSel.Items(j).Text & unittxt & "]", labelFont, brushme, lastlabelpos, labelypos)
+            gfxT.DrawString("[" & Main._graphValues(Index).lwSel.Items(j).Text & unittxt & "]", labelFont, labelBrush, lastlabelpos, labelypos)
             ' A label that would cross pbT.Width - 8 makes the next one start at the left on the
             ' row at y 20.
             lastlabelpos += (Main._graphValues(Index).lwSel.Items(j).Text.Length + unittxt.Length + 1) * 7 ' 'Courier new' is a monospaced font
@@ -534,22 +534,22 @@ Public Class GraphView
         Dim gfxpb As Graphics = Graphics.FromImage(pbGraph.Image)
         Dim mPen As New Pen(Color.FromArgb(200, 150, 255, 150), 1)
         If Main._graphValues(Index).cbSmoothing.Checked Then gfxpb.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-        Dim RCSticks As Boolean = False
+        Dim sticksPlotted As Boolean = False
 
         'draw background lines
         mPen.Dispose()
         mPen = New Pen(Color.FromArgb(25, 25, 45))
-        Dim yp As Double
+        Dim gridX As Double
         ' Vertical grid lines every 3 * Tx pixels, which is every 30 track points, phased with the
         ' pan: walk back to the first position at or left of 0, then step forward.
-        yp = (xOffset * (Tx / 10))
-        Do Until yp <= 0
-            yp = yp - (Tx * 3)
+        gridX = (xOffset * (Tx / 10))
+        Do Until gridX <= 0
+            gridX = gridX - (Tx * 3)
         Loop
         Do
-            If yp > 0 Then gfxpb.DrawLine(mPen, CInt(yp), 0, CInt(yp), pbGraph.Height)
-            yp += (Tx * 3)
-        Loop Until yp > pbGraph.Width
+            If gridX > 0 Then gfxpb.DrawLine(mPen, CInt(gridX), 0, CInt(gridX), pbGraph.Height)
+            gridX += (Tx * 3)
+        Loop Until gridX > pbGraph.Width
 
         ' Nine lines divide the height into tenths; the fifth, at mid height, is brighter.
         For j = 1 To 9
@@ -714,7 +714,7 @@ Public Class GraphView
                                 uv = Math.Round(Main.MKGPX.trk.trkseg.trkpt(ti).ext.TargetDistance * 0.0328083, 2) 'ft
                         End Select
                     Case 59 To 70
-                        RCSticks = True
+                        sticksPlotted = True
                         If Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks.Length > 3 Then
                             uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks(li.Name - 59)
                         Else
@@ -723,7 +723,7 @@ Public Class GraphView
                             If CDbl(li.Name) < 62 Then uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.RCSticks(li.Name - 59)
                         End If
                     Case 71 To 73
-                        RCSticks = True
+                        sticksPlotted = True
                         uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.GPSSticks(li.Name - 71)
                     Case 74
                         If Main.MKGPX.trk.trkseg.trkpt(ti).ext.FC_SPI_ErrorCounter = Nothing Then
@@ -778,7 +778,7 @@ Public Class GraphView
 
         Next
         ' When any stick channel is plotted, a dashed grey line marks value 0 across the plot.
-        If RCSticks Then
+        If sticksPlotted Then
             ' Dash pattern in pen widths: 5 on, 2 off, 1 on, 2 off.
             Dim d(3) As Single
             d(0) = 5
@@ -804,7 +804,7 @@ Public Class GraphView
         labelFont.Dispose()
 
         mPen.Dispose()
-        brushme.Dispose()
+        labelBrush.Dispose()
 
     End Sub
 
@@ -1368,7 +1368,7 @@ Public Class GraphView
         End If
     End Sub
 
-    Private Sub ToolStrip1_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave, ToolStrip1.MouseLeave, pbGraph.MouseLeave, pbV.MouseLeave
+    Private Sub GraphView_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave, ToolStrip1.MouseLeave, pbGraph.MouseLeave, pbV.MouseLeave
         lblInfo.Visible = False
         ' Leaving hides the readout, restarts the 1.5 s countdown to hiding the border, and
         ' cancels a pending border-in.
