@@ -87,7 +87,7 @@ Public Class GraphView
     End Sub
 
     Private Sub GraphView_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        Text = "GraphView " & CStr(Index + 1) & " (" & GVName & ")"
+        Text = "GraphView " & Index + 1 & " (" & GVName & ")"
         ' While Main is loading the first draw is skipped; UpdateGraph also refuses to draw then.
         If Not Main.isLoading Then
             UpdateGraph(True, True)
@@ -426,7 +426,7 @@ Public Class GraphView
             ' Labels that would reach the last-point label or sit at the very left edge are
             ' skipped.
             If x + 32 + i.ToString.Length * 5 / 2 < ((lastSeg - firstSeg + 1 + xOffset) * (Tx / 10)) And x > 5 Then
-                gfxT.DrawString(CStr(Math.Round(CDec(i), 0)), axisFont, Brushes.Magenta, x, 0)
+                gfxT.DrawString(CStr(i), axisFont, Brushes.Magenta, x, 0)
             End If
         Next
         x = (xOffset * (Tx / 10))
@@ -665,7 +665,7 @@ Public Class GraphView
                         uv = Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(ti).ext.RollAngle)
                     Case 21
                         If Main.MKGPX.trk.trkseg.trkpt(ti).ext.MagnetField <> "" Then
-                            uv = CStr(Main.MKGPX.trk.trkseg.trkpt(ti).ext.MagnetField)
+                            uv = Main.MKGPX.trk.trkseg.trkpt(ti).ext.MagnetField
                         Else
                             uv = 0
                         End If
@@ -1136,7 +1136,7 @@ Public Class GraphView
                     in_value = Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(tim).ext.RollAngle)
                 Case 21
                     If Main.MKGPX.trk.trkseg.trkpt(tim).ext.MagnetField <> "" Then
-                        in_value = CStr(Main.MKGPX.trk.trkseg.trkpt(tim).ext.MagnetField)
+                        in_value = Main.MKGPX.trk.trkseg.trkpt(tim).ext.MagnetField
                     Else
                         in_value = 0
                     End If
@@ -1154,7 +1154,7 @@ Public Class GraphView
                     If CDbl(li.Name) - 36 < Main.motorcount Then
                         Select Case Main.UNIT
                             Case 0, 1
-                                in_value = CInt(Main.MKGPX.trk.trkseg.trkpt(tim).ext.BL_Temperature(li.Name - 36))
+                                in_value = Main.MKGPX.trk.trkseg.trkpt(tim).ext.BL_Temperature(li.Name - 36)
                             Case 2
                                 in_value = Math.Round(1.8 * Main.MKGPX.trk.trkseg.trkpt(tim).ext.BL_Temperature(li.Name - 36) + 32, 2) '°F
                         End Select
