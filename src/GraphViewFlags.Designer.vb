@@ -36,7 +36,7 @@ Partial Class GraphViewFlags
         Me.Panel2 = New System.Windows.Forms.Panel()
         Me.TimerUpdate = New System.Windows.Forms.Timer(Me.components)
         Me.pbV = New System.Windows.Forms.PictureBox()
-        Me.TimerToolsTripHide = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerToolStripHide = New System.Windows.Forms.Timer(Me.components)
         Me.ToolStrip1.SuspendLayout()
         CType(Me.pbGraph, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.pbGraph.SuspendLayout()
@@ -153,9 +153,9 @@ Partial Class GraphViewFlags
         Me.pbV.TabIndex = 5
         Me.pbV.TabStop = False
         '
-        'TimerToolsTripHide
+        'TimerToolStripHide
         '
-        Me.TimerToolsTripHide.Interval = 500
+        Me.TimerToolStripHide.Interval = 500
         '
         'GraphViewFlags
         '
@@ -198,6 +198,6 @@ Partial Class GraphViewFlags
     Friend WithEvents pbT As System.Windows.Forms.PictureBox
     Friend WithEvents Panel2 As System.Windows.Forms.Panel
     Friend WithEvents TimerUpdate As System.Windows.Forms.Timer
-    Friend WithEvents TimerToolsTripHide As System.Windows.Forms.Timer
+    Friend WithEvents TimerToolStripHide As System.Windows.Forms.Timer
     Friend WithEvents lblErrorCode As System.Windows.Forms.Label
 End Class

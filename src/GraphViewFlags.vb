@@ -34,13 +34,13 @@ Public Class GraphViewFlags
     ''' VisibleChanged redraws it when it is shown again. Application exit and Windows shutdown
     ''' close it.
     ''' </summary>
-    Private Sub GraphView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub GraphViewFlags_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Visible = False
     End Sub
 
-    Private Sub GraphView_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
+    Private Sub GraphViewFlags_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
         ' Position is not stored while minimized, so the saved restore position survives.
         If Not WindowState = FormWindowState.Minimized Then
             Main.MKGraphPos(Index) = Location
@@ -48,7 +48,7 @@ Public Class GraphViewFlags
         End If
     End Sub
 
-    Private Sub GraphView_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
+    Private Sub GraphViewFlags_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
         If Me.Visible And (Not WindowState = FormWindowState.Minimized) Then
             Main.MKGraphPos(Index) = Location
             Main.MKGraphSiz(Index) = Size
@@ -608,16 +608,16 @@ Public Class GraphViewFlags
     Private Sub ToolStrip1_MouseLeave(sender As Object, e As EventArgs) Handles ToolStrip1.MouseLeave
         ' Hides 500 ms after the pointer leaves the toolstrip. Moving back over it cancels the
         ' timer.
-        TimerToolsTripHide.Enabled = True
+        TimerToolStripHide.Enabled = True
     End Sub
 
-    Private Sub TimerToolsTripHide_Tick(sender As Object, e As EventArgs) Handles TimerToolsTripHide.Tick
-        TimerToolsTripHide.Enabled = False
+    Private Sub TimerToolStripHide_Tick(sender As Object, e As EventArgs) Handles TimerToolStripHide.Tick
+        TimerToolStripHide.Enabled = False
         ToolStrip1.Visible = False
     End Sub
 
     Private Sub ToolStrip1_MouseMove(sender As Object, e As MouseEventArgs) Handles ToolStrip1.MouseMove
-        TimerToolsTripHide.Enabled = False
+        TimerToolStripHide.Enabled = False
     End Sub
 
     Private Sub GraphViewFlags_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
