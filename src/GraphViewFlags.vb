@@ -141,7 +141,7 @@ Public Class GraphViewFlags
 
             pbV.Image = New Bitmap(pbV.Width, pbV.Height)
             'Graphics object to draw in image
-            Dim bmV As Graphics = Graphics.FromImage(pbV.Image)
+            Dim gfxV As Graphics = Graphics.FromImage(pbV.Image)
 
 
             pbT.Width = pbGraph.Width
@@ -156,20 +156,20 @@ Public Class GraphViewFlags
 
             pbT.Image = New Bitmap(pbT.Width, pbT.Height)
             'Graphics object to draw in image
-            Dim bmT As Graphics = Graphics.FromImage(pbT.Image)
+            Dim gfxT As Graphics = Graphics.FromImage(pbT.Image)
 
             ' Labels every 30 points from the range start. Each label is shifted left about 5 px per
             ' digit plus 3 px so that it ends near its column.
             For tms As Long = firstSeg + 30 To lastSeg Step 30
-                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
+                gfxT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
             Next
 
             Dim xIndent As Integer = 0
             ' First and last labels show 1-based point numbers. The last one is right-aligned to
             ' the strip's right edge through strF.
-            bmT.DrawString(firstSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0)
+            gfxT.DrawString(firstSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0)
             xIndent = pbT.Width - 1
-            bmT.DrawString(lastSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0, strF)
+            gfxT.DrawString(lastSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0, strF)
 
             Dim myBrush As Brush = Nothing
             Dim xIndentV As Integer = pbV.Width - 2
@@ -194,7 +194,7 @@ Public Class GraphViewFlags
                 End Select
                 ' Names are right-aligned at pbV.Width - 2, starting at y = -3, so each one sits
                 ' on its 10 px row.
-                bmV.DrawString(Main._graphValues(Index).lwSel.Items(i).Text, New Font("Courier New", 8), myBrush, xIndentV, yIndentV, strF)
+                gfxV.DrawString(Main._graphValues(Index).lwSel.Items(i).Text, New Font("Courier New", 8), myBrush, xIndentV, yIndentV, strF)
                 yIndentV += 10
             Next
 
@@ -210,7 +210,7 @@ Public Class GraphViewFlags
 
 
             For Each lwi As ListViewItem In Main._graphValues(Index).lwSel.Items
-                Dim lwName As Integer
+                Dim row As Integer
                 Dim aFlag As Boolean = False
                 Dim rectBrush = Brushes.GreenYellow
                 Dim yRec As Double
@@ -219,73 +219,73 @@ Public Class GraphViewFlags
                 ' parse it. A row is set only when every bit of its mask is present. A text CInt
                 ' cannot convert raises an exception and aborts the whole redraw. Names not listed
                 ' fall to Case Else and draw no cell at all.
-                For S As Long = firstSeg To lastSeg
+                For pnt As Long = firstSeg To lastSeg
                     yRec = 0
                     aFlag = False
                     Select Case lwi.Name
                         Case "Free"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Position Hold"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Coming Home"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
                         Case "Range Limit"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True : rectBrush = Brushes.Orange
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True : rectBrush = Brushes.Orange
                         Case "No Serial Link"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Orange
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Orange
                         Case "Target Reached"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True
-                            lwName = lwi.Index
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True
+                            row = lwi.Index
                         Case "Manual Control"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
                         Case "GPS OK"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
 
                         Case "Motor Run"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Fly"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Calibrate"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
                         Case "Start"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True
                         Case "Emerg. Landing"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Red
                         Case "LowBat"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True : rectBrush = Brushes.Red
                         Case "Vario trim up"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
                         Case "Vario trim down"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
 
                         Case "Carefree"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Alt Hold"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Failsafe"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True : rectBrush = Brushes.Red
                         Case "ErrorCode"
-                            If Not Main.MKGPX.trk.trkseg.trkpt(S).ext.ErrorCode = "000" Then aFlag = True : rectBrush = Brushes.Red
+                            If Not Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode = "000" Then aFlag = True : rectBrush = Brushes.Red
                         Case Else
                             Continue For
                     End Select
-                    lwName = lwi.Index
-                    ' Cell geometry is x = (S - firstSeg) * Tx and y = 10 * row + 1, with cells Tx
-                    ' wide and 7 high. For example, Tx 7, firstSeg 0, S 4, row 2 gives a cell at
+                    row = lwi.Index
+                    ' Cell geometry is x = (pnt - firstSeg) * Tx and y = 10 * row + 1, with cells Tx
+                    ' wide and 7 high. For example, Tx 7, firstSeg 0, pnt 4, row 2 gives a cell at
                     ' (28, 21). Set flags are filled and clear ones are outlined.
-                    xIndent = (Tx * S) - (Tx * firstSeg)
-                    yRec = (10 * lwName) + 1
-                    Dim mm As New Rectangle(xIndent, yRec, Tx, 7)
+                    xIndent = (Tx * pnt) - (Tx * firstSeg)
+                    yRec = (10 * row) + 1
+                    Dim cell As New Rectangle(xIndent, yRec, Tx, 7)
                     If aFlag Then
-                        BarG.FillRectangle(rectBrush, mm)
+                        BarG.FillRectangle(rectBrush, cell)
                     Else
-                        BarG.DrawRectangle(linePen, mm)
+                        BarG.DrawRectangle(linePen, cell)
                     End If
                 Next
             Next
             BarG.Dispose()
-            bmV.Dispose()
-            bmT.Dispose()
+            gfxV.Dispose()
+            gfxT.Dispose()
             strF.Dispose()
             linePen.Dispose()
             myBrush.Dispose()
@@ -415,11 +415,11 @@ Public Class GraphViewFlags
     End Sub
 
     Public Sub SyncTime()
-        Dim W As Long = Main.SyncTime(Me)
+        Dim pnt As Long = Main.SyncTime(Me)
 
-        ' Centre of the current point's column. For example, Tx 7, W 50, firstSeg 0 gives 3.5 +
+        ' Centre of the current point's column. For example, Tx 7, pnt 50, firstSeg 0 gives 3.5 +
         ' 350 = 353.5, which becomes 354 as a Long.
-        Dim xIndent As Long = (Tx / 2) + ((W - firstSeg) * Tx)
+        Dim xIndent As Long = (Tx / 2) + ((pnt - firstSeg) * Tx)
 
         ' Scrolls only when the marker is off the right edge (within 5 px) or at or before the
         ' left edge. It then centres the marker, clamped to the scroll range.
@@ -553,7 +553,7 @@ Public Class GraphViewFlags
     ''' or when no matching column exists.
     ''' </summary>
     Private Function CheckErrorFlag(ErrorName As String, ErrorColumn As String, mousey As Integer) As Boolean
-        Dim gvError, yp, yph As Integer
+        Dim gvError, column, yph As Integer
         Dim errFlag, newErrFlag As Boolean
 
         For yph = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
@@ -568,16 +568,16 @@ Public Class GraphViewFlags
                 ' Hit test for row yph: mousey must lie in (yph + 1) * 10 - 9 .. (yph + 1) * 10.
                 ' Row 2 therefore accepts 21..30, which covers the cell drawn at 21..28.
                 If ((yph + 1) * 10 >= mousey) And ((yph + 1) * 10 <= mousey + 9) Then
-                    For yp = 0 To GridView.gView.Columns.Count - 1
-                        If GridView.gView.Columns(yp).HeaderText = ErrorColumn Then
-                            gvError = yp
+                    For column = 0 To GridView.gView.Columns.Count - 1
+                        If GridView.gView.Columns(column).HeaderText = ErrorColumn Then
+                            gvError = column
                             errFlag = True
                         End If
 
                         ' A column headed ErrorColumn & "(Text)" wins and ends the search.
                         ' Otherwise the last column whose header equals ErrorColumn is used.
-                        If GridView.gView.Columns(yp).HeaderText = ErrorColumn & "(Text)" Then
-                            gvError = yp
+                        If GridView.gView.Columns(column).HeaderText = ErrorColumn & "(Text)" Then
+                            gvError = column
                             newErrFlag = True
                             Exit For
                         End If
