@@ -98,9 +98,9 @@ Public Class GraphViewFlags
 
     Public Sub UpdateGraph(ByVal getNewLowHigh As Boolean, reset As Boolean, Optional ByVal fit As Boolean = False)
         If Not Main.MKGPX.trk.trkseg.trkpt Is Nothing Then
-            ' Row count is read from slot 10, while names and colours come from slot Index. Row
-            ' positions match the names only while both refer to the same list.
-            If Main._graphValues(10).lwSel.Items.Count = 0 Then
+            ' Row count, names and colours all come from slot Index (10), the flags chart's list of
+            ' selected flags.
+            If Main._graphValues(Index).lwSel.Items.Count = 0 Then
                 Exit Sub
             End If
             Dim toggle As Boolean
@@ -132,7 +132,7 @@ Public Class GraphViewFlags
 
             ' 10 px per selected row plus 10 px. For example, 5 rows give 60 px for the names and
             ' 62 px for the graph.
-            pbV.Height = Main._graphValues(10).lwSel.Items.Count * 10 + 10
+            pbV.Height = Main._graphValues(Index).lwSel.Items.Count * 10 + 10
             pbGraph.Height = pbV.Height + 2
 
             ' Width is one Tx-wide column per point in the range. For example, points 0..99 at Tx
@@ -175,7 +175,7 @@ Public Class GraphViewFlags
             Dim xIndentV As Integer = pbV.Width - 2
             Dim yIndentV As Integer = -3
             'Add Names
-            For i As Integer = 0 To Main._graphValues(10).lwSel.Items.Count - 1
+            For i As Integer = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
                 ' Rows alternate between two greens. Warning and error names then override that
                 ' colour, whatever the alternation.
                 If toggle Then
