@@ -310,15 +310,15 @@ Public Class GraphViewFlags
                 ' Converts a pixel into a track point index by dropping half a column before
                 ' dividing. For example, Tx 7, X 24, firstSeg 0 gives (24 - 3.5) / 7 = 2.93, which
                 ' rounds to 3. The result is then clamped into firstSeg..lastSeg.
-                Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
+                Dim pnt As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
 
-                If timeCode > lastSeg Then
-                    timeCode = lastSeg
-                ElseIf timeCode < firstSeg Then
-                    timeCode = firstSeg
+                If pnt > lastSeg Then
+                    pnt = lastSeg
+                ElseIf pnt < firstSeg Then
+                    pnt = firstSeg
                 End If
 
-                Main.SyncTime(Me) = timeCode
+                Main.SyncTime(Me) = pnt
             ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                 Tx = 7
                 ResetGraph(True, False, False)
@@ -368,11 +368,11 @@ Public Class GraphViewFlags
             Else
                 If ErrorFlag Then
                     If (e.Location.Y >= ErrorFlagYMin) And (e.Location.Y <= ErrorFlagYMin + 9) Then
-                        Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
+                        Dim pnt As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
                         ' Bounds are checked against the whole track, not the selected range.
-                        If (timeCode >= 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
+                        If (pnt >= 0) And (pnt < Main.MKGPX.trk.trkseg.trkpt.Length) Then
 
-                            If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
+                            If Not Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode = "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
                                 lblErrorCode.Text = Main.ErrorCodesNaviStrings(Main.MKGPX.trk.trkseg.trkpt(((e.Location.X - Tx / 2) / Tx) + firstSeg).ext.ErrorCode)
                                 ' e is in pbGraph coordinates, which move with the scroll, while
                                 ' the label sits in Panel1's client area. That is why the scroll
@@ -553,21 +553,21 @@ Public Class GraphViewFlags
     ''' or when no matching column exists.
     ''' </summary>
     Private Function CheckErrorFlag(ErrorName As String, ErrorColumn As String, mousey As Integer) As Boolean
-        Dim gvError, column, yph As Integer
+        Dim gvError, column, row As Integer
         Dim errFlag, newErrFlag As Boolean
 
-        For yph = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
-            If Main._graphValues(Index).lwSel.Items(yph).Text = ErrorName Then
+        For row = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
+            If Main._graphValues(Index).lwSel.Items(row).Text = ErrorName Then
                 errFlag = True
                 Exit For
             End If
         Next
         If errFlag Then
             errFlag = False
-            If yph >= 0 Then
-                ' Hit test for row yph: mousey must lie in (yph + 1) * 10 - 9 .. (yph + 1) * 10.
+            If row >= 0 Then
+                ' Hit test for the row: mousey must lie in (row + 1) * 10 - 9 .. (row + 1) * 10.
                 ' Row 2 therefore accepts 21..30, which covers the cell drawn at 21..28.
-                If ((yph + 1) * 10 >= mousey) And ((yph + 1) * 10 <= mousey + 9) Then
+                If ((row + 1) * 10 >= mousey) And ((row + 1) * 10 <= mousey + 9) Then
                     For column = 0 To GridView.gView.Columns.Count - 1
                         If GridView.gView.Columns(column).HeaderText = ErrorColumn Then
                             gvError = column
@@ -636,11 +636,11 @@ Public Class GraphViewFlags
     End Sub
 
     Private Sub GetErrorFlagPos()
-        Dim yph As Integer
+        Dim row As Integer
         Dim errFlag As Boolean
 
-        For yph = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
-            If Main._graphValues(Index).lwSel.Items(yph).Text = "ErrorCode" Then
+        For row = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
+            If Main._graphValues(Index).lwSel.Items(row).Text = "ErrorCode" Then
                 errFlag = True
                 Exit For
             End If
@@ -649,7 +649,7 @@ Public Class GraphViewFlags
         If errFlag Then
             ' Hover band for ErrorCode is row * 10 to row * 10 + 9. For example, row 3 gives
             ' 30..39.
-            ErrorFlagYMin = yph * 10
+            ErrorFlagYMin = row * 10
             ErrorFlag = True
         Else
             ErrorFlagYMin = 0
