@@ -34,13 +34,13 @@ Public Class GraphViewFlags
     ''' VisibleChanged redraws it when it is shown again. Application exit and Windows shutdown
     ''' close it.
     ''' </summary>
-    Private Sub GraphView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub GraphViewFlags_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.ApplicationExitCall Or e.CloseReason = CloseReason.WindowsShutDown Then Exit Sub
         e.Cancel = True
         Me.Visible = False
     End Sub
 
-    Private Sub GraphView_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
+    Private Sub GraphViewFlags_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
         ' Position is not stored while minimized, so the saved restore position survives.
         If Not WindowState = FormWindowState.Minimized Then
             Main.MKGraphPos(Index) = Location
@@ -48,7 +48,7 @@ Public Class GraphViewFlags
         End If
     End Sub
 
-    Private Sub GraphView_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
+    Private Sub GraphViewFlags_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
         If Me.Visible And (Not WindowState = FormWindowState.Minimized) Then
             Main.MKGraphPos(Index) = Location
             Main.MKGraphSiz(Index) = Size
@@ -98,9 +98,9 @@ Public Class GraphViewFlags
 
     Public Sub UpdateGraph(ByVal getNewLowHigh As Boolean, reset As Boolean, Optional ByVal fit As Boolean = False)
         If Not Main.MKGPX.trk.trkseg.trkpt Is Nothing Then
-            ' Row count is read from slot 10, while names and colours come from slot Index. Row
-            ' positions match the names only while both refer to the same list.
-            If Main._graphValues(10).lwSel.Items.Count = 0 Then
+            ' Row count, names and colours all come from slot Index (10), the flags chart's list of
+            ' selected flags.
+            If Main._graphValues(Index).lwSel.Items.Count = 0 Then
                 Exit Sub
             End If
             Dim toggle As Boolean
@@ -132,7 +132,7 @@ Public Class GraphViewFlags
 
             ' 10 px per selected row plus 10 px. For example, 5 rows give 60 px for the names and
             ' 62 px for the graph.
-            pbV.Height = Main._graphValues(10).lwSel.Items.Count * 10 + 10
+            pbV.Height = Main._graphValues(Index).lwSel.Items.Count * 10 + 10
             pbGraph.Height = pbV.Height + 2
 
             ' Width is one Tx-wide column per point in the range. For example, points 0..99 at Tx
@@ -141,7 +141,7 @@ Public Class GraphViewFlags
 
             pbV.Image = New Bitmap(pbV.Width, pbV.Height)
             'Graphics object to draw in image
-            Dim bmV As Graphics = Graphics.FromImage(pbV.Image)
+            Dim gfxV As Graphics = Graphics.FromImage(pbV.Image)
 
 
             pbT.Width = pbGraph.Width
@@ -156,26 +156,26 @@ Public Class GraphViewFlags
 
             pbT.Image = New Bitmap(pbT.Width, pbT.Height)
             'Graphics object to draw in image
-            Dim bmT As Graphics = Graphics.FromImage(pbT.Image)
+            Dim gfxT As Graphics = Graphics.FromImage(pbT.Image)
 
             ' Labels every 30 points from the range start. Each label is shifted left about 5 px per
             ' digit plus 3 px so that it ends near its column.
             For tms As Long = firstSeg + 30 To lastSeg Step 30
-                bmT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
+                gfxT.DrawString(tms, New Font("Tahoma", 7), Brushes.Magenta, CSng(((tms - firstSeg) * Tx) - ((tms.ToString.Length) * 5) - 3), 0)
             Next
 
             Dim xIndent As Integer = 0
             ' First and last labels show 1-based point numbers. The last one is right-aligned to
             ' the strip's right edge through strF.
-            bmT.DrawString(firstSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0)
+            gfxT.DrawString(firstSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0)
             xIndent = pbT.Width - 1
-            bmT.DrawString(lastSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0, strF)
+            gfxT.DrawString(lastSeg + 1, New Font("Tahoma", 7), Brushes.Magenta, xIndent, 0, strF)
 
             Dim myBrush As Brush = Nothing
             Dim xIndentV As Integer = pbV.Width - 2
             Dim yIndentV As Integer = -3
             'Add Names
-            For i As Integer = 0 To Main._graphValues(10).lwSel.Items.Count - 1
+            For i As Integer = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
                 ' Rows alternate between two greens. Warning and error names then override that
                 ' colour, whatever the alternation.
                 If toggle Then
@@ -194,7 +194,7 @@ Public Class GraphViewFlags
                 End Select
                 ' Names are right-aligned at pbV.Width - 2, starting at y = -3, so each one sits
                 ' on its 10 px row.
-                bmV.DrawString(Main._graphValues(Index).lwSel.Items(i).Text, New Font("Courier New", 8), myBrush, xIndentV, yIndentV, strF)
+                gfxV.DrawString(Main._graphValues(Index).lwSel.Items(i).Text, New Font("Courier New", 8), myBrush, xIndentV, yIndentV, strF)
                 yIndentV += 10
             Next
 
@@ -210,7 +210,7 @@ Public Class GraphViewFlags
 
 
             For Each lwi As ListViewItem In Main._graphValues(Index).lwSel.Items
-                Dim lwName As Integer
+                Dim row As Integer
                 Dim aFlag As Boolean = False
                 Dim rectBrush = Brushes.GreenYellow
                 Dim yRec As Double
@@ -219,73 +219,73 @@ Public Class GraphViewFlags
                 ' parse it. A row is set only when every bit of its mask is present. A text CInt
                 ' cannot convert raises an exception and aborts the whole redraw. Names not listed
                 ' fall to Case Else and draw no cell at all.
-                For S As Long = firstSeg To lastSeg
+                For pnt As Long = firstSeg To lastSeg
                     yRec = 0
                     aFlag = False
                     Select Case lwi.Name
                         Case "Free"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Position Hold"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Coming Home"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
                         Case "Range Limit"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True : rectBrush = Brushes.Orange
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True : rectBrush = Brushes.Orange
                         Case "No Serial Link"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Orange
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Orange
                         Case "Target Reached"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True
-                            lwName = lwi.Index
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True
+                            row = lwi.Index
                         Case "Manual Control"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
                         Case "GPS OK"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.NCFlag.Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
 
                         Case "Motor Run"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Fly"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Calibrate"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True
                         Case "Start"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(3)) = Main.ErrorCodesBits(3) Then aFlag = True
                         Case "Emerg. Landing"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(4)) = Main.ErrorCodesBits(4) Then aFlag = True : rectBrush = Brushes.Red
                         Case "LowBat"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(5)) = Main.ErrorCodesBits(5) Then aFlag = True : rectBrush = Brushes.Red
                         Case "Vario trim up"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(6)) = Main.ErrorCodesBits(6) Then aFlag = True
                         Case "Vario trim down"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(0).Replace("0x", "&H")) And Main.ErrorCodesBits(7)) = Main.ErrorCodesBits(7) Then aFlag = True
 
                         Case "Carefree"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(0)) = Main.ErrorCodesBits(0) Then aFlag = True
                         Case "Alt Hold"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(1)) = Main.ErrorCodesBits(1) Then aFlag = True
                         Case "Failsafe"
-                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(S).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True : rectBrush = Brushes.Red
+                            If (CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.FCFlags2(1).Replace("0x", "&H")) And Main.ErrorCodesBits(2)) = Main.ErrorCodesBits(2) Then aFlag = True : rectBrush = Brushes.Red
                         Case "ErrorCode"
-                            If Not Main.MKGPX.trk.trkseg.trkpt(S).ext.ErrorCode = "000" Then aFlag = True : rectBrush = Brushes.Red
+                            If Not Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode = "000" Then aFlag = True : rectBrush = Brushes.Red
                         Case Else
                             Continue For
                     End Select
-                    lwName = lwi.Index
-                    ' Cell geometry is x = (S - firstSeg) * Tx and y = 10 * row + 1, with cells Tx
-                    ' wide and 7 high. For example, Tx 7, firstSeg 0, S 4, row 2 gives a cell at
+                    row = lwi.Index
+                    ' Cell geometry is x = (pnt - firstSeg) * Tx and y = 10 * row + 1, with cells Tx
+                    ' wide and 7 high. For example, Tx 7, firstSeg 0, pnt 4, row 2 gives a cell at
                     ' (28, 21). Set flags are filled and clear ones are outlined.
-                    xIndent = (Tx * S) - (Tx * firstSeg)
-                    yRec = (10 * lwName) + 1
-                    Dim mm As New Rectangle(xIndent, yRec, Tx, 7)
+                    xIndent = (Tx * pnt) - (Tx * firstSeg)
+                    yRec = (10 * row) + 1
+                    Dim cell As New Rectangle(xIndent, yRec, Tx, 7)
                     If aFlag Then
-                        BarG.FillRectangle(rectBrush, mm)
+                        BarG.FillRectangle(rectBrush, cell)
                     Else
-                        BarG.DrawRectangle(linePen, mm)
+                        BarG.DrawRectangle(linePen, cell)
                     End If
                 Next
             Next
             BarG.Dispose()
-            bmV.Dispose()
-            bmT.Dispose()
+            gfxV.Dispose()
+            gfxT.Dispose()
             strF.Dispose()
             linePen.Dispose()
             myBrush.Dispose()
@@ -310,15 +310,15 @@ Public Class GraphViewFlags
                 ' Converts a pixel into a track point index by dropping half a column before
                 ' dividing. For example, Tx 7, X 24, firstSeg 0 gives (24 - 3.5) / 7 = 2.93, which
                 ' rounds to 3. The result is then clamped into firstSeg..lastSeg.
-                Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
+                Dim pnt As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
 
-                If timeCode > lastSeg Then
-                    timeCode = lastSeg
-                ElseIf timeCode < firstSeg Then
-                    timeCode = firstSeg
+                If pnt > lastSeg Then
+                    pnt = lastSeg
+                ElseIf pnt < firstSeg Then
+                    pnt = firstSeg
                 End If
 
-                Main.SyncTime(Me) = timeCode
+                Main.SyncTime(Me) = pnt
             ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                 Tx = 7
                 ResetGraph(True, False, False)
@@ -368,11 +368,11 @@ Public Class GraphViewFlags
             Else
                 If ErrorFlag Then
                     If (e.Location.Y >= ErrorFlagYMin) And (e.Location.Y <= ErrorFlagYMin + 9) Then
-                        Dim timeCode As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
+                        Dim pnt As Integer = ((e.Location.X - (Tx / 2)) / Tx) + firstSeg
                         ' Bounds are checked against the whole track, not the selected range.
-                        If (timeCode >= 0) And (timeCode < Main.MKGPX.trk.trkseg.trkpt.Length) Then
+                        If (pnt >= 0) And (pnt < Main.MKGPX.trk.trkseg.trkpt.Length) Then
 
-                            If Not Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode = "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(timeCode).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
+                            If Not Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode = "000" AndAlso CInt(Main.MKGPX.trk.trkseg.trkpt(pnt).ext.ErrorCode) < Main.ErrorCodesNaviStrings.Length Then
                                 lblErrorCode.Text = Main.ErrorCodesNaviStrings(Main.MKGPX.trk.trkseg.trkpt(((e.Location.X - Tx / 2) / Tx) + firstSeg).ext.ErrorCode)
                                 ' e is in pbGraph coordinates, which move with the scroll, while
                                 ' the label sits in Panel1's client area. That is why the scroll
@@ -415,11 +415,11 @@ Public Class GraphViewFlags
     End Sub
 
     Public Sub SyncTime()
-        Dim W As Long = Main.SyncTime(Me)
+        Dim pnt As Long = Main.SyncTime(Me)
 
-        ' Centre of the current point's column. For example, Tx 7, W 50, firstSeg 0 gives 3.5 +
+        ' Centre of the current point's column. For example, Tx 7, pnt 50, firstSeg 0 gives 3.5 +
         ' 350 = 353.5, which becomes 354 as a Long.
-        Dim xIndent As Long = (Tx / 2) + ((W - firstSeg) * Tx)
+        Dim xIndent As Long = (Tx / 2) + ((pnt - firstSeg) * Tx)
 
         ' Scrolls only when the marker is off the right edge (within 5 px) or at or before the
         ' left edge. It then centres the marker, clamped to the scroll range.
@@ -553,31 +553,31 @@ Public Class GraphViewFlags
     ''' or when no matching column exists.
     ''' </summary>
     Private Function CheckErrorFlag(ErrorName As String, ErrorColumn As String, mousey As Integer) As Boolean
-        Dim gvError, yp, yph As Integer
+        Dim gvError, column, row As Integer
         Dim errFlag, newErrFlag As Boolean
 
-        For yph = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
-            If Main._graphValues(Index).lwSel.Items(yph).Text = ErrorName Then
+        For row = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
+            If Main._graphValues(Index).lwSel.Items(row).Text = ErrorName Then
                 errFlag = True
                 Exit For
             End If
         Next
         If errFlag Then
             errFlag = False
-            If yph >= 0 Then
-                ' Hit test for row yph: mousey must lie in (yph + 1) * 10 - 9 .. (yph + 1) * 10.
+            If row >= 0 Then
+                ' Hit test for the row: mousey must lie in (row + 1) * 10 - 9 .. (row + 1) * 10.
                 ' Row 2 therefore accepts 21..30, which covers the cell drawn at 21..28.
-                If ((yph + 1) * 10 >= mousey) And ((yph + 1) * 10 <= mousey + 9) Then
-                    For yp = 0 To GridView.gView.Columns.Count - 1
-                        If GridView.gView.Columns(yp).HeaderText = ErrorColumn Then
-                            gvError = yp
+                If ((row + 1) * 10 >= mousey) And ((row + 1) * 10 <= mousey + 9) Then
+                    For column = 0 To GridView.gView.Columns.Count - 1
+                        If GridView.gView.Columns(column).HeaderText = ErrorColumn Then
+                            gvError = column
                             errFlag = True
                         End If
 
                         ' A column headed ErrorColumn & "(Text)" wins and ends the search.
                         ' Otherwise the last column whose header equals ErrorColumn is used.
-                        If GridView.gView.Columns(yp).HeaderText = ErrorColumn & "(Text)" Then
-                            gvError = yp
+                        If GridView.gView.Columns(column).HeaderText = ErrorColumn & "(Text)" Then
+                            gvError = column
                             newErrFlag = True
                             Exit For
                         End If
@@ -608,16 +608,16 @@ Public Class GraphViewFlags
     Private Sub ToolStrip1_MouseLeave(sender As Object, e As EventArgs) Handles ToolStrip1.MouseLeave
         ' Hides 500 ms after the pointer leaves the toolstrip. Moving back over it cancels the
         ' timer.
-        TimerToolsTripHide.Enabled = True
+        TimerToolStripHide.Enabled = True
     End Sub
 
-    Private Sub TimerToolsTripHide_Tick(sender As Object, e As EventArgs) Handles TimerToolsTripHide.Tick
-        TimerToolsTripHide.Enabled = False
+    Private Sub TimerToolStripHide_Tick(sender As Object, e As EventArgs) Handles TimerToolStripHide.Tick
+        TimerToolStripHide.Enabled = False
         ToolStrip1.Visible = False
     End Sub
 
     Private Sub ToolStrip1_MouseMove(sender As Object, e As MouseEventArgs) Handles ToolStrip1.MouseMove
-        TimerToolsTripHide.Enabled = False
+        TimerToolStripHide.Enabled = False
     End Sub
 
     Private Sub GraphViewFlags_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
@@ -636,11 +636,11 @@ Public Class GraphViewFlags
     End Sub
 
     Private Sub GetErrorFlagPos()
-        Dim yph As Integer
+        Dim row As Integer
         Dim errFlag As Boolean
 
-        For yph = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
-            If Main._graphValues(Index).lwSel.Items(yph).Text = "ErrorCode" Then
+        For row = 0 To Main._graphValues(Index).lwSel.Items.Count - 1
+            If Main._graphValues(Index).lwSel.Items(row).Text = "ErrorCode" Then
                 errFlag = True
                 Exit For
             End If
@@ -649,7 +649,7 @@ Public Class GraphViewFlags
         If errFlag Then
             ' Hover band for ErrorCode is row * 10 to row * 10 + 9. For example, row 3 gives
             ' 30..39.
-            ErrorFlagYMin = yph * 10
+            ErrorFlagYMin = row * 10
             ErrorFlag = True
         Else
             ErrorFlagYMin = 0
