@@ -615,13 +615,13 @@ Public Class OSD
         End If
 
         Dim gpsmode As String = "---"
-        Dim coray As Boolean = False
+        Dim gpsModeRed As Boolean = False
 
         ' The logged mode character includes its quotes, so the cases match "'H'", not "H".
         Select Case Main.MKGPX.trk.trkseg.trkpt(settime).ext.GPSSticks(3)
             Case "'-'" : gpsmode = "NO GPS FIX"
             Case "'/'" : gpsmode = "GPS OFF"
-            Case "'?'" : gpsmode = "COMING HOME, UNKNOWN POS!" : coray = True
+            Case "'?'" : gpsmode = "COMING HOME, UNKNOWN POS!" : gpsModeRed = True
             Case "'H'" : gpsmode = "COMING HOME"
             Case "'W'" : gpsmode = "FLYING WAYPOINTS"
             Case "'D'" : gpsmode = "DYN. POSITION HOLD"
@@ -629,7 +629,7 @@ Public Class OSD
             Case "'m'" : gpsmode = "MANUAL CONTROL"
         End Select
 
-        DrawGPSMode(gpsmode, 317, 40, coray)
+        DrawGPSMode(gpsmode, 317, 40, gpsModeRed)
 
         ' Together with the form's black TransparencyKey, every black pixel, including the erasing
         ' fills, shows what lies underneath.
