@@ -125,12 +125,12 @@ Public Class OSD
         Dim compassdegree As Integer
 
         Dim y As Integer
-        Dim x As Integer
+        Dim compassIndex As Integer
 
         ' The heading is read from element 3 when there are more than two entries, otherwise from
         ' element 0.
         If Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass.Length > 2 Then
-            x = 3
+            compassIndex = 3
         End If
 
         Dim nextdir As Integer
@@ -145,8 +145,8 @@ Public Class OSD
 
                 ' With tick = 0, 10 / tick is Infinity in floating division, so the step adds
                 ' nothing and the logged heading is drawn.
-                interdir = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
-                nextdir = CInt(Main.MKGPX.trk.trkseg.trkpt(nextSynctime).ext.Compass(x))
+                interdir = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
+                nextdir = CInt(Main.MKGPX.trk.trkseg.trkpt(nextSynctime).ext.Compass(compassIndex))
                 ' Crossing north clockwise: 350 to 10 gives d1 = 10, the pair is shifted to 0..20,
                 ' and tick 5 gives 10 - 10 = 0 instead of sweeping back through 180.
                 If interdir > 190 And nextdir < 150 Then
@@ -171,14 +171,14 @@ Public Class OSD
                 If compass < 0 Then compass += 360
 
             Else
-                compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
+                compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
             End If
         Else
-            compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
+            compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
         End If
 
         ' The text shows the logged heading; only the tape uses the interpolated one.
-        DrawString("Dir: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x) & "°", 480, 3)
+        DrawString("Dir: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex) & "°", 480, 3)
 
         'Reset variables
         y = CInt(compass.ToString.Substring(compass.ToString.Length - 1) * 8)
