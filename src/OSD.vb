@@ -122,9 +122,9 @@ Public Class OSD
         Dim compasspen As New Pen(Color.White, 2)
 
         Dim numberstring As String
-        Dim compassdegree As Integer
+        Dim tapeX As Integer
 
-        Dim y As Integer
+        Dim tapeShift As Integer
         Dim compassIndex As Integer
 
         ' The heading is read from element 3 when there are more than two entries, otherwise from
@@ -181,21 +181,21 @@ Public Class OSD
         DrawString("Dir: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex) & "°", 480, 3)
 
         'Reset variables
-        y = CInt(compass.ToString.Substring(compass.ToString.Length - 1) * 8)
-        compassdegree = 100
+        tapeShift = CInt(compass.ToString.Substring(compass.ToString.Length - 1) * 8)
+        tapeX = 100
         numberstring = ""
 
 
         ' Ticks every 20 px (2.5 degrees), long ticks with labels every 80 px (10 degrees); only x
         ' between 180 and 460 is drawn.
-        Do Until compassdegree > 540
-            If compassdegree - y > 180 And compassdegree - y < 460 Then
-                If compassdegree Mod 80 = 0 Then
-                    g.DrawLine(compasspen, compassdegree - y, 0, compassdegree - y, 12)
-                    ' Label of the tick at x = compassdegree - y. For heading 123 the tick at x =
+        Do Until tapeX > 540
+            If tapeX - tapeShift > 180 And tapeX - tapeShift < 460 Then
+                If tapeX Mod 80 = 0 Then
+                    g.DrawLine(compasspen, tapeX - tapeShift, 0, tapeX - tapeShift, 12)
+                    ' Label of the tick at x = tapeX - tapeShift. For heading 123 the tick at x =
                     ' 296 reads 123 - 3 - 360 = -240, wrapped to 120; the pointer at x = 320 is 24
                     ' px (3 degrees) further.
-                    numberstring = CStr(compass - y / 8 - (400 - compassdegree / 8))
+                    numberstring = CStr(compass - tapeShift / 8 - (400 - tapeX / 8))
                     If CDbl(numberstring) >= 360 Then numberstring = CDbl(numberstring) - 360
                     If CDbl(numberstring) <= -370 Then numberstring = CDbl(numberstring) + 360
                     If CDbl(numberstring) < 0 Then numberstring = CDbl(numberstring) + 360
@@ -214,15 +214,15 @@ Public Class OSD
                     ' Roughly 14 px per digit, so multi-digit labels are shifted left by half
                     ' their width to centre them on the tick.
                     If numberstring.Length > 1 Then
-                        DrawString(numberstring, compassdegree - y - numberstring.Length * 14 \ 2, 14)
+                        DrawString(numberstring, tapeX - tapeShift - numberstring.Length * 14 \ 2, 14)
                     Else
-                        DrawString(numberstring, compassdegree - y - 10, 14)
+                        DrawString(numberstring, tapeX - tapeShift - 10, 14)
                     End If
                 Else
-                    g.DrawLine(compasspen, compassdegree - y, 0, compassdegree - y, 6)
+                    g.DrawLine(compasspen, tapeX - tapeShift, 0, tapeX - tapeShift, 6)
                 End If
             End If
-            compassdegree += 20
+            tapeX += 20
         Loop
 
         ' Fixed pointer at x = 320 marks the current heading on the tape.
