@@ -9,7 +9,7 @@ Public Class OSD
     ''' frame only while UpdateOSD runs and is disposed at the end.
     ''' </summary>
     Dim g As Graphics
-    Dim hp As Graphics
+    Dim horizonGraphics As Graphics
     ''' <summary>
     ''' Set only when interpolating; the later interpolation checks read this field, so it must be
     ''' set before the altitude, speed and attitude blocks.
@@ -464,11 +464,11 @@ Public Class OSD
 
         ' Drawn at (140, 40), this bitmap's centre (180, 200) lands on the ring centre, so
         ' rotating it about its centre keeps the horizon centred.
-        Dim bi As New Bitmap(360, 400)
-        hp = Graphics.FromImage(bi)
+        Dim horizon As New Bitmap(360, 400)
+        horizonGraphics = Graphics.FromImage(horizon)
 
-        hp.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
-        hp.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+        horizonGraphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
+        horizonGraphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
         ' Rungs from -180 to 180 degrees; row = 200 - i * 80 - pitchadj, e.g. pitch 5 puts the 0
         ' rung at y = 160. Only rows 11..389 are drawn.
@@ -479,11 +479,11 @@ Public Class OSD
             End If
         Next
 
-        Dim rotated As Image = RotateImage(bi, CSng(roll))
+        Dim rotated As Image = RotateImage(horizon, CSng(roll))
         g.DrawImage(rotated, 140, 40, 360, 400)
         rotated.Dispose()
-        bi.Dispose()
-        hp.Dispose()
+        horizon.Dispose()
+        horizonGraphics.Dispose()
 
         ''Top
         cRect = New Rectangle(500, 366, 140, 114)
@@ -709,38 +709,38 @@ Public Class OSD
     End Sub
 
     ''' <summary>
-    ''' Draws on hp, so it only works while the ladder bitmap is being built in UpdateOSD.
+    ''' Draws on horizonGraphics, so it only works while the ladder bitmap is being built in UpdateOSD.
     ''' </summary>
     Private Sub DrawHL(ByVal txt As String, ByVal x As Integer, ByVal y As Integer)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y - 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y + 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y + 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y - 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y - 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y + 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y + 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y - 1)
 
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.White, x, y)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.White, x, y)
     End Sub
 
     ''' <summary>
-    ''' Needs hp. 0 and 180 get a full-width line; positive rungs get end ticks pointing down,
+    ''' Needs horizonGraphics. 0 and 180 get a full-width line; positive rungs get end ticks pointing down,
     ''' negative ones pointing up.
     ''' </summary>
     Private Sub DrawLadder(ByVal ldeg As Integer, ByVal y As Integer)
 
         Dim ladderpen As New Pen(Color.White, 2)
 
-        hp.DrawLine(ladderpen, 88, y, 150, y)
-        hp.DrawLine(ladderpen, 210, y, 272, y)
+        horizonGraphics.DrawLine(ladderpen, 88, y, 150, y)
+        horizonGraphics.DrawLine(ladderpen, 210, y, 272, y)
 
         If ldeg = 0 Or ldeg = 180 Then
-            hp.DrawLine(ladderpen, 20, y, 340, y)
+            horizonGraphics.DrawLine(ladderpen, 20, y, 340, y)
         ElseIf ldeg > 0 Then
             DrawHL(ldeg, 164, y - 14)
-            hp.DrawLine(ladderpen, 88, y, 88, y + 10)
-            hp.DrawLine(ladderpen, 272, y, 272, y + 10)
+            horizonGraphics.DrawLine(ladderpen, 88, y, 88, y + 10)
+            horizonGraphics.DrawLine(ladderpen, 272, y, 272, y + 10)
         ElseIf ldeg < 0 Then
             DrawHL(ldeg, 162, y - 14)
-            hp.DrawLine(ladderpen, 88, y, 88, y - 10)
-            hp.DrawLine(ladderpen, 272, y, 272, y - 10)
+            horizonGraphics.DrawLine(ladderpen, 88, y, 88, y - 10)
+            horizonGraphics.DrawLine(ladderpen, 272, y, 272, y - 10)
         End If
         ladderpen.Dispose()
     End Sub
