@@ -498,20 +498,20 @@ Public Class OSD
         Dim meanLat As Double = (Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(CInt(Main.firstGoodGPS)).lat) + Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).lat)) / 2 * 0.01745
         Dim dx As Double = 111.32387156969608 * Cos(meanLat) * (Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(CInt(Main.firstGoodGPS)).lon) - Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).lon))
         Dim dist As Double = Sqrt(dx * dx + dy * dy) * 1000
-        Dim alt As Double
+        Dim lineOfSight As Double
 
         If Main.UseGPSElevationForLOSToolStripMenuItem.Checked Then
             ' Line-of-sight is the hypotenuse of ground distance and height.
-            alt = (Math.Pow(dist, 2) + Math.Pow(Main.MKGPX.trk.trkseg.trkpt(settime).ele, 2)) ^ 0.5
+            lineOfSight = (Math.Pow(dist, 2) + Math.Pow(Main.MKGPX.trk.trkseg.trkpt(settime).ele, 2)) ^ 0.5
         Else
-            alt = (Math.Pow(dist, 2) + ((Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Altimeter(0)) * 5 / 100) ^ 2)) ^ 0.5
+            lineOfSight = (Math.Pow(dist, 2) + ((Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Altimeter(0)) * 5 / 100) ^ 2)) ^ 0.5
         End If
 
         Select Case Main.UNIT
             Case 0, 1
-                DrawString(Math.Round(dist, 1) & "/" & Math.Round(alt, 1) & " m", 637, 366, sf)
+                DrawString(Math.Round(dist, 1) & "/" & Math.Round(lineOfSight, 1) & " m", 637, 366, sf)
             Case 2
-                DrawString(Math.Round(dist * 3.28083, 1) & "/" & Math.Round(alt * 3.28083, 1) & " ft", 637, 366, sf)
+                DrawString(Math.Round(dist * 3.28083, 1) & "/" & Math.Round(lineOfSight * 3.28083, 1) & " ft", 637, 366, sf)
         End Select
 
         ' Position is drawn green when this NC flag bit is set.
