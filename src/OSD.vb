@@ -297,12 +297,12 @@ Public Class OSD
             g.DrawLine(pattern, i, CInt(438 + altimeter * 4.4), i, 100)
         Next
 
-        Dim maxalt3 As Integer = CInt(240 + altimeter * 4.4)
+        Dim maxalt As Integer = CInt(240 + altimeter * 4.4)
         Dim minalt As Integer = 110
 
         ' A label is drawn every 44 px (10 units); the value at row y1 is (240 + alt * 4.4 - y1) /
         ' 4.4. Example alt 10: at y1 = 240 the label reads 44 / 4.4 = 10.
-        For y1 As Integer = minalt To maxalt3
+        For y1 As Integer = minalt To maxalt
             If Math.Round(CInt(240 + altimeter * 4.4) - y1, 0) Mod 44 = 0 Then
                 DrawString(CInt(240 + altimeter * 4.4 - y1) / 4.4, 568, y1 - 14)
             End If
@@ -403,10 +403,10 @@ Public Class OSD
         Next
         pattern.Dispose()
 
-        Dim maxalt As Integer = CInt(240 + speed * 4.4)
-        Dim minalt5 As Integer = 115
+        Dim maxspd As Integer = CInt(240 + speed * 4.4)
+        Dim minspd As Integer = 115
 
-        For y1 As Integer = minalt5 To maxalt
+        For y1 As Integer = minspd To maxspd
             If Math.Round(CInt(240 + speed * 4.4) - y1, 0) Mod 44 = 0 Then
                 DrawString(CInt(240 + speed * 4.4 - y1) / 4.4, 70, y1 - 14, sf)
             End If
