@@ -238,7 +238,7 @@ Public Class OSD
         Dim interalt As String
         Dim nextalt As String
 
-        Dim convefactor As Double
+        Dim varioScale As Double
 
         'Set the correct altimeter destination according the PPM to Pixels
         If drawbetweens And nextSynctime <= (Main.MKGPX.trk.trkseg.trkpt.Length - 1) And nextSynctime > 0 Then
@@ -265,13 +265,13 @@ Public Class OSD
         Select Case Main.UNIT
             Case 0
                 ' Pixels per unit of vertical speed for the vario arrow, set per unit system.
-                convefactor = 0.0662
+                varioScale = 0.0662
             Case 1
                 vario = vario / 100
-                convefactor = 6.62
+                varioScale = 6.62
             Case 2
                 vario = vario * 0.0328084
-                convefactor = 2.01
+                varioScale = 2.01
         End Select
 
         Select Case Main.UNIT
@@ -347,19 +347,19 @@ Public Class OSD
         g.DrawLine(compasspen, 564, 239, 570, 245)
         g.DrawLine(compasspen, 553, 239, 562, 239)
         ' The bar stops at 0.96 of the offset so it ends inside the arrow head.
-        g.DrawLine(compasspen, 553, 239, 553, CInt(239 + vario * convefactor * 0.96))
+        g.DrawLine(compasspen, 553, 239, 553, CInt(239 + vario * varioScale * 0.96))
 
-        Dim vsp1 As Point = New Point(552, CInt(239 + vario * convefactor) - 7)
-        Dim vsp2 As Point = New Point(563, CInt(239 + vario * convefactor))
-        Dim vsp3 As Point = New Point(552, CInt(239 + vario * convefactor) + 7)
+        Dim vsp1 As Point = New Point(552, CInt(239 + vario * varioScale) - 7)
+        Dim vsp2 As Point = New Point(563, CInt(239 + vario * varioScale))
+        Dim vsp3 As Point = New Point(552, CInt(239 + vario * varioScale) + 7)
         ' Repeats the first point to close the triangle.
-        Dim vsp4 As Point = New Point(552, CInt(239 + vario * convefactor) - 7)
+        Dim vsp4 As Point = New Point(552, CInt(239 + vario * varioScale) - 7)
 
         Dim vsp As Point() = {vsp1, vsp2, vsp3, vsp4}
 
         g.FillPolygon(Brushes.White, vsp)
 
-        DrawString(Format(Math.Round(-vario, 1), "0.0"), 550, CInt(239 + vario * convefactor) - 13, sf)
+        DrawString(Format(Math.Round(-vario, 1), "0.0"), 550, CInt(239 + vario * varioScale) - 13, sf)
 
 
         '' < ------ Speed Scale --->
