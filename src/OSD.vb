@@ -473,9 +473,9 @@ Public Class OSD
         ' Rungs from -180 to 180 degrees; row = 200 - i * 80 - pitchadj, e.g. pitch 5 puts the 0
         ' rung at y = 160. Only rows 11..389 are drawn.
         For i As Integer = -18 To 18
-            ladderoffset = CInt((200 - (i * 80) - pitchadj))
+            ladderoffset = 200 - (i * 80) - pitchadj
             If ladderoffset > 10 And ladderoffset < 390 Then
-                DrawLadder(CInt(i * 10), ladderoffset)
+                DrawLadder(i * 10, ladderoffset)
             End If
         Next
 
