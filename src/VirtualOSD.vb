@@ -209,13 +209,13 @@ Public Class VirtualOSD
         If Main.MKGPX.trk.trkseg.trkpt Is Nothing Then Exit Sub
        
         If timer1counter > 9 Then timer1counter = 0
-        Dim tempsec As Integer
-        Dim tempmsec As Double
-        tempsec = Math.Truncate(Me.AxWMP.Ctlcontrols.currentPosition)
-        tempmsec = (Me.AxWMP.Ctlcontrols.currentPosition - tempsec) * 10
-        ' Aligns ticks to tenths of a second. Example: position 12.34 gives tempmsec 3.4 and an
+        Dim wholeSeconds As Integer
+        Dim tenths As Double
+        wholeSeconds = Math.Truncate(Me.AxWMP.Ctlcontrols.currentPosition)
+        tenths = (Me.AxWMP.Ctlcontrols.currentPosition - wholeSeconds) * 10
+        ' Aligns ticks to tenths of a second. Example: position 12.34 gives tenths 3.4 and an
         ' interval of 96.6, stored as 97 ms.
-        Timer1.Interval = 100 - tempmsec
+        Timer1.Interval = 100 - tenths
         If timer1counter = 0 Then
 
             'Full Second passed so do the full track updates here
