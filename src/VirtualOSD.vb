@@ -296,16 +296,16 @@ Public Class VirtualOSD
             Return 0
         Else
             'So a point must be calculated
-            Dim tempSyncTime As Integer = CInt((Me.AxWMP.Ctlcontrols.currentPosition + addSecs - startSync) * (100 / (Me.endSync - Me.startSync) * ((Main.MKGPX.trk.trkseg.trkpt.Length - 1) / 100)))
+            Dim trackIndex As Integer = CInt((Me.AxWMP.Ctlcontrols.currentPosition + addSecs - startSync) * (100 / (Me.endSync - Me.startSync) * ((Main.MKGPX.trk.trkseg.trkpt.Length - 1) / 100)))
 
             'bounds check
-            If tempSyncTime < 0 Then
-                tempSyncTime = 0
+            If trackIndex < 0 Then
+                trackIndex = 0
             End If
-            If tempSyncTime > Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
-                tempSyncTime = Main.MKGPX.trk.trkseg.trkpt.Length - 1
+            If trackIndex > Main.MKGPX.trk.trkseg.trkpt.Length - 1 Then
+                trackIndex = Main.MKGPX.trk.trkseg.trkpt.Length - 1
             End If
-            Return tempSyncTime
+            Return trackIndex
         End If
 
        
