@@ -164,19 +164,19 @@ Public Class SticksPotis
         ' Squares go into BackgroundImage so the Image set in the designer stays drawn over them.
         If pbS1.BackgroundImage IsNot Nothing Then pbS1.BackgroundImage.Dispose()
         pbS1.BackgroundImage = New System.Drawing.Bitmap(90, 90)
-        Dim q As Graphics = Graphics.FromImage(pbS1.BackgroundImage)
+        Dim leftPad As Graphics = Graphics.FromImage(pbS1.BackgroundImage)
         If pbS2.BackgroundImage IsNot Nothing Then pbS2.BackgroundImage.Dispose()
         pbS2.BackgroundImage = New System.Drawing.Bitmap(90, 90)
-        Dim q2 As Graphics = Graphics.FromImage(pbS2.BackgroundImage)
+        Dim rightPad As Graphics = Graphics.FromImage(pbS2.BackgroundImage)
         ' Mode 1..4 picks which axis pairs share a pad and which label shows which value. The GPS
         ' label with no counterpart in that layout is blanked.
         Select Case Mode
             Case 1
-                q.FillRectangle(Brushes.DodgerBlue, lGPS.X, rGPS.Y, 13, 13)
-                q.FillRectangle(Brushes.Firebrick, lStick.X, rStick.Y, 11, 11)
+                leftPad.FillRectangle(Brushes.DodgerBlue, lGPS.X, rGPS.Y, 13, 13)
+                leftPad.FillRectangle(Brushes.Firebrick, lStick.X, rStick.Y, 11, 11)
 
-                q2.FillRectangle(Brushes.DodgerBlue, rGPS.X, lGPS.Y, 13, 13)
-                q2.FillRectangle(Brushes.Firebrick, rStick.X, lStick.Y, 11, 11)
+                rightPad.FillRectangle(Brushes.DodgerBlue, rGPS.X, lGPS.Y, 13, 13)
+                rightPad.FillRectangle(Brushes.Firebrick, rStick.X, lStick.Y, 11, 11)
 
                 lblNick.Text = txGas
                 lblRoll.Text = txRoll
@@ -188,11 +188,11 @@ Public Class SticksPotis
                 lblGPSYaw.Text = txGPSYaw
                 lblGPSGas.Text = txGPSGas
             Case 2  '2= LStick=LGPS, RStick=RGPS
-                q.FillRectangle(Brushes.DodgerBlue, lGPS.X, lGPS.Y, 13, 13)
-                q.FillRectangle(Brushes.Firebrick, lStick.X, lStick.Y, 11, 11)
+                leftPad.FillRectangle(Brushes.DodgerBlue, lGPS.X, lGPS.Y, 13, 13)
+                leftPad.FillRectangle(Brushes.Firebrick, lStick.X, lStick.Y, 11, 11)
 
-                q2.FillRectangle(Brushes.DodgerBlue, rGPS.X, rGPS.Y, 13, 13)
-                q2.FillRectangle(Brushes.Firebrick, rStick.X, rStick.Y, 11, 11)
+                rightPad.FillRectangle(Brushes.DodgerBlue, rGPS.X, rGPS.Y, 13, 13)
+                rightPad.FillRectangle(Brushes.Firebrick, rStick.X, rStick.Y, 11, 11)
 
                 lblNick.Text = txNick
                 lblRoll.Text = txRoll
@@ -204,11 +204,11 @@ Public Class SticksPotis
                 lblGPSYaw.Text = txGPSYaw
                 lblGPSGas.Text = ""
             Case 3  '3= LStick=RGPS, RStick=LGPS
-                q.FillRectangle(Brushes.DodgerBlue, rGPS.X, rGPS.Y, 13, 13)
-                q.FillRectangle(Brushes.Firebrick, rStick.X, rStick.Y, 11, 11)
+                leftPad.FillRectangle(Brushes.DodgerBlue, rGPS.X, rGPS.Y, 13, 13)
+                leftPad.FillRectangle(Brushes.Firebrick, rStick.X, rStick.Y, 11, 11)
 
-                q2.FillRectangle(Brushes.DodgerBlue, lGPS.X, lGPS.Y, 13, 13)
-                q2.FillRectangle(Brushes.Firebrick, lStick.X, lStick.Y, 11, 11)
+                rightPad.FillRectangle(Brushes.DodgerBlue, lGPS.X, lGPS.Y, 13, 13)
+                rightPad.FillRectangle(Brushes.Firebrick, lStick.X, lStick.Y, 11, 11)
 
                 lblNick.Text = txGas
                 lblRoll.Text = txYaw
@@ -220,11 +220,11 @@ Public Class SticksPotis
                 lblGPSYaw.Text = txGPSRoll
                 lblGPSGas.Text = txGPSGas
             Case 4
-                q.FillRectangle(Brushes.DodgerBlue, rGPS.X, lGPS.Y, 13, 13)
-                q.FillRectangle(Brushes.Firebrick, rStick.X, lStick.Y, 11, 11)
+                leftPad.FillRectangle(Brushes.DodgerBlue, rGPS.X, lGPS.Y, 13, 13)
+                leftPad.FillRectangle(Brushes.Firebrick, rStick.X, lStick.Y, 11, 11)
 
-                q2.FillRectangle(Brushes.DodgerBlue, lGPS.X, rGPS.Y, 13, 13)
-                q2.FillRectangle(Brushes.Firebrick, lStick.X, rStick.Y, 11, 11)
+                rightPad.FillRectangle(Brushes.DodgerBlue, lGPS.X, rGPS.Y, 13, 13)
+                rightPad.FillRectangle(Brushes.Firebrick, lStick.X, rStick.Y, 11, 11)
 
                 lblNick.Text = txNick
                 lblRoll.Text = txYaw
@@ -236,7 +236,7 @@ Public Class SticksPotis
                 lblGPSYaw.Text = txGPSRoll
                 lblGPSGas.Text = ""
         End Select
-        q.Dispose() : q2.Dispose()
+        leftPad.Dispose() : rightPad.Dispose()
     End Sub
     Public Sub ClearPS()
         lblP1.Text = 0 : lblP2.Text = 0 : lblP3.Text = 0 : lblP4.Text = 0
