@@ -328,7 +328,7 @@ Public Class Map
         g.Clear(backColorNoMap)
         Dim corners(2) As PointF
         Dim edges() As Point = {New Point(0, 0), New Point(customMap.Width, 0), New Point(0, customMap.Height)}
-        For i As Integer = 0 To 2
+        For i As Integer = 0 To corners.Length - 1
             Dim col As Double = edges(i).X - 0.5, row As Double = edges(i).Y - 0.5
             corners(i) = ToScreen(customWorld(1) * col + customWorld(3) * row + customWorld(5), customWorld(0) * col + customWorld(2) * row + customWorld(4))
         Next
@@ -354,8 +354,8 @@ Public Class Map
         If file = "" Then Exit Sub
         Dim list As New List(Of String)(RecentMaps.Where(Function(m) m <> "" And m <> file))
         list.Add(file)
-        If list.Count > 10 Then list.RemoveAt(0)
-        RecentMaps = New String(9) {}
+        If list.Count > RecentMaps.Length Then list.RemoveAt(0)
+        RecentMaps = New String(RecentMaps.Length - 1) {}
         list.CopyTo(RecentMaps)
         RecentMapsToolStripMenuItem.DropDownItems.Clear()
         For i As Integer = list.Count - 1 To 0 Step -1
@@ -462,7 +462,7 @@ Public Class Map
         Dim worldFile As String = IO.Path.ChangeExtension(file, ext.Substring(1, 1) & ext.Substring(ext.Length - 1) & "w")
         Try
             Dim lines() As String = IO.File.ReadAllLines(worldFile)
-            For i As Integer = 0 To 5
+            For i As Integer = 0 To customWorld.Length - 1
                 customWorld(i) = Main.ToDouble(lines(i).Trim)
             Next
             customMap = Image.FromFile(file)
