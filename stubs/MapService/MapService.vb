@@ -16,10 +16,10 @@ Public Module MapService
         Do
             Dim ctx As Net.HttpListenerContext = listener.GetContext()
             Try
-                Dim q = ctx.Request.QueryString
-                Dim box() As Double = q("bbox").Split(","c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray()
+                Dim query = ctx.Request.QueryString
+                Dim box() As Double = query("bbox").Split(","c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray()
                 Dim png As New IO.MemoryStream
-                Draw(q("type"), box, CInt(q("width")), CInt(q("height"))).Save(png, Imaging.ImageFormat.Png)
+                Draw(query("type"), box, CInt(query("width")), CInt(query("height"))).Save(png, Imaging.ImageFormat.Png)
                 ctx.Response.ContentType = "image/png"
                 ctx.Response.OutputStream.Write(png.ToArray(), 0, CInt(png.Length))
             Catch ex As Exception
