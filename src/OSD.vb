@@ -711,7 +711,7 @@ Public Class OSD
     ''' <summary>
     ''' Draws on horizonGraphics, so it only works while the ladder bitmap is being built in UpdateOSD.
     ''' </summary>
-    Private Sub DrawHL(ByVal txt As String, ByVal x As Integer, ByVal y As Integer)
+    Private Sub DrawLadderLabel(ByVal txt As String, ByVal x As Integer, ByVal y As Integer)
         horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y - 1)
         horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y + 1)
         horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y + 1)
@@ -734,11 +734,11 @@ Public Class OSD
         If ldeg = 0 Or ldeg = 180 Then
             horizonGraphics.DrawLine(ladderpen, 20, y, 340, y)
         ElseIf ldeg > 0 Then
-            DrawHL(ldeg, 164, y - 14)
+            DrawLadderLabel(ldeg, 164, y - 14)
             horizonGraphics.DrawLine(ladderpen, 88, y, 88, y + 10)
             horizonGraphics.DrawLine(ladderpen, 272, y, 272, y + 10)
         ElseIf ldeg < 0 Then
-            DrawHL(ldeg, 162, y - 14)
+            DrawLadderLabel(ldeg, 162, y - 14)
             horizonGraphics.DrawLine(ladderpen, 88, y, 88, y - 10)
             horizonGraphics.DrawLine(ladderpen, 272, y, 272, y - 10)
         End If
