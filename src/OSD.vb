@@ -9,7 +9,7 @@ Public Class OSD
     ''' frame only while UpdateOSD runs and is disposed at the end.
     ''' </summary>
     Dim g As Graphics
-    Dim hp As Graphics
+    Dim horizonGraphics As Graphics
     ''' <summary>
     ''' Set only when interpolating; the later interpolation checks read this field, so it must be
     ''' set before the altitude, speed and attitude blocks.
@@ -122,15 +122,15 @@ Public Class OSD
         Dim compasspen As New Pen(Color.White, 2)
 
         Dim numberstring As String
-        Dim compassdegree As Integer
+        Dim tapeX As Integer
 
-        Dim y As Integer
-        Dim x As Integer
+        Dim tapeShift As Integer
+        Dim compassIndex As Integer
 
         ' The heading is read from element 3 when there are more than two entries, otherwise from
         ' element 0.
         If Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass.Length > 2 Then
-            x = 3
+            compassIndex = 3
         End If
 
         Dim nextdir As Integer
@@ -145,8 +145,8 @@ Public Class OSD
 
                 ' With tick = 0, 10 / tick is Infinity in floating division, so the step adds
                 ' nothing and the logged heading is drawn.
-                interdir = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
-                nextdir = CInt(Main.MKGPX.trk.trkseg.trkpt(nextSynctime).ext.Compass(x))
+                interdir = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
+                nextdir = CInt(Main.MKGPX.trk.trkseg.trkpt(nextSynctime).ext.Compass(compassIndex))
                 ' Crossing north clockwise: 350 to 10 gives d1 = 10, the pair is shifted to 0..20,
                 ' and tick 5 gives 10 - 10 = 0 instead of sweeping back through 180.
                 If interdir > 190 And nextdir < 150 Then
@@ -171,31 +171,31 @@ Public Class OSD
                 If compass < 0 Then compass += 360
 
             Else
-                compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
+                compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
             End If
         Else
-            compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x))
+            compass = CInt(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex))
         End If
 
         ' The text shows the logged heading; only the tape uses the interpolated one.
-        DrawString("Dir: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(x) & "°", 480, 3)
+        DrawString("Dir: " & Main.MKGPX.trk.trkseg.trkpt(settime).ext.Compass(compassIndex) & "°", 480, 3)
 
         'Reset variables
-        y = CInt(compass.ToString.Substring(compass.ToString.Length - 1) * 8)
-        compassdegree = 100
+        tapeShift = CInt(compass.ToString.Substring(compass.ToString.Length - 1) * 8)
+        tapeX = 100
         numberstring = ""
 
 
         ' Ticks every 20 px (2.5 degrees), long ticks with labels every 80 px (10 degrees); only x
         ' between 180 and 460 is drawn.
-        Do Until compassdegree > 540
-            If compassdegree - y > 180 And compassdegree - y < 460 Then
-                If compassdegree Mod 80 = 0 Then
-                    g.DrawLine(compasspen, compassdegree - y, 0, compassdegree - y, 12)
-                    ' Label of the tick at x = compassdegree - y. For heading 123 the tick at x =
+        Do Until tapeX > 540
+            If tapeX - tapeShift > 180 And tapeX - tapeShift < 460 Then
+                If tapeX Mod 80 = 0 Then
+                    g.DrawLine(compasspen, tapeX - tapeShift, 0, tapeX - tapeShift, 12)
+                    ' Label of the tick at x = tapeX - tapeShift. For heading 123 the tick at x =
                     ' 296 reads 123 - 3 - 360 = -240, wrapped to 120; the pointer at x = 320 is 24
                     ' px (3 degrees) further.
-                    numberstring = CStr(compass - y / 8 - (400 - compassdegree / 8))
+                    numberstring = CStr(compass - tapeShift / 8 - (400 - tapeX / 8))
                     If CDbl(numberstring) >= 360 Then numberstring = CDbl(numberstring) - 360
                     If CDbl(numberstring) <= -370 Then numberstring = CDbl(numberstring) + 360
                     If CDbl(numberstring) < 0 Then numberstring = CDbl(numberstring) + 360
@@ -214,15 +214,15 @@ Public Class OSD
                     ' Roughly 14 px per digit, so multi-digit labels are shifted left by half
                     ' their width to centre them on the tick.
                     If numberstring.Length > 1 Then
-                        DrawString(numberstring, compassdegree - y - numberstring.Length * 14 \ 2, 14)
+                        DrawString(numberstring, tapeX - tapeShift - numberstring.Length * 14 \ 2, 14)
                     Else
-                        DrawString(numberstring, compassdegree - y - 10, 14)
+                        DrawString(numberstring, tapeX - tapeShift - 10, 14)
                     End If
                 Else
-                    g.DrawLine(compasspen, compassdegree - y, 0, compassdegree - y, 6)
+                    g.DrawLine(compasspen, tapeX - tapeShift, 0, tapeX - tapeShift, 6)
                 End If
             End If
-            compassdegree += 20
+            tapeX += 20
         Loop
 
         ' Fixed pointer at x = 320 marks the current heading on the tape.
@@ -238,7 +238,7 @@ Public Class OSD
         Dim interalt As String
         Dim nextalt As String
 
-        Dim convefactor As Double
+        Dim varioScale As Double
 
         'Set the correct altimeter destination according the PPM to Pixels
         If drawbetweens And nextSynctime <= (Main.MKGPX.trk.trkseg.trkpt.Length - 1) And nextSynctime > 0 Then
@@ -265,13 +265,13 @@ Public Class OSD
         Select Case Main.UNIT
             Case 0
                 ' Pixels per unit of vertical speed for the vario arrow, set per unit system.
-                convefactor = 0.0662
+                varioScale = 0.0662
             Case 1
                 vario = vario / 100
-                convefactor = 6.62
+                varioScale = 6.62
             Case 2
                 vario = vario * 0.0328084
-                convefactor = 2.01
+                varioScale = 2.01
         End Select
 
         Select Case Main.UNIT
@@ -297,12 +297,12 @@ Public Class OSD
             g.DrawLine(pattern, i, CInt(438 + altimeter * 4.4), i, 100)
         Next
 
-        Dim maxalt3 As Integer = CInt(240 + altimeter * 4.4)
+        Dim maxalt As Integer = CInt(240 + altimeter * 4.4)
         Dim minalt As Integer = 110
 
         ' A label is drawn every 44 px (10 units); the value at row y1 is (240 + alt * 4.4 - y1) /
         ' 4.4. Example alt 10: at y1 = 240 the label reads 44 / 4.4 = 10.
-        For y1 As Integer = minalt To maxalt3
+        For y1 As Integer = minalt To maxalt
             If Math.Round(CInt(240 + altimeter * 4.4) - y1, 0) Mod 44 = 0 Then
                 DrawString(CInt(240 + altimeter * 4.4 - y1) / 4.4, 568, y1 - 14)
             End If
@@ -347,19 +347,19 @@ Public Class OSD
         g.DrawLine(compasspen, 564, 239, 570, 245)
         g.DrawLine(compasspen, 553, 239, 562, 239)
         ' The bar stops at 0.96 of the offset so it ends inside the arrow head.
-        g.DrawLine(compasspen, 553, 239, 553, CInt(239 + vario * convefactor * 0.96))
+        g.DrawLine(compasspen, 553, 239, 553, CInt(239 + vario * varioScale * 0.96))
 
-        Dim vsp1 As Point = New Point(552, CInt(239 + vario * convefactor) - 7)
-        Dim vsp2 As Point = New Point(563, CInt(239 + vario * convefactor))
-        Dim vsp3 As Point = New Point(552, CInt(239 + vario * convefactor) + 7)
+        Dim vsp1 As Point = New Point(552, CInt(239 + vario * varioScale) - 7)
+        Dim vsp2 As Point = New Point(563, CInt(239 + vario * varioScale))
+        Dim vsp3 As Point = New Point(552, CInt(239 + vario * varioScale) + 7)
         ' Repeats the first point to close the triangle.
-        Dim vsp4 As Point = New Point(552, CInt(239 + vario * convefactor) - 7)
+        Dim vsp4 As Point = New Point(552, CInt(239 + vario * varioScale) - 7)
 
         Dim vsp As Point() = {vsp1, vsp2, vsp3, vsp4}
 
         g.FillPolygon(Brushes.White, vsp)
 
-        DrawString(Format(Math.Round(-vario, 1), "0.0"), 550, CInt(239 + vario * convefactor) - 13, sf)
+        DrawString(Format(Math.Round(-vario, 1), "0.0"), 550, CInt(239 + vario * varioScale) - 13, sf)
 
 
         '' < ------ Speed Scale --->
@@ -403,10 +403,10 @@ Public Class OSD
         Next
         pattern.Dispose()
 
-        Dim maxalt As Integer = CInt(240 + speed * 4.4)
-        Dim minalt5 As Integer = 115
+        Dim maxspd As Integer = CInt(240 + speed * 4.4)
+        Dim minspd As Integer = 115
 
-        For y1 As Integer = minalt5 To maxalt
+        For y1 As Integer = minspd To maxspd
             If Math.Round(CInt(240 + speed * 4.4) - y1, 0) Mod 44 = 0 Then
                 DrawString(CInt(240 + speed * 4.4 - y1) / 4.4, 70, y1 - 14, sf)
             End If
@@ -464,26 +464,26 @@ Public Class OSD
 
         ' Drawn at (140, 40), this bitmap's centre (180, 200) lands on the ring centre, so
         ' rotating it about its centre keeps the horizon centred.
-        Dim bi As New Bitmap(360, 400)
-        hp = Graphics.FromImage(bi)
+        Dim horizon As New Bitmap(360, 400)
+        horizonGraphics = Graphics.FromImage(horizon)
 
-        hp.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
-        hp.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+        horizonGraphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
+        horizonGraphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
         ' Rungs from -180 to 180 degrees; row = 200 - i * 80 - pitchadj, e.g. pitch 5 puts the 0
         ' rung at y = 160. Only rows 11..389 are drawn.
         For i As Integer = -18 To 18
-            ladderoffset = CInt((200 - (i * 80) - pitchadj))
+            ladderoffset = 200 - (i * 80) - pitchadj
             If ladderoffset > 10 And ladderoffset < 390 Then
-                DrawLadder(CInt(i * 10), ladderoffset)
+                DrawLadder(i * 10, ladderoffset)
             End If
         Next
 
-        Dim rotated As Image = RotateImage(bi, CSng(roll))
+        Dim rotated As Image = RotateImage(horizon, CSng(roll))
         g.DrawImage(rotated, 140, 40, 360, 400)
         rotated.Dispose()
-        bi.Dispose()
-        hp.Dispose()
+        horizon.Dispose()
+        horizonGraphics.Dispose()
 
         ''Top
         cRect = New Rectangle(500, 366, 140, 114)
@@ -498,20 +498,20 @@ Public Class OSD
         Dim meanLat As Double = (Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(CInt(Main.firstGoodGPS)).lat) + Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).lat)) / 2 * 0.01745
         Dim dx As Double = 111.32387156969608 * Cos(meanLat) * (Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(CInt(Main.firstGoodGPS)).lon) - Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).lon))
         Dim dist As Double = Sqrt(dx * dx + dy * dy) * 1000
-        Dim alt As Double
+        Dim lineOfSight As Double
 
         If Main.UseGPSElevationForLOSToolStripMenuItem.Checked Then
             ' Line-of-sight is the hypotenuse of ground distance and height.
-            alt = (Math.Pow(dist, 2) + Math.Pow(Main.MKGPX.trk.trkseg.trkpt(settime).ele, 2)) ^ 0.5
+            lineOfSight = (Math.Pow(dist, 2) + Math.Pow(Main.MKGPX.trk.trkseg.trkpt(settime).ele, 2)) ^ 0.5
         Else
-            alt = (Math.Pow(dist, 2) + ((Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Altimeter(0)) * 5 / 100) ^ 2)) ^ 0.5
+            lineOfSight = (Math.Pow(dist, 2) + ((Main.ToDouble(Main.MKGPX.trk.trkseg.trkpt(settime).ext.Altimeter(0)) * 5 / 100) ^ 2)) ^ 0.5
         End If
 
         Select Case Main.UNIT
             Case 0, 1
-                DrawString(Math.Round(dist, 1) & "/" & Math.Round(alt, 1) & " m", 637, 366, sf)
+                DrawString(Math.Round(dist, 1) & "/" & Math.Round(lineOfSight, 1) & " m", 637, 366, sf)
             Case 2
-                DrawString(Math.Round(dist * 3.28083, 1) & "/" & Math.Round(alt * 3.28083, 1) & " ft", 637, 366, sf)
+                DrawString(Math.Round(dist * 3.28083, 1) & "/" & Math.Round(lineOfSight * 3.28083, 1) & " ft", 637, 366, sf)
         End Select
 
         ' Position is drawn green when this NC flag bit is set.
@@ -615,13 +615,13 @@ Public Class OSD
         End If
 
         Dim gpsmode As String = "---"
-        Dim coray As Boolean = False
+        Dim gpsModeRed As Boolean = False
 
         ' The logged mode character includes its quotes, so the cases match "'H'", not "H".
         Select Case Main.MKGPX.trk.trkseg.trkpt(settime).ext.GPSSticks(3)
             Case "'-'" : gpsmode = "NO GPS FIX"
             Case "'/'" : gpsmode = "GPS OFF"
-            Case "'?'" : gpsmode = "COMING HOME, UNKNOWN POS!" : coray = True
+            Case "'?'" : gpsmode = "COMING HOME, UNKNOWN POS!" : gpsModeRed = True
             Case "'H'" : gpsmode = "COMING HOME"
             Case "'W'" : gpsmode = "FLYING WAYPOINTS"
             Case "'D'" : gpsmode = "DYN. POSITION HOLD"
@@ -629,7 +629,7 @@ Public Class OSD
             Case "'m'" : gpsmode = "MANUAL CONTROL"
         End Select
 
-        DrawGPSMode(gpsmode, 317, 40, coray)
+        DrawGPSMode(gpsmode, 317, 40, gpsModeRed)
 
         ' Together with the form's black TransparencyKey, every black pixel, including the erasing
         ' fills, shows what lies underneath.
@@ -709,38 +709,38 @@ Public Class OSD
     End Sub
 
     ''' <summary>
-    ''' Draws on hp, so it only works while the ladder bitmap is being built in UpdateOSD.
+    ''' Draws on horizonGraphics, so it only works while the ladder bitmap is being built in UpdateOSD.
     ''' </summary>
-    Private Sub DrawHL(ByVal txt As String, ByVal x As Integer, ByVal y As Integer)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y - 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y + 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y + 1)
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y - 1)
+    Private Sub DrawLadderLabel(ByVal txt As String, ByVal x As Integer, ByVal y As Integer)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y - 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y + 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x - 1, y + 1)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.DimGray, x + 1, y - 1)
 
-        hp.DrawString(txt, New Font("Tahoma", 16), Brushes.White, x, y)
+        horizonGraphics.DrawString(txt, New Font("Tahoma", 16), Brushes.White, x, y)
     End Sub
 
     ''' <summary>
-    ''' Needs hp. 0 and 180 get a full-width line; positive rungs get end ticks pointing down,
+    ''' Needs horizonGraphics. 0 and 180 get a full-width line; positive rungs get end ticks pointing down,
     ''' negative ones pointing up.
     ''' </summary>
     Private Sub DrawLadder(ByVal ldeg As Integer, ByVal y As Integer)
 
         Dim ladderpen As New Pen(Color.White, 2)
 
-        hp.DrawLine(ladderpen, 88, y, 150, y)
-        hp.DrawLine(ladderpen, 210, y, 272, y)
+        horizonGraphics.DrawLine(ladderpen, 88, y, 150, y)
+        horizonGraphics.DrawLine(ladderpen, 210, y, 272, y)
 
         If ldeg = 0 Or ldeg = 180 Then
-            hp.DrawLine(ladderpen, 20, y, 340, y)
+            horizonGraphics.DrawLine(ladderpen, 20, y, 340, y)
         ElseIf ldeg > 0 Then
-            DrawHL(ldeg, 164, y - 14)
-            hp.DrawLine(ladderpen, 88, y, 88, y + 10)
-            hp.DrawLine(ladderpen, 272, y, 272, y + 10)
+            DrawLadderLabel(ldeg, 164, y - 14)
+            horizonGraphics.DrawLine(ladderpen, 88, y, 88, y + 10)
+            horizonGraphics.DrawLine(ladderpen, 272, y, 272, y + 10)
         ElseIf ldeg < 0 Then
-            DrawHL(ldeg, 162, y - 14)
-            hp.DrawLine(ladderpen, 88, y, 88, y - 10)
-            hp.DrawLine(ladderpen, 272, y, 272, y - 10)
+            DrawLadderLabel(ldeg, 162, y - 14)
+            horizonGraphics.DrawLine(ladderpen, 88, y, 88, y - 10)
+            horizonGraphics.DrawLine(ladderpen, 272, y, 272, y - 10)
         End If
         ladderpen.Dispose()
     End Sub
