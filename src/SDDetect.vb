@@ -35,10 +35,10 @@ Public Class SDDetect
           'dbcv_devicetypeがDBT_DEVTYP_VOLUMEか調べる
           If System.Runtime.InteropServices.Marshal.ReadInt32(m.LParam, 4) = DBT_DEVTYP_VOLUME Then
             'PDEV_BROADCAST_VOLUMEに変換
-            Dim vbs As DEV_BROADCAST_VOLUME = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(m.LParam, GetType(DEV_BROADCAST_VOLUME)), DEV_BROADCAST_VOLUME)
+            Dim volume As DEV_BROADCAST_VOLUME = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(m.LParam, GetType(DEV_BROADCAST_VOLUME)), DEV_BROADCAST_VOLUME)
             'デバイスドライブ名を取得
-            Dim deviceName As Char = DriveMaskToLetter(vbs.dbcv_unitmask)
-            Main.InsertDetected(deviceName & ":")
+            Dim driveLetter As Char = DriveMaskToLetter(volume.dbcv_unitmask)
+            Main.InsertDetected(driveLetter & ":")
           End If
 
       End Select
