@@ -26,9 +26,9 @@ Public Class ImportFTP
     Dim objFTPClient As FTP.FtpClient = Nothing
 
     Private Sub btnImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImport.Click
-        Dim GPXCount As Integer
+        Dim dateDirsCreated As Integer
 
-        Dim locfile As String
+        Dim warnings As String
         Dim todir As String = Main.FBDlog.SelectedPath
 
 
@@ -61,7 +61,7 @@ Public Class ImportFTP
             objFTPClient.Open()
         Catch ex As Exception
             lblStatus.Text &= " Error"
-            GoTo fim
+            GoTo failed
         End Try
 
         Application.DoEvents()
@@ -76,11 +76,11 @@ Public Class ImportFTP
         Dim emptydirs As Integer = 0
         Dim KMLnotFound As Integer = 0
 
-        If abort Then GoTo erratancabortar
+        If abort Then GoTo aborted
 
         ftpdirs = GetFTPDirectory("/LOG")
 
-        If abort Then GoTo erratancabortar
+        If abort Then GoTo aborted
 
         If ftpdirs.Count = 0 Then
             lblStatus.Text &= " no directories found!"
@@ -109,7 +109,7 @@ Public Class ImportFTP
             _SDDirs(s).DirectoryName = ftpdirs(s).Filename
         Next
 
-        GPXCount = 0
+        dateDirsCreated = 0
         Dim copiedgpx As Integer = 0
         Dim copiedkml As Integer = 0
 
@@ -132,11 +132,11 @@ Public Class ImportFTP
             pBar.Style = ProgressBarStyle.Marquee
             lblStatus.Text = "Parsing directory: /LOG/" & _SDDirs(dirnumber).DirectoryName & "/GPX/"
 
-            If abort Then GoTo erratancabortar
+            If abort Then GoTo aborted
 
             ftpdirs = GetFTPDirectory("/LOG/" & _SDDirs(dirnumber).DirectoryName & "/GPX/")
 
-            If abort Then GoTo erratancabortar
+            If abort Then GoTo aborted
 
             ReDim _SDDirs(dirnumber).LogFile(ftpdirs.Count - 1)
 
@@ -154,20 +154,20 @@ Public Class ImportFTP
                 Application.DoEvents()
 
                 'Scans files for GPX
-                For g2 As Integer = 0 To ftpdirs.Count - 1
-                    Dim fsl As Long
-                    If File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(g2).Filename) Then
-                        Dim fi As New FileInfo(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(g2).Filename)
-                        fsl = fi.Length
+                For fileIndex As Integer = 0 To ftpdirs.Count - 1
+                    Dim localSize As Long
+                    If File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(fileIndex).Filename) Then
+                        Dim fi As New FileInfo(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(fileIndex).Filename)
+                        localSize = fi.Length
                     End If
 
                     If Not Directory.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName) Then
-                        GPXCount += 1
-                        lblDirs.Text = "Date directories created: " & GPXCount
+                        dateDirsCreated += 1
+                        lblDirs.Text = "Date directories created: " & dateDirsCreated
                     End If
 
-                    If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(g2).Filename) _
-                    Or Not fsl = _SDDirs(dirnumber).LogFile(g2).Size Then
+                    If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(fileIndex).Filename) _
+                    Or Not localSize = _SDDirs(dirnumber).LogFile(fileIndex).Size Then
                         'if not exists or different sizes then copy
                         Application.DoEvents()
                         Try
@@ -184,13 +184,13 @@ Public Class ImportFTP
 
                         Catch ex As Exception
                             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error trying to create directory")
-                            GoTo fim
+                            GoTo failed
                         End Try
 
-                        If abort Then GoTo erratancabortar
-                        lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(g2).Filename & " (" & Math.Round(_SDDirs(dirnumber).LogFile(g2).Size / 1024, 2) & " KB)"
+                        If abort Then GoTo aborted
+                        lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(fileIndex).Filename & " (" & Math.Round(_SDDirs(dirnumber).LogFile(fileIndex).Size / 1024, 2) & " KB)"
                         Application.DoEvents()
-                        GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(g2).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/GPX/" & _SDDirs(dirnumber).LogFile(g2).Filename, _SDDirs(dirnumber).LogFile(g2).Size)
+                        GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\GPX\" & _SDDirs(dirnumber).LogFile(fileIndex).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/GPX/" & _SDDirs(dirnumber).LogFile(fileIndex).Filename, _SDDirs(dirnumber).LogFile(fileIndex).Size)
 
                         If FTPSuccess Then copiedgpx += 1
                         lblLogs.Text = "GPX/KML files copied: " & copiedgpx & " / " & copiedkml
@@ -203,11 +203,11 @@ Public Class ImportFTP
 
                 Application.DoEvents()
 
-                If abort Then GoTo erratancabortar
+                If abort Then GoTo aborted
 
                 ftpdirs = GetFTPDirectory("/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/")
 
-                If abort Then GoTo erratancabortar
+                If abort Then GoTo aborted
 
                 ReDim _SDDirs(dirnumber).KMLFile(ftpdirs.Count - 1)
 
@@ -224,11 +224,11 @@ Public Class ImportFTP
                     '######################################################################################################################
                     'Scans files for KML
                     Application.DoEvents()
-                    For g2 As Integer = 0 To ftpdirs.Count - 1
-                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).KMLFile(g2).Filename) Then
-                            If abort Then GoTo erratancabortar
-                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(g2).Size / 1024, 2) & " KB)"
-                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(g2).Filename, _SDDirs(dirnumber).KMLFile(g2).Size)
+                    For fileIndex As Integer = 0 To ftpdirs.Count - 1
+                        If Not File.Exists(todir & "\" & _SDDirs(dirnumber).DirectoryName & "\KML\" & _SDDirs(dirnumber).KMLFile(fileIndex).Filename) Then
+                            If abort Then GoTo aborted
+                            lblStatus.Text = "Requesting file: " & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(fileIndex).Filename & " (" & Math.Round(_SDDirs(dirnumber).KMLFile(fileIndex).Size / 1024, 2) & " KB)"
+                            GetFileFromFTP(todir & "\" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(fileIndex).Filename, "/LOG/" & _SDDirs(dirnumber).DirectoryName & "/KML/" & _SDDirs(dirnumber).KMLFile(fileIndex).Filename, _SDDirs(dirnumber).KMLFile(fileIndex).Size)
                             If FTPSuccess Then copiedkml += 1
                             lblLogs.Text = "GPX/KML files copied: " & copiedgpx & " / " & copiedkml
                             Application.DoEvents()
@@ -245,17 +245,17 @@ Public Class ImportFTP
 
         pBar.Visible = False
         btnImport.Text = "Start synchronization"
-        locfile = ""
+        warnings = ""
 
         If KMLnotFound > 0 Or emptydirs > 0 Then
-            If emptydirs > 0 Then locfile &= vbCrLf & vbCrLf & "Warning! Found " & emptydirs & " empty GPS folder(s)"
-            If KMLnotFound > 0 Then locfile &= " and" & vbCrLf & KMLnotFound & " KML files not found!"
+            If emptydirs > 0 Then warnings &= vbCrLf & vbCrLf & "Warning! Found " & emptydirs & " empty GPS folder(s)"
+            If KMLnotFound > 0 Then warnings &= " and" & vbCrLf & KMLnotFound & " KML files not found!"
         End If
-        If locfile = "" Then
+        If warnings = "" Then
             lblStatus.Text = "Synchronization succsessfully completed!"
         Else
             lblStatus.Text = "Synchronization completed with errors!"
-            MsgBox(locfile, MsgBoxStyle.Information, "MK GPXTool - Information")
+            MsgBox(warnings, MsgBoxStyle.Information, "MK GPXTool - Information")
         End If
 
         Application.DoEvents()
@@ -265,7 +265,7 @@ Public Class ImportFTP
         Main.UpdateTVLog()
         Exit Sub
 
-fim:
+failed:
         pBar.Visible = False
         objFTPClient.CloseConnection()
         objFTPClient = Nothing
@@ -273,7 +273,7 @@ fim:
         btnImport.Text = "Start synchronization"
         Exit Sub
 
-erratancabortar:
+aborted:
         pBar.Visible = False
         objFTPClient.CloseConnection()
         objFTPClient = Nothing
