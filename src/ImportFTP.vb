@@ -94,7 +94,7 @@ Public Class ImportFTP
         For dircount As Integer = 0 To ftpdirs.Count - 2
             For dirsort As Integer = dircount + 1 To ftpdirs.Count - 1
                 If getDateDirOnly(ftpdirs(dircount).Filename) > getDateDirOnly(ftpdirs(dirsort).Filename) Then
-                    Dim swapInfo As FTPfileInfo = CType(ftpdirs(dircount), FTPfileInfo)
+                    Dim swapInfo As FTPfileInfo = ftpdirs(dircount)
                     ftpdirs(dircount) = ftpdirs(dirsort)
                     ftpdirs(dirsort) = swapInfo
                 End If
