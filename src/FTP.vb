@@ -169,7 +169,7 @@ Public Class FtpClient
         ' Counts only bytes received in this call. A resumed file's existing length is not
         ' included.
         bytescompl = 0
-        Dim t1 As FileStream
+        Dim localStream As FileStream
         Dim mTCPData As New TcpClient
         Dim mDataStream As NetworkStream = Nothing
 
@@ -204,7 +204,7 @@ Public Class FtpClient
 
         Try
             ' FileShare.Read lets other readers open the file during the download.
-            t1 = New FileStream(sLocalFilename, If(resum, System.IO.FileMode.Open, System.IO.FileMode.Create), System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
+            localStream = New FileStream(sLocalFilename, If(resum, System.IO.FileMode.Open, System.IO.FileMode.Create), System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read, BUFFSIZE, False)
         Catch exla As System.IO.FileNotFoundException
             Throw New FtpClientException(0, "Open Local File - File Not Found" & vbCrLf & sLocalFilename & vbCrLf & exla.Message)
         Catch exld As System.IO.DirectoryNotFoundException
@@ -234,7 +234,7 @@ Public Class FtpClient
         ' The restart point is the local file length. REST must precede RETR to apply. If the
         ' server does not answer 350, writing starts at offset 0.
         If resum Then
-            restartpoint = t1.Length
+            restartpoint = localStream.Length
             If restartpoint > 0 Then
                 SendFTPCommand("REST " & restartpoint)
                 sOut = ReadReply()
@@ -243,7 +243,7 @@ Public Class FtpClient
                 End If
             End If
             If restartpoint > 0 Then
-                t1.Seek(restartpoint, SeekOrigin.Begin)
+                localStream.Seek(restartpoint, SeekOrigin.Begin)
             End If
         End If
         ReadyDataSocketAndSendCommand("RETR " & sRemoteFilename, "ReceiveFile", mTCPData, mDataStream)
@@ -253,7 +253,7 @@ Public Class FtpClient
         Application.DoEvents()
         ' Skips reading only when the RETR reply already carried 226 and the local file holds
         ' the whole file.
-        If transferdone And t1.Length >= ImportFTP.currentFileSize Then
+        If transferdone And localStream.Length >= ImportFTP.currentFileSize Then
         Else
             ' Value is later set to bytescompl, so ImportFTP.currentFileSize must hold this file's
             ' size before the call.
@@ -264,16 +264,16 @@ Public Class FtpClient
             ' A stalled data connection fails after 10 s and is reported as a transfer error
             ' below.
             mDataStream.ReadTimeout = 10000
-            Dim dt1 As Long
-            Dim bytes1 As Long
+            Dim updateTick As Long
+            Dim previousUpdateTick As Long
             ' A VB array bound of 1024 gives 1025 bytes.
-            Dim bytesa() As Byte = New [Byte](1024) {}
+            Dim buffer() As Byte = New [Byte](1024) {}
 
             Dim bytesxfer As Integer = 0
 
             ' Read returns 0 when the server closes the data connection, which marks the end of
             ' the file.
-            bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+            bytesxfer = mDataStream.Read(buffer, 0, buffer.Length)
             bytescompl += bytesxfer
             Application.DoEvents()
 
@@ -282,20 +282,20 @@ Public Class FtpClient
                 ' disk.
                 Do While bytesxfer > 0 And Not abort
 
-                    t1.Write(bytesa, 0, bytesxfer)
+                    localStream.Write(buffer, 0, bytesxfer)
                     Application.DoEvents()
 
-                    bytesxfer = mDataStream.Read(bytesa, 0, bytesa.Length)
+                    bytesxfer = mDataStream.Read(buffer, 0, buffer.Length)
                     Application.DoEvents()
                     bytescompl += bytesxfer
-                    ' Updates the UI at most about every 100 ms, plus once at completion. dt1
+                    ' Updates the UI at most about every 100 ms, plus once at completion. updateTick
                     ' starts at 0, so the first pass always updates.
-                    If Environment.TickCount - dt1 > 99 Or bytescompl = ImportFTP.currentFileSize Then
-                        dt1 = Environment.TickCount
-                        ' bytes1 holds the previous tick, not a byte count. The first rate uses
+                    If Environment.TickCount - updateTick > 99 Or bytescompl = ImportFTP.currentFileSize Then
+                        updateTick = Environment.TickCount
+                        ' previousUpdateTick starts at 0. The first rate uses
                         ' the whole TickCount, so it reads near zero.
-                        Dim deltaT As Long = dt1 - bytes1
-                        bytes1 = dt1
+                        Dim deltaT As Long = updateTick - previousUpdateTick
+                        previousUpdateTick = updateTick
                         Dim bpsSincePreviousStat As Double
                         ' Declared without an initializer inside the loop, so it keeps its value
                         ' between passes.
@@ -313,15 +313,15 @@ Public Class FtpClient
                 Loop
 
             Catch ex As Exception
-                t1.Close()
+                localStream.Close()
                 mDataStream.Close()
                 mTCPData.Close()
                 Throw New FtpClientException(0, "Transfer" & vbCrLf & sLocalFilename & vbCrLf & ex.Message)
             End Try
             Application.DoEvents()
         End If
-        t1.Close()
-        t1 = Nothing
+        localStream.Close()
+        localStream = Nothing
 
 
         mDataStream.Close()
@@ -368,16 +368,16 @@ Public Class FtpClient
         Dim encode As Encoding = Encoding.ASCII
         ReadyDataSocketAndSendCommand("LIST " & mask, "GetFileListDetails", mTCPData, mDataStream)
         ' The array holds BUFFSIZE + 1 bytes, and reads use BUFFSIZE.
-        Dim bytesa() As Byte = New [Byte](BUFFSIZE) {}
+        Dim buffer() As Byte = New [Byte](BUFFSIZE) {}
 
         Dim bytesxfer As Integer = 0
         Dim thisdirlisting As String = ""
 
         ' The listing ends when the server closes the data connection.
-        bytesxfer = mDataStream.Read(bytesa, 0, BUFFSIZE)
+        bytesxfer = mDataStream.Read(buffer, 0, BUFFSIZE)
         Do While bytesxfer > 0
-            thisdirlisting &= encode.GetString(bytesa, 0, bytesxfer)
-            bytesxfer = mDataStream.Read(bytesa, 0, BUFFSIZE)
+            thisdirlisting &= encode.GetString(buffer, 0, bytesxfer)
+            bytesxfer = mDataStream.Read(buffer, 0, BUFFSIZE)
             Application.DoEvents()
         Loop
         mDataStream.Close()
@@ -398,63 +398,63 @@ Public Class FtpClient
 
     Private Function ReadReply(Optional ByVal bMultiLine As Boolean = False, Optional ByVal expecting As String = "") As String
         Dim ret As String = ""
-        Dim sact As String = ""
-        Dim snowt As System.DateTime = Now
+        Dim chunk As String = ""
+        Dim startTime As System.DateTime = Now
 
         Dim timeout As Boolean
-        Dim bk As Boolean = False
+        Dim gotReplyCode As Boolean = False
         Do
             Application.DoEvents()
             If m_commandStream.CanRead Then
-                Dim bytesa() As Byte = New [Byte](1024) {}
+                Dim buffer() As Byte = New [Byte](1024) {}
                 Dim bytesxfer As Integer = 0
                 Do
                     Application.DoEvents()
                     Try
                         bytesxfer = 0
                         If m_commandStream.DataAvailable Then
-                            bytesxfer = m_commandStream.Read(bytesa, 0, bytesa.Length)
+                            bytesxfer = m_commandStream.Read(buffer, 0, buffer.Length)
                         End If
                     Catch ex As Exception
                         Throw New FtpClientException(0, "ReadReply" & vbCrLf & ex.Message)
                     End Try
                     If bytesxfer > 0 Then
-                        sact = System.Text.Encoding.ASCII.GetString(bytesa, 0, bytesxfer)
+                        chunk = System.Text.Encoding.ASCII.GetString(buffer, 0, bytesxfer)
 
-                        If sact.Contains(vbCrLf) And Not bMultiLine Then
+                        If chunk.Contains(vbCrLf) And Not bMultiLine Then
                             Dim lns() As String
                             ' Splitting on CR alone leaves each line after the first starting with
                             ' LF. The whole chunk is returned, so a reply that came with the matched
                             ' line (the 226 after a 125 or 150) is not lost.
-                            lns = sact.Split(New Char() {Microsoft.VisualBasic.ChrW(13)})
+                            lns = chunk.Split(New Char() {Microsoft.VisualBasic.ChrW(13)})
                             For Each l As String In lns
                                 If l.StartsWith(expecting) Then
-                                    WriteToFTPLog(sact, False)
-                                    Return sact
+                                    WriteToFTPLog(chunk, False)
+                                    Return chunk
                                 End If
                             Next
                         End If
-                        If sact.StartsWith("230") Then
+                        If chunk.StartsWith("230") Then
                             ImportFTP.msg(" successfully!", True)
                         End If
-                        If sact.StartsWith("220") Then
+                        If chunk.StartsWith("220") Then
                             ImportFTP.msg("Connection succeeded! Logging in...", False)
                         End If
-                        If sact.StartsWith("150") Then
-                            If sact.EndsWith("bytes).") Then
+                        If chunk.StartsWith("150") Then
+                            If chunk.EndsWith("bytes).") Then
                                 ' Example: "150 Opening (2048 bytes)." gives "2048 bytes)." after
                                 ' "(" (InStr is 1-based). After the replace, Val gives 2048.
-                                bytestotal = Val(Replace(sact.Substring(InStr(sact, "(")), " bytes).", ""))
+                                bytestotal = Val(Replace(chunk.Substring(InStr(chunk, "(")), " bytes).", ""))
                             Else
                                 ' Handles a 226 arriving in the same chunk as the 150. Val stops
                                 ' at the first non-digit anyway.
-                                bytestotal = Val(Replace(sact.Substring(InStr(sact, "(")), " bytes)." & vbCrLf & "226 Transfer ok", ""))
+                                bytestotal = Val(Replace(chunk.Substring(InStr(chunk, "(")), " bytes)." & vbCrLf & "226 Transfer ok", ""))
                             End If
                         End If
 
 
-                        WriteToFTPLog(sact, False)
-                        ret &= sact
+                        WriteToFTPLog(chunk, False)
+                        ret &= chunk
                         ' ret.StartsWith("") is always True, so a call without an expecting code
                         ' returns after the first chunk received, even in multi-line mode.
                         If ret.StartsWith(expecting) Then Return ret
@@ -468,11 +468,11 @@ Public Class FtpClient
             End If
             ' DateDiff counts whole seconds, so the wait ends after about 6 s with nothing
             ' matched. An empty result becomes "No response received".
-            timeout = (DateDiff(DateInterval.Second, snowt, Now) > 5)
+            timeout = (DateDiff(DateInterval.Second, startTime, Now) > 5)
             ' In single-line mode, stop once the latest chunk begins with a three-digit reply
             ' code.
-            bk = (Not bMultiLine And sact.Length > 2 AndAlso IsNumeric(sact.Substring(0, 3)))
-        Loop Until (timeout Or bk)
+            gotReplyCode = (Not bMultiLine And chunk.Length > 2 AndAlso IsNumeric(chunk.Substring(0, 3)))
+        Loop Until (timeout Or gotReplyCode)
 
         If ret.Length = 0 Then ret = "No response received"
         Return ret
