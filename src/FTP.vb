@@ -426,7 +426,7 @@ Public Class FtpClient
                             ' Splitting on CR alone leaves each line after the first starting with
                             ' LF. The whole chunk is returned, so a reply that came with the matched
                             ' line (the 226 after a 125 or 150) is not lost.
-                            lns = chunk.Split(New Char() {Microsoft.VisualBasic.ChrW(13)})
+                            lns = chunk.Split(New Char() {ControlChars.Cr})
                             For Each l As String In lns
                                 If l.StartsWith(expecting) Then
                                     WriteToFTPLog(chunk, False)
