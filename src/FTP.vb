@@ -392,8 +392,7 @@ Public Class FtpClient
         ' FTPdirectory receives lines separated by CR alone, with no trailing CR.
         thisdirlisting = thisdirlisting.Replace(vbCrLf, vbCr)
         thisdirlisting = thisdirlisting.TrimEnd(vbCr)
-        Dim retval As New FTPdirectory(thisdirlisting, "")
-        Return retval
+        Return New FTPdirectory(thisdirlisting, "")
     End Function
 
     Private Function ReadReply(Optional ByVal bMultiLine As Boolean = False, Optional ByVal expecting As String = "") As String
