@@ -137,6 +137,8 @@ Public Class MapTests
                Call_(Call_(dlg, "baseColorControl"), "SetColor", Color.Blue)
                Call_(dlg, "OnClickOkButton", dlg, EventArgs.Empty)
            End Sub)
+        ' Ok ends the dialog's loop only later: MapSettings reads the colour once it has closed.
+        WaitUntil(Function() Not Ui(Function() CType(Call_(dlg, "form"), Form).Visible))
         Assert.Equal(Color.FromArgb(100, Color.Blue), Ui(Function() Forms.MapSettings.Panel1.BackColor))
         Ui(Sub()
                Forms.MapSettings.Panel1.BackColor = Color.Red
