@@ -532,7 +532,7 @@ SetDir:
     End Sub
 
     ''' <summary>
-    ''' Expects exactly five drop-down items in slot order and at least five entries in ConfigPaths.
+    ''' Expects a drop-down item for each entry of ConfigPaths (five), in slot order.
     ''' </summary>
     Public Sub UpdateConfigPaths()
         For x = 0 To ConfigPaths.Length - 1
